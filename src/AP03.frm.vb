@@ -316,7 +316,7 @@ Partial Public Class fmAP03
                 If gvCDType = "SCREEN2" Then
                     fmCustDisp.ShowForm(lsCode1, lsMenu, lsMsg)
                 Else
-                    fmCustDispFS.ShowForm(lsCode1, lsMenu, lsMsg)
+                    fmCustDisp.ShowForm(lsCode1, lsMenu, lsMsg)
                 End If
         End Select
 

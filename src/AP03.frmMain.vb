@@ -459,7 +459,7 @@ L1:
             Case "SCREENFS"
                 ' POS.ON is written before the customer display is shown.
                 WriteText("S", "C:\Image\POS.ON", Nothing)
-                fmCustDispFS.ShowForm(lvMsg, vMsg2, vMsg3)
+                fmCustDisp.ShowForm(lvMsg, vMsg2, vMsg3)
 
             Case "SCREEN2"
                 WriteText("S", "C:\Image\POS.ON", Nothing)
@@ -478,7 +478,7 @@ L1:
                 Case "SCREEN2"
                     fmCustDisp.HideForm()
                 Case "SCREENFS"
-                    fmCustDispFS.HideForm()
+                    fmCustDisp.HideForm()
             End Select
         End If
 
@@ -534,7 +534,7 @@ L1:
                 If bmBK3.gvCDType = "SCREEN2" Then
                     fmCustDisp.ShowForm(lvMsg, vMsg2, vMsg3)
                 Else
-                    fmCustDispFS.ShowForm(lvMsg, vMsg2, vMsg3)
+                    fmCustDisp.ShowForm(lvMsg, vMsg2, vMsg3)
                 End If
         End Select
 
@@ -555,7 +555,7 @@ L1:
             Case "SCREEN2"
                 fmCustDisp.HideForm()
             Case "SCREENFS"
-                fmCustDispFS.HideForm()
+                fmCustDisp.HideForm()
         End Select
         SetPayTypeCheck = True
 L0:

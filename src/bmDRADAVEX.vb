@@ -11,7 +11,7 @@ Module bmDRADAVEX
         ' Lets the operator pick a department, then a staff member of that department. Returns
         ' "dept/staff", or "" when either pick returns False.
         DRADAVEX_getOCheckServID = ""
-        Dim cs$, cnAP03 As FitsConnection, rsRd As FitsRS
+        Dim cs As String, cnAP03 As FitsConnection, rsRd As FitsRS
         Dim B_DeptCode$, B_DeptName$, B_StaffCode$, B_StaffName$
         On Error GoTo EH
 
@@ -55,7 +55,7 @@ EH:
     ''' </summary>
     Public Function DRADAVEX_getCompanyID(psPayType As String) As String
         DRADAVEX_getCompanyID = ""
-        Dim cs$, cnAP03 As FitsConnection, rsRd As FitsRS
+        Dim cs As String, cnAP03 As FitsConnection, rsRd As FitsRS
         Dim B_DeptCode$, B_DeptName$
         On Error GoTo EH
 
@@ -95,7 +95,7 @@ EH:
         ' has no ORDER BY, so with duplicate numbers the row chosen is whichever the server
         ' returns first. Returns False when no row matches.
         DRADAVEX_QryCardNbr = False
-        Dim cs$, cnAP03 As FitsConnection, rsRd As FitsRS
+        Dim cs As String, cnAP03 As FitsConnection, rsRd As FitsRS
         On Error GoTo EH
         Dim vServer$ = "192.168.1.48", vDatabase$ = "Switch", vUserID$ = "POS", vPassword$ = "YOUR_PASSWORD"
         cs = "Provider=SQLOLEDB.1;" _

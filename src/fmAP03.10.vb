@@ -495,7 +495,7 @@ Partial Public Class fmAP03
         If GetSetting("AP7", "WS", "NoBillCheck", "") <> "Y" Then
             initPayItemDisp()
         End If
-    fmTelCust.Init()
+    fmTelCust_T2.Init()
     Me.Cursor = Windows.Forms.Cursors.Default
 
     initCDport()

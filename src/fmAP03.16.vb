@@ -142,7 +142,7 @@ EH:
                     fmCustDisp.HideForm()  'fmCustDisp 會 Hide 第一次開機的畫面
                 Case "SCREENFS"
                     ClearPOSONfile()    '清除顧客使用畫面
-                    fmCustDispFS.Hide()
+                    fmCustDisp.Hide()
             End Select
             fgTmp.Focus()
             ' With table service the form is only hidden, not closed, after the table and work

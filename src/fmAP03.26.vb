@@ -239,7 +239,7 @@ errHandler2:
             Case "SCREEN2"
                 fmCustDisp.ShowMsg(lsCDTxt1, lsCDTxt2, lsCDTxt3)
             Case "SCREENFS"
-                fmCustDispFS.ShowMsg(lsCDTxt1, lsCDTxt2, lsCDTxt3)
+                fmCustDisp.ShowMsg(lsCDTxt1, lsCDTxt2, lsCDTxt3)
             Case "LED8N"
                 ' LED8N shows the change figure alone on its first line.
                 lsCDTxt1 = ldCashChange

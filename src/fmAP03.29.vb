@@ -8,8 +8,8 @@ Partial Public Class fmAP03
 	
 	Private Function SaveNewOrder(ByVal psOrderDate As String, _
 						   ByVal piSeqNo As Integer, _
-						   ByVal psCheckNo As String, _
-						   ByVal psBillTime As String) As Boolean
+						   Optional ByVal psCheckNo As String = "", _
+						   Optional ByVal psBillTime As String = "") As Boolean
 
 		Dim lvRow As Integer
 		Dim lvCount As Integer

@@ -75,7 +75,7 @@ Partial Public Class fmAP03
                 If gvCDType = "SCREEN2" Then
                     fmCustDisp.ShowMsg(lsMsg1, lsMsg2, lsMsg3)
                 Else
-                    fmCustDispFS.ShowMsg(lsMsg1, lsMsg2, lsMsg3)
+                    fmCustDisp.ShowMsg(lsMsg1, lsMsg2, lsMsg3)
                 End If
         End Select
 

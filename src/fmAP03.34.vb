@@ -192,7 +192,7 @@ Partial Public Class fmAP03
                 Case "SCREEN2"
                     fmCustDisp.HideForm()  'END
                 Case "SCREENFS"
-                    fmCustDispFS.HideForm()  'END
+                    fmCustDisp.HideForm()  'END
             End Select
             pnlCheck.Visible = False
             pnlMenu.Visible = True
@@ -242,7 +242,7 @@ L2:     '
             Case "SCREEN2"
                 fmCustDisp.HideForm()  'END
             Case "SCREENFS"
-                fmCustDispFS.HideForm()  'END
+                fmCustDisp.HideForm()  'END
         End Select
         pnlCheck.Visible = False
         pnlMenu.Visible = True

@@ -89,7 +89,7 @@ GetBNo:
                 Case "SCREENFS"
                     vL1 = _T("合計", "") & ":" & lblCheckAmt.Text
                     vL2 = _T("統一編號: ", "") & lblInvBNo.Text
-                    fmCustDispFS.ShowMsg(vL1, vL2, vL3)
+                    fmCustDisp.ShowMsg(vL1, vL2, vL3)
                 Case "LED8N"
                 Case Else
                     vL2 = IDMsg("B/No", "", "", "") & ": " & lblInvBNo.Text

@@ -430,7 +430,7 @@ ErrorHandler:
             Case "SCREENFS"
                 sMsg = _T("合計") & ":" & lblCheckAmt.Text
                 sMsg2 = _T("統一編號: ") & lblInvBNo.Text
-                Call fmCustDispFS.ShowMsg(sMsg, sMsg2, sMsg3)
+                Call fmCustDisp.ShowMsg(sMsg, sMsg2, sMsg3)
 
             Case "LED8N"
 

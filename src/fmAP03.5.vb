@@ -144,7 +144,7 @@ CONTINUED:
 
                 End If
             Else
-                If fmTelCust.ShowForm(lsCustNo, lsSendTime) Then
+                If fmTelCust_T2.ShowForm(lsCustNo, lsSendTime) Then
 
                     lblVipNo.Text = lsCustNo
                     msOrderHSendTime = lsSendTime

@@ -485,7 +485,7 @@ TH_CalcCanDeduct_Err:
     ''' orderi rows whose remark starts with psTKNo. "S" counts only positive prices. In the
     ''' grid, "U" counts only negative prices.
     ''' </summary>
-    Private Function DRADAVEX_TK_Exists(ByVal psTKNo As String, ByVal psTxnType As String) As Boolean
+    Private Function DRADAVEX_TK_Exists(ByVal psTKNo As String, Optional ByVal psTxnType As String = "") As Boolean
         On Error GoTo DRADAVEX_TK_Exists_Err
         DRADAVEX_TK_Exists = False
         Dim loODetl As FitsRS

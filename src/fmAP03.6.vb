@@ -14,7 +14,7 @@ Partial Public Class fmAP03
 	''' branch where gvInvE is not "Y". It exits early with False on a missing or duplicate number,
 	''' a failed save, or a zero amount when mvInvNoPrintAmt0 is "Y".
 	''' </summary>
-	Private Function ProcInvoice(ByVal puOCheck As OCHECK, ByVal pvChangeMsg As String, ByVal pvCustBNo As String, ByVal pvCardNo As String, Optional ByVal pvCardType As String = "", Optional ByVal pvTotalDscp As String = "", Optional ByVal pvBuyer As String = "", Optional ByVal pvHGONo As String = "") As Boolean
+	Private Function ProcInvoice(ByVal puOCheck As OCHECK, Optional ByVal pvChangeMsg As String = "", Optional ByVal pvCustBNo As String = "", Optional ByVal pvCardNo As String = "", Optional ByVal pvCardType As String = "", Optional ByVal pvTotalDscp As String = "", Optional ByVal pvBuyer As String = "", Optional ByVal pvHGONo As String = "") As Boolean
 		'依帳單處理發票作業
 		Dim vBottomLine1 As String
 		Dim vBottomLine2 As String

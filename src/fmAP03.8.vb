@@ -239,7 +239,7 @@ ErrHandle:
                         End If
                     End With
                 Else
-                    If fmTelCust.ShowForm(vVipNo, vOrderHSendTime) = True Then
+                    If fmTelCust_T2.ShowForm(vVipNo, vOrderHSendTime) = True Then
                         lblVipNo.Text = vVipNo
                         msOrderHSendTime = vOrderHSendTime
                     End If

@@ -4,7 +4,6 @@ Imports C1.Win.C1FlexGrid.Classic
 Partial Public Class fmOPQuery
     Inherits System.Windows.Forms.Form
 
-    Private mvCheckNo$
 
     Private Sub cmdVoidTK_Click(sender As System.Object, e As System.EventArgs) _
             Handles cmdVoidTK.Click

@@ -210,7 +210,7 @@ ErrorHandler:
 
         Select Case mSelectedTbl.TblName
             Case _T("來電查詢", "")
-                fmTelCust.ShowTelCustInfo()
+                fmTelCust_T2.ShowTelCustInfo()
                 GoTo Err_Resume
         End Select
 

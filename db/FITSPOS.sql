@@ -1,0 +1,609 @@
+-- FITSPOS: the main (local POS) database of AP03.
+-- Tables and columns are the ones the SQL in src/*.vb and the table-record classes use.
+-- Identifiers are unquoted (PostgreSQL folds them to lower case, the code's mixed case matches).
+-- Text columns default to '' and amounts to 0, because the code tests `Col = ''` and reads
+-- fields into String variables without a DBNull check. Date columns that the code compares with
+-- '' (PO_H.ShipDate) or fills with clock text (BillTime, OrderTime, ShipTime) are varchar; the
+-- business dates (OPDate, OrderDate, CheckDate, TxnDate ...) are date and stay NULL while a row is
+-- open ("OPDate is NULL" marks the open rows).
+
+SET client_encoding = 'UTF8';
+
+-- The code concatenates text with "+" (SQL Server style), e.g. ItemName = ItemName + '[退]'.
+CREATE FUNCTION fits_textcat(text, text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT $1 || $2';
+CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = fits_textcat);
+
+---------------------------------------------------------------- system tables
+CREATE TABLE xxPARAM (
+    ParamID     varchar(60) PRIMARY KEY,
+    ParamValue  varchar(400) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    UpdDate     timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+
+CREATE TABLE xxCODE (
+    RNo         serial PRIMARY KEY,
+    CodeType    varchar(60) NOT NULL DEFAULT '',
+    Code        varchar(60) NOT NULL DEFAULT '',
+    Dscp        varchar(200) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    ProgCode    varchar(60) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX xxcode_type ON xxCODE (CodeType, Code);
+
+-- serial numbers of FitsConnection.GetNextXXNo (INSERT ... ON CONFLICT (NoType, NoKey))
+CREATE TABLE xxNO (
+    NoType      varchar(20) NOT NULL,
+    NoKey       varchar(40) NOT NULL,
+    SeqNo       integer NOT NULL DEFAULT 0,
+    PRIMARY KEY (NoType, NoKey)
+);
+
+-- users of the login (fmAPLogin): the code itself names no user table
+CREATE TABLE xxUSER (
+    UserID      varchar(20) PRIMARY KEY,
+    UserName    varchar(60) DEFAULT '',
+    Pwd         varchar(100) DEFAULT '',
+    GrpID       varchar(20) DEFAULT ''
+);
+
+CREATE TABLE xxAPLOG (
+    RNo         serial PRIMARY KEY,
+    UserID      varchar(20) DEFAULT '',
+    LoginWS     varchar(40) DEFAULT '',
+    ProgID      varchar(60) DEFAULT '',
+    ActionID    varchar(60) DEFAULT '',
+    LogMsg      varchar(2000) DEFAULT '',
+    Remark      varchar(2000) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+
+CREATE TABLE SHIFT (
+    ShiftID     varchar(10) PRIMARY KEY,
+    ShiftName   varchar(40) DEFAULT ''
+);
+
+---------------------------------------------------------------- floor
+CREATE TABLE TBLAREA (
+    AreaNo      integer PRIMARY KEY,
+    AreaName    varchar(40) DEFAULT ''
+);
+
+CREATE TABLE TBLINFO (
+    RNo         serial PRIMARY KEY,
+    AreaNo      integer NOT NULL DEFAULT 0,
+    TblNo       integer NOT NULL DEFAULT 0,
+    TblName     varchar(40) NOT NULL DEFAULT '',
+    TblType     varchar(10) DEFAULT '',
+    TblSeat     integer DEFAULT 0,
+    SeqCount    integer DEFAULT 0,          -- -1 reserved/held, 0 free, n open orders
+    Status      varchar(40) DEFAULT '',
+    Remark      varchar(200) DEFAULT '',
+    RoomPrice   numeric(14,2) DEFAULT 0,    -- minimum charge
+    RoomPriceS  numeric(14,2) DEFAULT 0,
+    MiscFeeS    numeric(14,2) DEFAULT 0,
+    DispLeft    integer DEFAULT 0,          -- 0: laid out on the grid
+    DispTop     integer DEFAULT 0,
+    DispWidth   integer DEFAULT 0,
+    DispHeight  integer DEFAULT 0,
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+
+---------------------------------------------------------------- menu
+CREATE TABLE MENUTYPE (
+    RNo         serial PRIMARY KEY,
+    TypeNo      integer NOT NULL,
+    TypeName    varchar(60) DEFAULT '',
+    Remark      varchar(200) DEFAULT '',
+    Price1Cap   varchar(20) DEFAULT '',
+    Price2Cap   varchar(20) DEFAULT '',
+    Price3Cap   varchar(20) DEFAULT '',
+    Discount    numeric(14,2) DEFAULT 0
+);
+
+CREATE TABLE MENUITEM (
+    RNo         serial PRIMARY KEY,
+    TypeNo      integer NOT NULL DEFAULT 0,
+    ItemNo      integer NOT NULL DEFAULT 0,
+    ItemCode    varchar(40) DEFAULT '',
+    ItemName    varchar(100) NOT NULL DEFAULT '',
+    ItemType    varchar(10) DEFAULT '',
+    KPType      varchar(20) DEFAULT '',     -- kitchen printer; leading '-' = sold out
+    Price1      numeric(14,2) DEFAULT 0,
+    Price2      numeric(14,2) DEFAULT 0,
+    Price3      numeric(14,2) DEFAULT 0,
+    CtrlFlag    varchar(40) DEFAULT '',
+    OpenCode    varchar(10) DEFAULT '',     -- Y: open price
+    AvailTime   varchar(40) DEFAULT '',
+    AvailQty    numeric(14,2) DEFAULT 0,
+    ImgFile     varchar(200) DEFAULT '',
+    Remark      varchar(200) DEFAULT ''
+);
+
+CREATE TABLE MENUNOTE (
+    RNo         serial PRIMARY KEY,
+    TypeNo      integer NOT NULL DEFAULT 0,
+    ListNo      integer NOT NULL DEFAULT 0,
+    ItemNote    varchar(100) DEFAULT '',
+    Remark      varchar(200) DEFAULT ''
+);
+
+---------------------------------------------------------------- orders and checks
+CREATE TABLE ORDERH (
+    RNo         serial PRIMARY KEY,
+    OrderPID    varchar(40) NOT NULL DEFAULT '',
+    TblName     varchar(40) DEFAULT '',
+    TblSeq      integer DEFAULT 0,
+    AreaNo      integer DEFAULT 0,
+    TblNo       integer DEFAULT 0,
+    CustTotal   integer DEFAULT 0,
+    CustCount01 integer DEFAULT 0,
+    CustCount02 integer DEFAULT 0,
+    CustCount03 integer DEFAULT 0,
+    CustCount04 integer DEFAULT 0,
+    OrderAmt    numeric(14,2) DEFAULT 0,
+    CheckNo     varchar(40) DEFAULT '',
+    BillTime    varchar(20) DEFAULT '',     -- HH:mm text, '' while open
+    ServID      varchar(20) DEFAULT '',
+    OrderDate   date,
+    OPDate      date,
+    POSID       varchar(20) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX orderh_pid ON ORDERH (OrderPID);
+
+CREATE TABLE ORDERI (
+    RNo         serial PRIMARY KEY,
+    OrderPID    varchar(40) DEFAULT '',
+    ListNo      integer DEFAULT 0,
+    TblName     varchar(40) DEFAULT '',
+    TblSeq      integer DEFAULT 0,
+    TypeNo      integer DEFAULT 0,
+    ItemCode    varchar(40) DEFAULT '',
+    ItemName    varchar(200) DEFAULT '',
+    ItemType    varchar(10) DEFAULT '',
+    ItemRemark  varchar(400) DEFAULT '',
+    CtrlFlag    varchar(40) DEFAULT '',
+    Qty         numeric(14,2) DEFAULT 0,
+    Price       numeric(14,2) DEFAULT 0,
+    PriceCap    varchar(20) DEFAULT '',
+    PriceType   varchar(10) DEFAULT '',
+    Amt         numeric(14,2) DEFAULT 0,
+    KPType      varchar(20) DEFAULT '',
+    RefKPType   varchar(20) DEFAULT '',
+    KPort       varchar(40) DEFAULT '',
+    KPMark      varchar(10) DEFAULT '',
+    KSMark      varchar(10) DEFAULT '',
+    ServType    varchar(10) DEFAULT '',
+    DelMark     varchar(10) DEFAULT '',
+    RefCheckNo  varchar(40) DEFAULT '',
+    CheckNo     varchar(40) DEFAULT '',
+    CustNo      varchar(40) DEFAULT '',
+    OrderDate   date,
+    OrderTime   varchar(20) DEFAULT '',     -- HH:mm[:ss] text
+    OrderUserID varchar(20) DEFAULT '',
+    OPDate      date,
+    POSID       varchar(20) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX orderi_pid ON ORDERI (OrderPID);
+CREATE INDEX orderi_ref ON ORDERI (RefCheckNo);
+
+CREATE TABLE OCHECK (
+    RNo         serial PRIMARY KEY,
+    CheckNo     varchar(40) NOT NULL DEFAULT '',
+    CheckDate   date,
+    BillTime    varchar(20) DEFAULT '',     -- HH:mm text, '' while not paid
+    ShiftID     varchar(10) DEFAULT '',
+    ShiftName   varchar(40) DEFAULT '',
+    ServID      varchar(20) DEFAULT '',
+    CustNo      varchar(40) DEFAULT '',
+    VIPNo       varchar(40) DEFAULT '',
+    CustTotal   integer DEFAULT 0,
+    CustCount01 integer DEFAULT 0,
+    CustCount02 integer DEFAULT 0,
+    CustCount03 integer DEFAULT 0,
+    CustCount04 integer DEFAULT 0,
+    OrderAmt    numeric(14,2) DEFAULT 0,
+    Service     numeric(14,2) DEFAULT 0,
+    Discount    numeric(14,2) DEFAULT 0,
+    Tax         numeric(14,2) DEFAULT 0,
+    DeductAmt   numeric(14,2) DEFAULT 0,
+    CheckAmt    numeric(14,2) DEFAULT 0,
+    CashAmt     numeric(14,2) DEFAULT 0,
+    PayType     varchar(20) DEFAULT '',
+    PayAmt1     numeric(14,2) DEFAULT 0,
+    PayAmt2     numeric(14,2) DEFAULT 0,
+    PayAmt3     numeric(14,2) DEFAULT 0,
+    PayAmt4     numeric(14,2) DEFAULT 0,
+    DelMark     varchar(10) DEFAULT '',
+    OPDate      date,
+    POSID       varchar(20) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX ocheck_no ON OCHECK (CheckNo);
+
+CREATE TABLE M_CHECK (
+    RNo         serial PRIMARY KEY,
+    OPDate      date,
+    UserID      varchar(20) DEFAULT '',
+    CustTotal   integer DEFAULT 0,
+    OrderAmt    numeric(14,2) DEFAULT 0,
+    Service     numeric(14,2) DEFAULT 0,
+    Discount    numeric(14,2) DEFAULT 0,
+    Tax         numeric(14,2) DEFAULT 0,
+    CheckAmt    numeric(14,2) DEFAULT 0,
+    CashAmt     numeric(14,2) DEFAULT 0,
+    CardAmt     numeric(14,2) DEFAULT 0,
+    OtherAmt    numeric(14,2) DEFAULT 0,
+    PPayAmt     numeric(14,2) DEFAULT 0,
+    SignAmt     numeric(14,2) DEFAULT 0,
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+
+---------------------------------------------------------------- invoices
+CREATE TABLE INVOICE (
+    RNo         serial PRIMARY KEY,
+    InvNo       varchar(20) DEFAULT '',
+    InvDate     date,
+    InvMonth    varchar(10) DEFAULT '',
+    InvType     varchar(10) DEFAULT '',
+    CheckNo     varchar(40) DEFAULT '',
+    BNo         varchar(20) DEFAULT '',     -- buyer's tax ID
+    CardType    varchar(40) DEFAULT '',
+    InvAmt      numeric(14,2) DEFAULT 0,
+    SCharge     numeric(14,2) DEFAULT 0,
+    DelMark     varchar(10) DEFAULT '',
+    OPDate      date,
+    POSID       varchar(20) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX invoice_no ON INVOICE (InvNo);
+
+CREATE TABLE INVE (
+    RNo         serial PRIMARY KEY,
+    InvNo       varchar(20) DEFAULT '',
+    ListNo      integer DEFAULT 0,
+    LineType    varchar(10) DEFAULT '',
+    LineText    varchar(400) DEFAULT '',
+    OPDate      date
+);
+
+---------------------------------------------------------------- pre-orders / online orders
+CREATE TABLE PO_H (
+    RNo         serial PRIMARY KEY,
+    OrderNo     varchar(40) NOT NULL DEFAULT '',
+    OrderType   varchar(10) DEFAULT '',
+    OrderDate   date,
+    Status      varchar(20) DEFAULT '',
+    SourceID    varchar(20) DEFAULT '',
+    AreaCode    varchar(20) DEFAULT '',
+    Amt         numeric(14,2) DEFAULT 0,
+    PayedAmt    numeric(14,2) DEFAULT 0,
+    Discount    numeric(14,2) DEFAULT 0,
+    MiscAmt     numeric(14,2) DEFAULT 0,
+    PayType     varchar(20) DEFAULT '',
+    CustName    varchar(100) DEFAULT '',
+    TEL1        varchar(40) DEFAULT '',
+    TEL2        varchar(40) DEFAULT '',
+    VIPNo       varchar(40) DEFAULT '',
+    ShipCustName varchar(100) DEFAULT '',
+    ShipTEL1    varchar(40) DEFAULT '',
+    ShipTEL2    varchar(40) DEFAULT '',
+    ShipAddr    varchar(200) DEFAULT '',
+    ShipDate    varchar(20) DEFAULT '',     -- date text in the form of gOPDate; compared with ''
+    ShipTime    varchar(20) DEFAULT '',
+    ShipTerm    varchar(20) DEFAULT '',
+    UBNo        varchar(20) DEFAULT '',
+    INVCustName varchar(100) DEFAULT '',
+    InvType     varchar(10) DEFAULT '',
+    InvMark     varchar(40) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    UpdUserID   varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX po_h_no ON PO_H (OrderNo);
+
+CREATE TABLE PO_I (
+    RNo         serial PRIMARY KEY,
+    OrderNo     varchar(40) NOT NULL DEFAULT '',
+    OrderType   varchar(10) DEFAULT '',
+    OrderDate   date,
+    ListNo      integer DEFAULT 0,
+    TypeNo      integer DEFAULT 0,
+    ItemCode    varchar(40) DEFAULT '',
+    ItemName    varchar(200) DEFAULT '',
+    ItemType    varchar(10) DEFAULT '',
+    KPType      varchar(20) DEFAULT '',
+    Qty         numeric(14,2) DEFAULT 0,
+    Price       numeric(14,2) DEFAULT 0,
+    PriceCap    varchar(20) DEFAULT '',
+    PriceType   varchar(10) DEFAULT '',
+    Amt         numeric(14,2) DEFAULT 0,
+    DelMark     varchar(10) DEFAULT '',
+    AreaCode    varchar(20) DEFAULT '',
+    ShipDate    varchar(20) DEFAULT '',
+    ShipTime    varchar(20) DEFAULT '',
+    SourceID    varchar(20) DEFAULT '',
+    StoreID     varchar(20) DEFAULT '',
+    POSID       varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+CREATE INDEX po_i_no ON PO_I (OrderNo);
+
+---------------------------------------------------------------- members, cards, logs
+CREATE TABLE CUST (
+    RNo         serial PRIMARY KEY,
+    CustNo      varchar(40) NOT NULL DEFAULT '',
+    CustName    varchar(100) DEFAULT '',
+    CustSName   varchar(60) DEFAULT '',
+    CustSex     varchar(10) DEFAULT '',
+    CustMark    varchar(20) DEFAULT '',
+    IDNo        varchar(20) DEFAULT '',
+    BirthDate   date,
+    Tel         varchar(40) DEFAULT '',
+    Tel1        varchar(40) DEFAULT '',
+    Tel2        varchar(40) DEFAULT '',
+    Mobile      varchar(40) DEFAULT '',
+    Fax         varchar(40) DEFAULT '',
+    EMail       varchar(100) DEFAULT '',
+    WWW         varchar(100) DEFAULT '',
+    Contact     varchar(60) DEFAULT '',
+    Dept        varchar(60) DEFAULT '',
+    Title       varchar(60) DEFAULT '',
+    Zip         varchar(10) DEFAULT '',
+    BillAddr1   varchar(200) DEFAULT '',
+    BillAddr2   varchar(200) DEFAULT '',
+    BNo         varchar(20) DEFAULT '',
+    IsuDate     date,
+    FirstDate   date,
+    LastDate    date,
+    GoodThru    date,
+    DiscRate    numeric(14,2) DEFAULT 0,
+    TPoint      numeric(14,2) DEFAULT 0,
+    PointValidDate date,
+    PreAmt      numeric(14,2) DEFAULT 0,
+    TBonusAmt   numeric(14,2) DEFAULT 0,
+    BonusAmtValidDate date,
+    TotalAmt    numeric(14,2) DEFAULT 0,
+    OldCustNo   varchar(40) DEFAULT '',
+    FmComID     varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    Remark1     varchar(400) DEFAULT '',
+    Remark2     varchar(400) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    UpdUserID   varchar(20) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+CREATE INDEX cust_no ON CUST (CustNo);
+
+CREATE TABLE VIPPOINTI (
+    RNo         serial PRIMARY KEY,
+    VIPNo       varchar(40) DEFAULT '',
+    VIPName     varchar(100) DEFAULT '',
+    ItemType    varchar(20) DEFAULT '',
+    Point       numeric(14,2) DEFAULT 0,
+    TransDate   date,
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+
+CREATE TABLE VCARDLOG (
+    RNo         serial PRIMARY KEY,
+    RefCheckNo  varchar(40) DEFAULT '',
+    TxnType     varchar(60) DEFAULT '',
+    CardNo      varchar(100) DEFAULT '',
+    TxnAmt      numeric(14,2) DEFAULT 0,
+    TxnPoint    numeric(14,2) DEFAULT 0,
+    TxnDate     date,
+    TxnDept     varchar(60) DEFAULT '',
+    POSID       varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(2000) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+
+CREATE TABLE UCARDLOG2 (
+    RNo         serial PRIMARY KEY,
+    StoreID     varchar(20) DEFAULT '',
+    OPDate      date,
+    TxnType     varchar(20) DEFAULT '',
+    CardID      varchar(40) DEFAULT '',
+    DeviceID    varchar(40) DEFAULT '',
+    TxnSeq      bigint DEFAULT 0,
+    TxnAmt      numeric(14,2) DEFAULT 0,
+    BalanceAmt  numeric(14,2) DEFAULT 0,
+    TxnDateTime varchar(40) DEFAULT '',
+    RefNo       varchar(40) DEFAULT '',
+    LogData     text DEFAULT '',
+    AddAmtLog   text DEFAULT '',
+    POSID       varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0)
+);
+
+CREATE TABLE PUNCHCARD (
+    RNo         serial PRIMARY KEY,
+    OPDate      date,
+    ListNo      integer DEFAULT 0,
+    GrpID       varchar(20) DEFAULT '',
+    UserID      varchar(20) DEFAULT '',
+    UserName    varchar(60) DEFAULT '',
+    CardTime1   varchar(20) DEFAULT '',
+    CardTime2   varchar(20) DEFAULT '',
+    CardTime3   varchar(20) DEFAULT '',
+    CardTime4   varchar(20) DEFAULT '',
+    CardTime5   varchar(20) DEFAULT '',
+    CardTime6   varchar(20) DEFAULT '',
+    WorkHour    numeric(14,2) DEFAULT 0,
+    CheckFlag   varchar(10) DEFAULT '',
+    Remark      varchar(400) DEFAULT '',
+    FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
+    UpdDate     timestamp
+);
+
+-- promotions (IXLATO_Promo; reloaded from a text file by the daily close)
+CREATE TABLE PROMOL2 (
+    RNo         serial PRIMARY KEY,
+    StoreID     varchar(20) DEFAULT '',
+    PromoName   varchar(100) DEFAULT '',
+    PromoType   varchar(20) DEFAULT '',
+    PDateB      date,
+    PDateE      date,
+    MatchItem   varchar(200) DEFAULT '',
+    MatchGroup  varchar(40) DEFAULT '',
+    MatchQty    numeric(14,2) DEFAULT 0,
+    CheckItem   varchar(200) DEFAULT '',
+    CheckGroup  varchar(40) DEFAULT '',
+    PriceCode   varchar(20) DEFAULT '',
+    Remark      varchar(400) DEFAULT ''
+);
+
+---------------------------------------------------------------- seed data
+-- Parameters (xxPARAM). OPDate is a placeholder: the start sets the business date; it has to
+-- parse as a date (CVDate) and is written in the form of gOPDate (yyyy/MM/dd).
+INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
+ ('OPDate',          to_char(current_date, 'YYYY/MM/DD'), '營業日'),
+ ('TableService',    'N',         'Y: table service (floor map fmTblInfo), N: counter (fmAP03)'),
+ ('CustApp',         '',          'customer-specific variant, empty = standard'),
+ ('CalcService',     'N',         'Y: service charge'),
+ ('ServiceRate',     '10%',       'service charge rate'),
+ ('CalcPromo',       'N',         ''),
+ ('CheckMode',       '1',         '2: confirm the bill in fmCheck'),
+ ('TblHold',         '',          'P: hold to PO_H/PO_I (pre-order), empty: hold file'),
+ ('TblHoldPrint',    'N',         ''),
+ ('VIPHost',         '127.0.0.1', 'host of the FITSCRM member database'),
+ ('TKHost',          '127.0.0.1', 'host of the BHQ ticket database'),
+ ('TKHost_Port',     '5432',      ''),
+ ('TKAPID',          '',          'ticket/point API (OCBS, TAOD ...), empty = none'),
+ ('PrintOrderOFF',   'N',         'Y: no kitchen/order slip'),
+ ('PrintCheckOFF',   'N',         'Y: no bill slip'),
+ ('PrintLabelOFF',   'Y',         'Y: no labels'),
+ ('PrintOrderCopy',  '1',         ''),
+ ('PrintCheckCopy',  '1',         ''),
+ ('PrintPackCopy',   '0',         ''),
+ ('ShowMPOStatus',   'N',         ''),
+ ('DiscountPassword','',          'empty: discounts without password'),
+ ('InputCustCount',  'N',         ''),
+ ('InputCustCheck',  'N',         ''),
+ ('UseJoinCheck',    'Y',         ''),
+ ('UseSplitCheck',   'Y',         ''),
+ ('UseItemDiscount', 'Y',         ''),
+ ('UseMultiDiscount','Y',         ''),
+ ('UseItemDO',       'Y',         ''),
+ ('UseItemUpDn',     'Y',         ''),
+ ('UseChangeItem',   'N',         ''),
+ ('UseDrawLine',     'N',         ''),
+ ('UsePayExt',       'N',         ''),
+ ('MenuItemRow',     '5',         ''),
+ ('MenuTypeRow',     '2',         ''),
+ ('MenuNoteRow',     '1',         ''),
+ ('POSDefTblNo',     '1',         'default table (QS)'),
+ ('InvE',            'N',         'Y: e-invoice'),
+ ('AmtFmt',          '#,##0',     ''),
+ ('CorpName',        'AP03 Test Restaurant', ''),
+ ('CustName',        'AP03 Test Restaurant', ''),
+ ('FuncA',           '',          ''),
+ ('FuncB',           '',          '');
+
+-- Codes (xxCODE). PayType: codes 1-4 are the main pay types (captions of OCHECK.PayAmt1..4),
+-- 5-8 the further pay buttons; cash is the CashAmt column and has no code. Remark 'X' hides a code.
+INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
+ ('PayType', '1', '信用卡',   ''),
+ ('PayType', '2', 'LINE Pay', ''),
+ ('PayType', '3', '街口支付', ''),
+ ('PayType', '4', '禮券',     ''),
+ ('PayType', '5', '銀聯卡',   ''),
+ ('CardType', 'VISA',   'VISA',   ''),
+ ('CardType', 'MASTER', 'MASTER', ''),
+ ('CardType', 'JCB',    'JCB',    ''),
+ ('Discount', '95%', '95折', ''),
+ ('Discount', '90%', '9折',  ''),
+ ('Discount', '80%', '8折',  ''),
+ ('DiscTrim', '01', '取整折讓', ''),
+ ('FreeTypeCode', '01', '招待', ''),
+ ('FREETYPE',     '02', '試吃', ''),
+ ('RETURNCODE', '01', '客人取消', ''),
+ ('RETURNCODE', '02', '出餐太慢', ''),
+ ('CustType', '01', '一般', ''),
+ ('KPType', 'A', '廚房', ''),
+ ('KPType', 'B', '吧台', '');
+
+-- Login user ADMIN, password 1234. The login compares IDCryptB(typed password) with xxUSER.Pwd:
+-- the upper-case hex SHA-256 of the password.
+INSERT INTO xxUSER (UserID, UserName, Pwd, GrpID) VALUES
+ ('ADMIN', '系統管理員', upper(encode(sha256(convert_to('1234', 'UTF8')), 'hex')), 'ADMIN');
+
+INSERT INTO SHIFT (ShiftID, ShiftName) VALUES ('1', '早班'), ('2', '晚班');
+
+INSERT INTO TBLAREA (AreaNo, AreaName) VALUES (1, '一樓'), (2, '二樓');
+
+-- Tables: DispTop/DispLeft 0 = laid out on the grid by TblNo.
+INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
+ (1, 1, 'A1', '', 4, 0),
+ (1, 2, 'A2', '', 4, 0),
+ (1, 3, 'A3', '', 2, 0),
+ (1, 4, 'A4', 'r', 6, 0),
+ (1, 5, '外帶', '', 0, 0),
+ (2, 1, 'B1', '', 4, 0),
+ (2, 2, 'B2', '', 8, 0);
+
+-- Menu. Types < 900 are the menu buttons; a type named 支付... holds the pay items.
+-- MENUNOTE: notes of a menu type (TypeNo = the type); TypeNo 1001 rows are notes of one item
+-- (Remark = the item name).
+INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
+ (1,   '主餐', '', '大', '中', '小'),
+ (2,   '飲料', '', '大', '中', '小'),
+ (3,   '點心', '', '',   '',   ''),
+ (901, '支付', '', '',   '',   '');
+
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
+ (1, 1, 'A001', '牛肉麵',   '', 'A', 180, 160, 140),
+ (1, 2, 'A002', '排骨飯',   '', 'A', 150, 0, 0),
+ (1, 3, 'A003', '雞腿飯',   '', 'A', 160, 0, 0),
+ (1, 4, 'A004', '炒青菜',   '', 'A', 80, 0, 0),
+ (2, 1, 'B001', '紅茶',     '', 'B', 50, 40, 30),
+ (2, 2, 'B002', '綠茶',     '', 'B', 50, 40, 30),
+ (2, 3, 'B003', '咖啡',     '', 'B', 90, 80, 0),
+ (3, 1, 'C001', '蛋糕',     '', 'B', 120, 0, 0),
+ (3, 2, 'C002', '布丁',     '', 'B', 60, 0, 0),
+ (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
+ (901, 2, 'P002', '禮券',    '', '', -100, 0, 0);
+
+INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
+ (1,    1, '不要辣', ''),
+ (1,    2, '加辣',   ''),
+ (1,    3, '大碗',   ''),
+ (2,    1, '少冰',   ''),
+ (2,    2, '去冰',   ''),
+ (2,    3, '半糖',   ''),
+ (1001, 1, '加蛋',   '牛肉麵'),
+ (1001, 2, '不要蔥', '牛肉麵');

@@ -1,0 +1,16 @@
+#!/bin/bash
+# Starts AP03: PostgreSQL up, the databases made if missing, the stand-ins in place, the build, then the
+# program (under Xvfb only where there is no display).
+set -e
+cd "$(dirname "$0")"
+pg_ctlcluster 15 main start 2>/dev/null || true
+bash db/setup.sh
+dotnet build src/AP03.vbproj -nologo -v q
+dotnet build stubs/Standins/Standins.vbproj -nologo -v q -c Release
+bash stubs/Standins/place.sh src/bin/Debug/net48/drives
+export MONO_IOMAP=all
+if [ -z "$DISPLAY" ]; then
+    exec xvfb-run -a mono src/bin/Debug/net48/AP03.exe
+else
+    exec mono src/bin/Debug/net48/AP03.exe
+fi

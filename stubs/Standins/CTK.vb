@@ -1,0 +1,188 @@
+Option Strict Off
+Option Explicit On
+
+' Stand-in for CTK.exe (C:\CTK\CTK.exe), the gateway to the payment, member, point and ticket
+' services, in the file protocol of src/bmCTK.vb (ProcCTK): arguments = full paths of IN.txt and
+' OUT.txt (else both beside it); IN.txt and the answer OUT.txt are UTF-8 "Key=Value" lines; the
+' answer carries CTK_RCode ("0000" done, "0001" refused, "0002" unknown request), RMSG
+' (comma-separated reply data), ErrorMsg when refused, CTK_TxnID, TKNo, TKPrice. It is written to
+' a temp name and renamed.
+' What it answers, by TxnType (service TKAPID is kept in the records):
+'   PAYMENT / ORDERPAY           approve TxnAmt (> 0): RMSG "TxnID,Amount", CTK_TxnID = TxnID;
+'                                kept in CTK.payments ("TxnID,TKAPID,Amount,CheckNo")
+'   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo): RMSG "TxnID,-Amount"
+'   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
+'                                added to the member: RMSG "Added,Total"
+'   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining"
+'   REDEEM (OCBS)                request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
+'   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / TKINFO / USEGIFT / QUERYTK / 禮券銷售 / 禮券核銷
+'                                a ticket (TKNo or the first field of CTK_Request): RMSG
+'                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
+'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold
+'   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
+'                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
+'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED and the order
+'   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR  recorded in CTK.log: RMSG
+'                                "1,<first field of CTK_Request or TKNo>"
+' Members are kept in CTK.members ("VIPNo=Name,Points"; a member is enrolled by its first
+' points), tickets in CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a
+' ticket not in it is unknown). Every request is logged in CTK.log.
+Public Module bmCTK
+
+    Public Function Run(ByVal psArgs() As String) As Integer
+        Dim lsIn As String = If(psArgs.Length > 0, psArgs(0), Here("IN.txt"))
+        Dim lsOut As String = If(psArgs.Length > 1, psArgs(1), Here("OUT.txt"))
+        Dim loReq As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim loAns As New Dictionary(Of String, String)
+        Dim liPos As Integer
+        Dim lsText As New StringBuilder
+
+        For Each lsLine As String In File.ReadAllLines(lsIn, Encoding.UTF8)
+            liPos = lsLine.IndexOf("="c)
+            If liPos > 0 Then loReq(lsLine.Substring(0, liPos).Trim(ChrW(&HFEFF), " "c)) = lsLine.Substring(liPos + 1)
+        Next
+        Answer(loReq, loAns)
+        If Not loAns.ContainsKey("CTK_RCode") Then loAns("CTK_RCode") = "0000"
+        For Each loPair As KeyValuePair(Of String, String) In loAns
+            lsText.Append(loPair.Key).Append("=").Append(loPair.Value).Append(vbCrLf)
+        Next
+        WriteAnswer(lsOut, lsText.ToString)
+        WriteLog("CTK.log", Req(loReq, "TKAPID") & "/" & Req(loReq, "TxnType") & " TKNo=" & Req(loReq, "TKNo") &
+            " Request=" & Req(loReq, "CTK_Request") & " Amt=" & Req(loReq, "TxnAmt") & " Check=" & Req(loReq, "CheckNo") &
+            " => " & loAns("CTK_RCode") & " " & StateValue(loAns, "RMSG", "") & " " & StateValue(loAns, "ErrorMsg", ""))
+        Return 0
+    End Function
+
+    Private Function Req(ByVal poReq As Dictionary(Of String, String), ByVal psKey As String) As String
+        Return StateValue(poReq, psKey, "").Trim
+    End Function
+
+    Private Sub Refuse(ByVal poAns As Dictionary(Of String, String), ByVal psCode As String, ByVal psMsg As String)
+        poAns("CTK_RCode") = psCode
+        poAns("RMSG") = "0," & psMsg
+        poAns("ErrorMsg") = psMsg
+    End Sub
+
+    Private Sub Answer(ByVal poReq As Dictionary(Of String, String), ByVal poAns As Dictionary(Of String, String))
+        Dim lsAPID As String = Req(poReq, "TKAPID")
+        Dim lsType As String = Req(poReq, "TxnType").ToUpperInvariant
+        Dim lsR() As String = Split(Req(poReq, "CTK_Request"), ",")
+        Dim lsTK As String = Split(Req(poReq, "TKNo"), ",")(0)
+        Dim ldAmt As Decimal = NumOf(Req(poReq, "TxnAmt"))
+        Dim loPay As Dictionary(Of String, String) = ReadState("CTK.payments")
+        Dim loVIP As Dictionary(Of String, String) = ReadState("CTK.members")
+        Dim lsID As String, lsVIP As String, ldPts As Decimal, lsM() As String
+
+        Select Case lsType
+            Case "PAYMENT", "ORDERPAY"
+                If ldAmt <= 0 Then Refuse(poAns, "0001", "amount must be above 0") : Exit Sub
+                lsID = lsAPID & Now.ToString("yyyyMMddHHmmss") & (HashOf(Req(poReq, "CheckNo") & "|" & ldAmt & "|" & Now.Ticks) Mod 10000UI).ToString("0000")
+                loPay(lsID) = lsAPID & "," & ldAmt.ToString("0") & "," & Req(poReq, "CheckNo")
+                SaveState("CTK.payments", loPay)
+                poAns("CTK_TxnID") = lsID
+                poAns("RMSG") = lsID & "," & ldAmt.ToString("0")
+
+            Case "GETPOINT", "ADDPOINT", "MIXTRANS"
+                lsVIP = If(lsR.Length > 1, lsR(1), lsTK)
+                If lsVIP = "" Then Refuse(poAns, "0001", "no member") : Exit Sub
+                If lsR.Length > 2 Then ldAmt = NumOf(lsR(2))
+                ldPts = If(lsType = "MIXTRANS", 0, Math.Floor(ldAmt / 100))
+                lsM = Member(loVIP, lsVIP, True)
+                lsM(1) = (NumOf(lsM(1)) + ldPts).ToString("0")
+                loVIP(lsVIP) = String.Join(",", lsM)
+                SaveState("CTK.members", loVIP)
+                poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
+
+            Case "CASHDIST", "REDEEM"
+                If lsType = "REDEEM" AndAlso lsAPID <> "OCBS" Then
+                    Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                    Exit Sub
+                End If
+                If lsType = "CASHDIST" Then
+                    lsVIP = If(lsR.Length > 1, lsR(1), "") : ldPts = If(lsR.Length > 2, NumOf(lsR(2)), 0)
+                Else
+                    lsVIP = lsR(0) : ldPts = If(lsR.Length > 1, NumOf(lsR(1)), 0)
+                End If
+                lsM = Member(loVIP, lsVIP, False)
+                If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
+                If ldPts <= 0 OrElse ldPts > NumOf(lsM(1)) Then Refuse(poAns, "0001", "points not enough: " & lsM(1)) : Exit Sub
+                lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
+                loVIP(lsVIP) = String.Join(",", lsM)
+                SaveState("CTK.members", loVIP)
+                If lsType = "CASHDIST" Then
+                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
+                Else
+                    lsID = "CP" & Now.ToString("yyMMddHHmmss")
+                    poAns("RMSG") = lsID & "," & ldPts.ToString("0") & "," & lsM(1) & "," & lsID & "," & lsVIP
+                End If
+
+            Case "TKINFO", "QUERYTK"
+                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "")
+            Case "REDEEMTK", "TKREDEEM"
+                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+            Case "REFUNDTK"
+                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "back")
+            Case "USEGIFT", "禮券核銷"
+                Ticket(poReq, poAns, If(lsType = "USEGIFT" AndAlso Split(Req(poReq, "TKNo"), ",").Length > 2, Split(Req(poReq, "TKNo"), ",")(2), If(lsTK <> "", lsTK, lsR(0))), "used")
+            Case "禮券銷售"
+                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "sold")
+
+            Case "VIPQUERY", "QUERYVIP", "CUSTDATA", "USERDATA"
+                lsVIP = If(lsR(0) <> "", lsR(0), lsTK)
+                lsM = Member(loVIP, lsVIP, False)
+                If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
+                If lsAPID = "S123" Then
+                    poAns("RMSG") = "1," & lsVIP & "," & lsM(0) & "," & lsM(1)
+                Else
+                    poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & lsVIP
+                End If
+
+            Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "UPLOADTX", "ORDERSED",
+                 "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR"
+                poAns("RMSG") = "1," & If(lsR(0) <> "", lsR(0), If(lsTK <> "", lsTK, Req(poReq, "CheckNo")))
+
+            Case Else
+                If lsType.Contains("REFUND") OrElse lsType.Contains("CANCEL") OrElse lsType.Contains("VOID") Then
+                    lsID = If(Req(poReq, "CTK_TxnID") <> "", Req(poReq, "CTK_TxnID"), lsTK)
+                    If Not loPay.ContainsKey(lsID) Then Refuse(poAns, "0001", "payment not found " & lsID) : Exit Sub
+                    poAns("CTK_TxnID") = lsID
+                    poAns("RMSG") = lsID & ",-" & Split(loPay(lsID), ",")(1)
+                    loPay.Remove(lsID)
+                    SaveState("CTK.payments", loPay)
+                Else
+                    Refuse(poAns, "0002", "unknown request " & lsAPID & "/" & lsType)
+                End If
+        End Select
+    End Sub
+
+    ''' <summary>Name and points of a member ("Name,Points"); a new one when pbAdd.</summary>
+    Private Function Member(ByVal poVIP As Dictionary(Of String, String), ByVal psVIP As String, ByVal pbAdd As Boolean) As String()
+        Dim lsValue As String = ""
+        If psVIP <> "" AndAlso poVIP.TryGetValue(psVIP, lsValue) Then Return (lsValue & ",0").Split(","c).Take(2).ToArray
+        If pbAdd Then Return {"Member " & psVIP, "0"}
+        Return Nothing
+    End Function
+
+    ''' <summary>Looks a ticket up and, for psNew "used"/"sold", changes its status.</summary>
+    Private Sub Ticket(ByVal poReq As Dictionary(Of String, String), ByVal poAns As Dictionary(Of String, String), ByVal psTK As String, ByVal psNew As String)
+        Dim loTK As Dictionary(Of String, String) = ReadState("CTK.tickets")
+        Dim lsT() As String
+        If psTK = "" OrElse Not loTK.ContainsKey(psTK) Then Refuse(poAns, "0001", "ticket not found " & psTK) : Exit Sub
+        lsT = (loTK(psTK) & ",,,").Split(","c).Take(4).ToArray
+        If psNew = "back" Then
+            If lsT(2) <> "used" Then Refuse(poAns, "0001", "ticket " & psTK & " is not used") : Exit Sub
+            psNew = "sold"
+        ElseIf lsT(2) = "used" OrElse (psNew = "sold" AndAlso lsT(2) = "sold") OrElse (psNew = "used" AndAlso lsT(2) = "unsold") Then
+            Refuse(poAns, "0001", "ticket " & psTK & " is " & lsT(2)) : Exit Sub
+        End If
+        If psNew <> "" Then
+            lsT(2) = psNew
+            loTK(psTK) = String.Join(",", lsT)
+            SaveState("CTK.tickets", loTK)
+        End If
+        poAns("TKNo") = psTK
+        poAns("TKPrice") = lsT(1)
+        poAns("RMSG") = lsT(0) & "," & psTK & "," & lsT(1) & "," & lsT(2) & "," & lsT(3)
+    End Sub
+
+End Module

@@ -1,0 +1,23 @@
+#!/bin/bash
+# Puts the stand-in exe (built with `dotnet build -c Release` here) under each outside program's
+# name where AP03 starts it.
+# Usage: place.sh DRIVEROOT [APPDIR]
+#   DRIVEROOT  the DriveRoot folder of AP03 (C:\CTK is DRIVEROOT/C/CTK)
+#   APPDIR     the folder of AP03.exe (default: the folder above DRIVEROOT, as DriveRoot "drives"
+#              lies beside AP03.exe); the programs the POS starts by bare name or from App.Path /
+#              gBK35EXEPATH go there
+set -e
+[ -n "$1" ] || { echo "usage: $0 DRIVEROOT [APPDIR]" >&2; exit 2; }
+EXE="$(cd "$(dirname "$0")" && pwd)/bin/Release/net48/Standins.exe"
+[ -f "$EXE" ] || { echo "build first: dotnet build -c Release in $(dirname "$EXE")/../../.." >&2; exit 1; }
+ROOT="$1"
+APP="${2:-$(dirname "$ROOT")}"
+put() { mkdir -p "$(dirname "$1")"; cp "$EXE" "$1"; }
+put "$ROOT/C/CTK/CTK.exe"
+put "$ROOT/C/APICTK/APICTK.EXE"
+put "$ROOT/D/UDongle2/ICERAPI.exe"
+mkdir -p "$ROOT/D/UDongle2/ICERData"
+put "$ROOT/C/GoBK/GoOrder.exe"
+put "$ROOT/C/GoBK/ddpost.exe"
+put "$ROOT/C/EDC/EDC.exe"
+for n in BKICCard InvPost BKPrintInv APSendHQ BKPunch; do put "$APP/$n.exe"; done
