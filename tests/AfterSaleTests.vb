@@ -1,0 +1,93 @@
+Imports Xunit
+
+' The after-sale screen fmOPQuery (counter service, opened as the order screen's 查詢 does):
+' JOBS.md part E. Each test writes its own day's rows (check numbers G7...) and removes them.
+Public Class AfterSaleTests
+    Implements IDisposable
+
+    Private Const CHK As String = "G7CHK01"
+    Private Const PID As String = "G7T-1"
+    Private mvForm As fmOPQuery
+
+    Public Sub New()
+        Harness.Init()
+        Harness.Unexpected.Clear()
+        RemoveDay()
+        Dim lsD As String = goFC.QuotDate(gOPDate)
+        Exec("insert into OCHECK (CheckNo, CheckDate, BillTime, CustTotal, OrderAmt, CheckAmt, CashAmt, POSID, UserID)" &
+             " values ('" & CHK & "', " & lsD & ", '12:00', 2, 300, 300, 300, '" & gPOSID & "', 'ADMIN')")
+        Exec("insert into ORDERH (OrderPID, TblName, AreaNo, TblNo, CustTotal, OrderAmt, CheckNo, BillTime, OrderDate)" &
+             " values ('" & PID & "', 'G7', 1, 99, 2, 300, '" & CHK & "', '12:00', " & lsD & ")")
+        Exec("insert into ORDERI (OrderPID, TblName, TypeNo, ItemName, Qty, Price, Amt, RefCheckNo, OrderTime, OrderUserID)" &
+             " values ('" & PID & "', 'G7', 1, 'G7麵', 2, 150, 300, '" & CHK & "', '11:50', 'ADMIN')")
+        Exec("insert into INVOICE (InvNo, InvDate, CheckNo, InvAmt, POSID) values ('GG00000701', " & lsD & ", '" & CHK & "', 300, '" & gPOSID & "')")
+        Exec("insert into VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnDate, POSID, Remark)" &
+             " values ('" & CHK & "', 'PAYMENT', 'TK701', 300, " & lsD & ", '" & gPOSID & "', 'LPAY-701')")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mvForm IsNot Nothing Then mvForm.Dispose()
+        RemoveDay()
+    End Sub
+
+    Private Sub RemoveDay()
+        Exec("delete from OCHECK where CheckNo like 'G7%'")
+        Exec("delete from ORDERH where OrderPID like 'G7%'")
+        Exec("delete from ORDERI where OrderPID like 'G7%'")
+        Exec("delete from INVOICE where CheckNo like 'G7%'")
+        Exec("delete from VCARDLOG where RefCheckNo like 'G7%'")
+    End Sub
+
+    Private Shared Sub Exec(ByVal psSQL As String)
+        goFC.Execute(psSQL)
+    End Sub
+
+    ' Opens the screen as the order screen's 查詢 does (New fmOPQuery, ShowForm), leaves the modal
+    ' ShowForm through 離開 and shows the same form again to click on.
+    Private Function Open() As fmOPQuery
+        Dim lsFlag As String = ""
+        mvForm = New fmOPQuery
+        Harness.Click(Of fmOPQuery)("離開")
+        mvForm.ShowForm(lsFlag)
+        mvForm.Show()
+        Application.DoEvents()
+        Return mvForm
+    End Function
+
+    ' Selects the row holding psText in column piCol of the grid.
+    Private Shared Sub SelectRow(ByVal pvGrid As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic, ByVal psText As String, ByVal piCol As Integer)
+        Dim liRow As Integer = pvGrid.FindRow(psText, 1, piCol)
+        Assert.True(liRow > 0, "no row " & psText)
+        pvGrid.Row = liRow
+    End Sub
+
+    ' Job 36: the day's checks, orders, items, invoices and card log, and an order's lines.
+    <Fact>
+    Public Sub BrowseTheDay()
+        Dim lvForm = Open()
+        SelectRow(lvForm.fg1, CHK, 3)
+        lvForm.tabPage.SelectedIndex = 0
+        Assert.Contains("目前收銀總金額", lvForm.txtMsg.Text)
+        lvForm.tabPage.SelectedIndex = 2
+        SelectRow(lvForm.fg2, PID, 4)
+        Dim lsLines As String = ""
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmQryOrder OrElse Not f.Visible Then Return False
+                           For Each lvItem As ListViewItem In CType(f, fmQryOrder).lvList.Items
+                               lsLines &= lvItem.SubItems(1).Text & "x" & lvItem.SubItems(2).Text & " "
+                           Next
+                           CType(f, fmQryOrder).cmdExit.PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdQryOrder.PerformClick()
+        Assert.Contains("G7麵x2", lsLines)
+        lvForm.tabPage.SelectedIndex = 3
+        SelectRow(lvForm.fgItemSum, "G7麵", 2)
+        lvForm.tabPage.SelectedIndex = 4
+        SelectRow(lvForm.fgInv, "GG00000701", 2)
+        lvForm.tabPage.SelectedIndex = 5
+        SelectRow(lvForm.fgVCardLog, CHK, 1)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+End Class
