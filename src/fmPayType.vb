@@ -18,6 +18,7 @@ Public Class fmPayType
 
     Public Sub New()
         InitializeComponent()
+        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

@@ -23,6 +23,7 @@ Public Class fmQryOrder
 
     Public Sub New()
         InitializeComponent()
+        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

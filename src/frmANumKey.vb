@@ -13,6 +13,7 @@ Public Class frmANumKey
 
     Public Sub New()
         InitializeComponent()
+        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

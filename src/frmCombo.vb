@@ -16,6 +16,7 @@ Public Class frmCombo
 
     Public Sub New()
         InitializeComponent()
+        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

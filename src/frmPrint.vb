@@ -30,6 +30,7 @@ Public Class frmPrint
         cmdClose = New Button
         Me.SuspendLayout()
         vsp.Visible = False
+        vsp.TableSep = "#;"     'the reports lay their tables out with # between cells
         lblHeader.Location = New Point(10, 6)
         lblHeader.Size = New Size(760, 30)
         lblHeader.Font = New Font("Arial", 14, FontStyle.Bold)

@@ -11,6 +11,7 @@ Public Class frmSure
 
     Public Sub New()
         InitializeComponent()
+        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

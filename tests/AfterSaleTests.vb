@@ -61,6 +61,30 @@ Public Class AfterSaleTests
         pvGrid.Row = liRow
     End Sub
 
+    ' Sets a registry setting for the test and gives back the value it had.
+    Private Shared Function SetReg(ByVal psApp As String, ByVal psSection As String, ByVal psKey As String, ByVal psValue As String) As String
+        SetReg = GetSetting(psApp, psSection, psKey, "")
+        SaveSetting(psApp, psSection, psKey, psValue)
+    End Function
+
+    ' The text of the newest file of the print folder whose name starts with psPrefix ("" if none),
+    ' waiting up to 5 s for a program started apart.
+    Private Shared Function Printed(ByVal psPrefix As String) As String
+        Dim lvWatch = Stopwatch.StartNew()
+        Do
+            Dim lvFiles = IO.Directory.GetFiles(bmMain.gPrintDir, psPrefix & "*").OrderBy(Function(f) IO.File.GetLastWriteTime(f)).ToList()
+            If lvFiles.Count > 0 Then Return IO.File.ReadAllText(lvFiles.Last())
+            Threading.Thread.Sleep(100)
+        Loop While lvWatch.ElapsedMilliseconds < 5000
+        Return ""
+    End Function
+
+    Private Shared Sub ClearPrinted(ByVal psPrefix As String)
+        For Each lsFile In IO.Directory.GetFiles(bmMain.gPrintDir, psPrefix & "*")
+            IO.File.Delete(lsFile)
+        Next
+    End Sub
+
     ' Job 36: the day's checks, orders, items, invoices and card log, and an order's lines.
     <Fact>
     Public Sub BrowseTheDay()
@@ -87,6 +111,56 @@ Public Class AfterSaleTests
         SelectRow(lvForm.fgInv, "GG00000701", 2)
         lvForm.tabPage.SelectedIndex = 5
         SelectRow(lvForm.fgVCardLog, CHK, 1)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 37: the check, the order slip, the kitchen and drink lists and the packing list again.
+    <Fact>
+    Public Sub ReprintsGoToTheirPrinters()
+        Dim lvKeys = {"BillPrinter", "OrderPrinter", "OK_Printer", "OB_Printer", "PackPrinter"}
+        Dim lvOld As New List(Of String)
+        For Each lsKey In lvKeys
+            ClearPrinted("G7" & lsKey)
+            lvOld.Add(SetReg("AP7", "KP", lsKey, "G7" & lsKey))
+        Next
+        Try
+            Dim lvForm = Open()
+            SelectRow(lvForm.fg1, CHK, 3)
+            lvForm.cmdRePrintCheck.PerformClick()
+            lvForm.tabPage.SelectedIndex = 2
+            SelectRow(lvForm.fg2, PID, 4)
+            For Each lvButton In {lvForm.cmdRePrintOrder, lvForm.cmdRePrintKList, lvForm.cmdRePrintBList, lvForm.cmdRePrintPack}
+                Harness.Click(Of frmCombo)("OK")
+                lvButton.PerformClick()
+            Next
+            For Each lsKey In lvKeys
+                Assert.Contains("G7麵", Printed("G7" & lsKey))
+            Next
+        Finally
+            For i = 0 To lvKeys.Length - 1
+                SaveSetting("AP7", "KP", lvKeys(i), lvOld(i))
+            Next
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 37: an invoice reprint of another print type goes to BKPrintInv.exe with the invoice number.
+    <Fact>
+    Public Sub InvoiceReprintThroughBKPrintInv()
+        Dim lsOldInvE = gvInvE
+        Dim lsOld = SetReg("BK3", "IP", "InvPrintType", "G7TYPE")
+        ClearPrinted("BKPrintInv_GG00000701")
+        Try
+            gvInvE = "Y"
+            Dim lvForm = Open()
+            lvForm.tabPage.SelectedIndex = 4
+            SelectRow(lvForm.fgInv, "GG00000701", 2)
+            lvForm.cmdRePrintInv.PerformClick()
+            Assert.Contains("GG00000701", Printed("BKPrintInv_GG00000701"))
+        Finally
+            gvInvE = lsOldInvE
+            SaveSetting("BK3", "IP", "InvPrintType", lsOld)
+        End Try
         Assert.Empty(Harness.Unexpected)
     End Sub
 

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ' Stand-in for BKPrintInv.exe, the invoice reprint program that fmOPQuery.8 (cmdRePrintInv)
-' starts from the program folder with the check number as its argument, for print types other
+' starts from the program folder with the invoice number (or a check number) as its argument, for print types other
 ' than T70E2. It reads the check's invoices from the INVOICE table (ODBC, the ConnectionString of
 ' AP03.exe.config beside it) and "prints" them: one text file per run in the print folder
 ' (PrintDir of AP03.exe.config), BKPrintInv_<CheckNo>_<yyyyMMddHHmmss>.txt. A check without an
@@ -18,7 +18,8 @@ Public Module bmBKPrintInv
         lsDir = Path.Combine(ExeDir(), If(lsDir = "", "print", lsDir))
         Using loConn As New Data.Odbc.OdbcConnection(AppSetting("ConnectionString"))
             loConn.Open()
-            Using loCmd As New Data.Odbc.OdbcCommand("SELECT InvNo, InvDate, InvAmt, BNo, DelMark, POSID FROM INVOICE WHERE CheckNo = ? ORDER BY InvNo", loConn)
+            Using loCmd As New Data.Odbc.OdbcCommand("SELECT InvNo, InvDate, InvAmt, BNo, DelMark, POSID FROM INVOICE WHERE InvNo = ? OR CheckNo = ? ORDER BY InvNo", loConn)
+                loCmd.Parameters.AddWithValue("InvNo", lsCheckNo)
                 loCmd.Parameters.AddWithValue("CheckNo", lsCheckNo)
                 Using loRS As Data.Odbc.OdbcDataReader = loCmd.ExecuteReader
                     Do While loRS.Read
