@@ -102,7 +102,7 @@ L1:     Call bmBase.ErrorProc("frmPrint.ResetPage") : Resume L0
 
     ''' <summary>Adds one summary line; "#" separates its cells.</summary>
     Public Sub AddFGLine(ByVal psLine As String)
-        lstFG.Items.Add(Replace(psLine & "", "#", vbTab))
+        lstFG.Items.Add(Replace(psLine & "", "#", vbTab) & "")    'Replace gives Nothing for ""
     End Sub
 
     ' The preview: the document vsp's EndDoc wrote into the print folder since this report began.

@@ -164,4 +164,50 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 38: the day's collection report (收款表) counts and sums the day's paid checks.
+    <Fact>
+    Public Sub DayReportMatchesTheChecks()
+        Dim lsDay As String = " from OCHECK where (OPDate is null or OPDate = " & goFC.QuotDate(gOPDate) & ") and BillTime <> ''"
+        Dim liCount As Integer = CInt(Harness.Scalar("select count(*)" & lsDay))
+        Dim ldSum As Decimal = CDec(Harness.Scalar("select sum(CheckAmt)" & lsDay))
+        Dim lvForm = Open()
+        Dim lsReport As String = ""
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmPrint OrElse Not f.Visible Then Return False
+                           lsReport = CType(f, frmPrint).txtDoc.Text
+                           CType(f, frmPrint).cmdClose.PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdPrint.PerformClick()
+        Assert.Matches("共" & liCount & "筆 +作廢\d+筆 .* " & FormatFS(ldSum, gAmtFmt) & "\r?\n", lsReport)
+        Assert.Contains("結帳總額", lsReport)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 38: the item summary printed on A4 and on the 8 cm printer lists the day's items.
+    <Fact>
+    Public Sub ItemSummaryPrints()
+        Dim lsOld = SetReg("AP7", "KP", "CPrinter", "G7SLIP")
+        Dim lsDocs As String = ""
+        Try
+            Dim lvForm = Open()
+            lvForm.tabPage.SelectedIndex = 3
+            For Each lvButton In {lvForm.cmdPrintItem, lvForm.cmdPrintItem8cm}
+                Harness.Answer(Function(f)
+                                   If (TypeOf f IsNot frmPrint AndAlso TypeOf f IsNot frmVSPBlank) OrElse Not f.Visible Then Return False
+                                   lsDocs &= IO.File.ReadAllText(AxVSPrinter8Lib.AxVSPrinter.LastFile) & "|"
+                                   Harness.FindButton(f, "關閉").PerformClick()
+                                   Return True
+                               End Function)
+                lvButton.PerformClick()
+            Next
+        Finally
+            SaveSetting("AP7", "KP", "CPrinter", lsOld)
+        End Try
+        Dim lvDocs = lsDocs.Split("|"c)
+        Assert.Matches("G7麵 +2(\.00)? +300", lvDocs(0))
+        Assert.Matches("G7麵 +2(\.00)? +300", lvDocs(1))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
