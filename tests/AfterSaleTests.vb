@@ -85,6 +85,15 @@ Public Class AfterSaleTests
         Next
     End Sub
 
+    ' Answers the next dialog of type T whose text holds psText with the button psButton.
+    Private Shared Sub Reply(Of T As Form)(ByVal psText As String, ByVal psButton As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible OrElse Not Harness.AllText(f).Contains(psText) Then Return False
+                           Harness.FindButton(f, psButton).PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
     ' Job 36: the day's checks, orders, items, invoices and card log, and an order's lines.
     <Fact>
     Public Sub BrowseTheDay()
@@ -207,6 +216,94 @@ Public Class AfterSaleTests
         Dim lvDocs = lsDocs.Split("|"c)
         Assert.Matches("G7麵 +2(\.00)? +300", lvDocs(0))
         Assert.Matches("G7麵 +2(\.00)? +300", lvDocs(1))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 39: 帳單作廢 voids the check and, when asked, its invoice; a second void is refused.
+    <Fact>
+    Public Sub VoidCheckAndItsInvoice()
+        Dim lvForm = Open()
+        SelectRow(lvForm.fg1, CHK, 3)
+        Reply(Of frmSure)("確定要作廢嗎?", "是")
+        Reply(Of frmSure)("GG00000701", "是")
+        lvForm.cmdDelete.PerformClick()
+        Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & CHK & "'"))
+        Assert.Equal("X", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+        Reply(Of frmMsg)("已經作廢", "確定")
+        lvForm.cmdDelete.PerformClick()
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 39: 作廢重開 from the order screen's 查詢 voids the check and loads its lines into the register.
+    <Fact>
+    Public Sub RedoReloadsTheLines()
+        Dim lvOrder = Harness.Forms.fmAP03
+        Try
+            lvOrder.Show()
+            Application.DoEvents()
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmOPQuery OrElse Not f.Visible Then Return False
+                               Dim lvQuery = CType(f, fmOPQuery)
+                               lvQuery.BeginInvoke(Sub()
+                                                       SelectRow(lvQuery.fg1, CHK, 3)
+                                                       lvQuery.cmdReDoTxn.PerformClick()
+                                                   End Sub)
+                               Return True
+                           End Function)
+            Reply(Of frmSure)("確定要作廢嗎?", "是")
+            Reply(Of frmSure)("GG00000701", "否")
+            Harness.ClickButton(lvOrder, "查詢")
+            Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & CHK & "'"))
+            Assert.Equal("", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+            Assert.Equal("G7麵", lvOrder.fgTmp(1, 1) & "")
+            Assert.Equal(2, CInt(lvOrder.fgTmp(1, 3)))
+            Assert.True(lvOrder.Enabled)
+        Finally
+            lvOrder.Dispose()
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 39 (table service): 取消帳單 reopens the check's orders for payment and zeroes the check.
+    <Fact>
+    Public Sub CancelCheckReopensTheOrder()
+        Dim lsOld = gsTableService
+        Exec("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 99, 'G7', 0)")
+        Try
+            gsTableService = "Y"
+            Dim lvForm = Open()
+            SelectRow(lvForm.fg1, CHK, 3)
+            Reply(Of frmSure)("確定要將帳單取消嗎", "是")
+            Reply(Of frmSure)("GG00000701", "是")
+            Reply(Of frmMsg)("帳單已取消", "確定")
+            lvForm.cmdCancelCheck.PerformClick()
+        Finally
+            gsTableService = lsOld
+            Exec("delete from TBLINFO where TblName = 'G7'")
+        End Try
+        Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & CHK & "'"))
+        Assert.Equal(0D, CDec(Harness.Scalar("select CheckAmt from OCHECK where CheckNo = '" & CHK & "'")))
+        Assert.Equal("", Harness.Scalar("select CheckNo from ORDERH where OrderPID = '" & PID & "'"))
+        Assert.Equal("", Harness.Scalar("select RefCheckNo from ORDERI where OrderPID = '" & PID & "'"))
+        Assert.Equal("X", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 39: 發票作廢 voids the invoice; 設定作廢記號 sets and clears the mark.
+    <Fact>
+    Public Sub InvoiceVoidAndMark()
+        Dim lvForm = Open()
+        lvForm.tabPage.SelectedIndex = 4
+        SelectRow(lvForm.fgInv, "GG00000701", 2)
+        lvForm.cmdInvDelMark.PerformClick()
+        Assert.Equal("X", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+        lvForm.cmdInvDelMark.PerformClick()
+        Assert.Equal("", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+        Reply(Of frmSure)("請確定是否要作廢此筆交易?", "是")
+        lvForm.cmdUpdate.PerformClick()
+        Assert.Equal("X", Harness.Scalar("select DelMark from INVOICE where CheckNo = '" & CHK & "'"))
+        Reply(Of frmMsg)("本發票已作廢", "確定")
+        lvForm.cmdUpdate.PerformClick()
         Assert.Empty(Harness.Unexpected)
     End Sub
 
