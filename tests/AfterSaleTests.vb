@@ -307,4 +307,40 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 40: 修改付款方式 moves the check's amount to the picked pay type.
+    <Fact>
+    Public Sub ChangePayType()
+        Dim lvForm = Open()
+        SelectRow(lvForm.fg1, CHK, 3)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmPayType OrElse Not f.Visible Then Return False
+                           Dim lvPay = CType(f, fmPayType)
+                           lvPay.lstPayType.SelectedIndex = lvPay.lstPayType.FindString("1 ")
+                           lvPay.BeginInvoke(Sub() lvPay.cmdOK.PerformClick())
+                           Return True
+                       End Function)
+        Reply(Of frmSure)("付款方式改為:1 信用卡", "是")
+        lvForm.cmdUpdPayType.PerformClick()
+        Assert.Equal("1/0.00/300.00", Harness.Scalar("select PayType || '/' || CashAmt || '/' || PayAmt1 from OCHECK where CheckNo = '" & CHK & "'"))
+        Assert.Contains("修改付款方式OK", lvForm.lblMsg.Text)
+        Assert.Equal("1", lvForm.fg1(lvForm.fg1.Row, 13) & "")
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 40: 外送回款 turns the picked delivery checks into cash.
+    <Fact>
+    Public Sub DeliveryPaymentBecomesCash()
+        Exec("insert into xxCODE (CodeType, Code, Dscp) values ('PayType', 'W7', '外送G7')")
+        Exec("update OCHECK set PayType = 'W7', CashAmt = 0 where CheckNo = '" & CHK & "'")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmSelect)("請選擇已回收單號", "OK")
+            lvForm.cmdCDPay.PerformClick()
+        Finally
+            Exec("delete from xxCODE where CodeType = 'PayType' and Code = 'W7'")
+        End Try
+        Assert.Equal("/300.00", Harness.Scalar("select PayType || '/' || CashAmt from OCHECK where CheckNo = '" & CHK & "'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
