@@ -94,6 +94,26 @@ Public Class AfterSaleTests
                        End Function)
     End Sub
 
+    ' A payment the CTK stand-in approved, its transaction ID written to the check's card log row.
+    Private Shared Function Paid(ByVal psAPID As String, ByVal psTxnType As String) As String
+        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = psAPID, .TxnType = "PAYMENT", .TxnAmt = 300, .CheckNo = CHK}
+        Assert.True(bmCTK.ProcCTK(lvCTK))
+        Exec("update VCARDLOG set CardNo = '" & lvCTK.CTK_TxnID & "', TxnType = '" & psTxnType & "' where RefCheckNo = '" & CHK & "'")
+        Return lvCTK.CTK_TxnID
+    End Function
+
+    Private Shared Function CTKPayments() As String
+        Dim lsFile = IO.Path.Combine(bmMain.gDriveRoot, "C", "CTK", "CTK.payments")
+        Return If(IO.File.Exists(lsFile), IO.File.ReadAllText(lsFile), "")
+    End Function
+
+    ' Sets a parameter for the test and gives back the value it had.
+    Private Shared Function SetParam(ByVal psID As String, ByVal psValue As String) As String
+        SetParam = goFC.Param(psID, "")
+        Exec("update xxPARAM set ParamValue = '" & psValue & "' where ParamID = '" & psID & "'")
+        If CInt(Harness.Scalar("select count(*) from xxPARAM where ParamID = '" & psID & "'")) = 0 Then Exec("insert into xxPARAM (ParamID, ParamValue) values ('" & psID & "', '" & psValue & "')")
+    End Function
+
     ' Job 36: the day's checks, orders, items, invoices and card log, and an order's lines.
     <Fact>
     Public Sub BrowseTheDay()
@@ -153,12 +173,14 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 37: an invoice reprint of another print type goes to BKPrintInv.exe with the invoice number.
+    ' Job 37: an invoice reprint of another print type goes to BKPrintInv.exe with the invoice number;
+    ' the detail list prints for T70E2.
     <Fact>
     Public Sub InvoiceReprintThroughBKPrintInv()
         Dim lsOldInvE = gvInvE
         Dim lsOld = SetReg("BK3", "IP", "InvPrintType", "G7TYPE")
         ClearPrinted("BKPrintInv_GG00000701")
+        ClearPrinted("INV_INV_GG00000701_LIST")
         Try
             gvInvE = "Y"
             Dim lvForm = Open()
@@ -166,6 +188,9 @@ Public Class AfterSaleTests
             SelectRow(lvForm.fgInv, "GG00000701", 2)
             lvForm.cmdRePrintInv.PerformClick()
             Assert.Contains("GG00000701", Printed("BKPrintInv_GG00000701"))
+            SaveSetting("BK3", "IP", "InvPrintType", "T70E2")
+            lvForm.cmdPrintInvEList.PerformClick()
+            Assert.Contains("總計 300", Printed("INV_INV_GG00000701_LIST"))
         Finally
             gvInvE = lsOldInvE
             SaveSetting("BK3", "IP", "InvPrintType", lsOld)
@@ -340,6 +365,61 @@ Public Class AfterSaleTests
             Exec("delete from xxCODE where CodeType = 'PayType' and Code = 'W7'")
         End Try
         Assert.Equal("/300.00", Harness.Scalar("select PayType || '/' || CashAmt from OCHECK where CheckNo = '" & CHK & "'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 41: LinePay退款 refunds the LINE Pay payment through CTK; a second refund gets CTK's refusal.
+    <Fact>
+    Public Sub RefundLinePay()
+        Dim lsTxnID = Paid("LPAY", "PAYMENT")
+        Dim lvForm = Open()
+        lvForm.tabPage.SelectedIndex = 5
+        SelectRow(lvForm.fgVCardLog, CHK, 1)
+        lvForm.cmdVoidLinePay.PerformClick()
+        Assert.DoesNotContain(lsTxnID, CTKPayments())
+        SelectRow(lvForm.fgVCardLog, CHK, 1)
+        Reply(Of frmMsg)("payment not found", "確定")
+        lvForm.cmdVoidLinePay.PerformClick()
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 41: 悠遊付退款 refunds the payment through CTK and marks the log row voided.
+    <Fact>
+    Public Sub RefundUPay()
+        Dim lsOld = SetParam("UPayType", "Y")
+        Try
+            Dim lsTxnID = Paid("UPAY", "悠遊付付款")
+            Dim lvForm = Open()
+            lvForm.tabPage.SelectedIndex = 5
+            SelectRow(lvForm.fgVCardLog, CHK, 1)
+            Reply(Of frmSure)("確定要發動悠遊付退款?", "是")
+            lvForm.cmdVoidUPay.PerformClick()
+            Assert.DoesNotContain(lsTxnID, CTKPayments())
+        Finally
+            SetParam("UPayType", lsOld)
+        End Try
+        Assert.Equal("悠遊付付款_作廢", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 41 (TAOD members): 會員沖正 cancels the point accrual (CancelTransaction) once.
+    <Fact>
+    Public Sub ReverseMemberPoints()
+        Dim lsOld = SetParam("TKAPID", "TAOD")
+        Exec("update VCARDLOG set TxnType = '消費累點', CardNo = 'TX701', Remark = 'TAOD,55,V701' where RefCheckNo = '" & CHK & "'")
+        Try
+            Dim lvForm = Open()
+            lvForm.tabPage.SelectedIndex = 5
+            SelectRow(lvForm.fgVCardLog, CHK, 1)
+            Reply(Of frmSure)("確定要發動沖正?", "是")
+            lvForm.cmdVoidTAOD.PerformClick()
+            Assert.Equal("已沖正", Harness.Scalar("select POSID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+            SelectRow(lvForm.fgVCardLog, CHK, 1)
+            Reply(Of frmMsg)("該筆資料已沖正", "確定")
+            lvForm.cmdVoidTAOD.PerformClick()
+        Finally
+            SetParam("TKAPID", lsOld)
+        End Try
         Assert.Empty(Harness.Unexpected)
     End Sub
 

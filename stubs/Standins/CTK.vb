@@ -21,8 +21,9 @@ Option Explicit On
 '                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
 '                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
-'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED and the order
-'   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR  recorded in CTK.log: RMSG
+'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
+'   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and the member reversals CANCELTXN /
+'   REFUNDGIFT (TAOD)             recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
 ' Members are kept in CTK.members ("VIPNo=Name,Points"; a member is enrolled by its first
 ' points), tickets in CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a
@@ -138,7 +139,7 @@ Public Module bmCTK
                 End If
 
             Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "UPLOADTX", "ORDERSED",
-                 "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR"
+                 "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR", "CANCELTXN", "REFUNDGIFT"
                 poAns("RMSG") = "1," & If(lsR(0) <> "", lsR(0), If(lsTK <> "", lsTK, Req(poReq, "CheckNo")))
 
             Case Else
