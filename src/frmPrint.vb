@@ -30,6 +30,7 @@ Public Class frmPrint
         cmdClose = New Button
         Me.SuspendLayout()
         vsp.Visible = False
+        vsp.TableSep = "#;"     'the reports lay their tables out with # between cells
         lblHeader.Location = New Point(10, 6)
         lblHeader.Size = New Size(760, 30)
         lblHeader.Font = New Font("Arial", 14, FontStyle.Bold)
@@ -101,7 +102,7 @@ L1:     Call bmBase.ErrorProc("frmPrint.ResetPage") : Resume L0
 
     ''' <summary>Adds one summary line; "#" separates its cells.</summary>
     Public Sub AddFGLine(ByVal psLine As String)
-        lstFG.Items.Add(Replace(psLine & "", "#", vbTab))
+        lstFG.Items.Add(Replace(psLine & "", "#", vbTab) & "")    'Replace gives Nothing for ""
     End Sub
 
     ' The preview: the document vsp's EndDoc wrote into the print folder since this report began.
