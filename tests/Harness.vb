@@ -13,6 +13,8 @@ Friend Module Harness
     Public ReadOnly Unexpected As New List(Of String)
 
     Public Sub Init()
+        mvAnswers.Clear()
+        Unexpected.Clear()
         If mbReady Then Return
         bmMain.LoadSettings()
         gUserID = "ADMIN"
