@@ -598,6 +598,13 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
  (901, 2, 'P002', '禮券',    '', '', -100, 0, 0);
 
+-- Pay items of jobs 26-28: CtrlFlag TK = ticket redeemed through CTK, VD = member balance
+-- deduction (fmDeductVIP); 儲值抵扣 = the stored-value card machine (when xxPARAM SVCTYPE is set).
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, CtrlFlag, Price1) VALUES
+ (901, 3, 'P003', '票券',     'TK', -100),
+ (901, 4, 'P004', '會員抵扣', 'VD', 0),
+ (901, 5, 'P005', '儲值抵扣', '',   0);
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),

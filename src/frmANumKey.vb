@@ -128,11 +128,11 @@ L1:     Call bmBase.ErrorProc("frmANumKey.Input") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Hide()
+        Me.Close()   ' Close (not Hide) ends ShowDialog: under Mono a Hide leaves the calling dialog disabled
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.Close()
     End Sub
 End Class

@@ -5,7 +5,7 @@ Option Explicit On
 ' services, in the file protocol of src/bmCTK.vb (ProcCTK): arguments = full paths of IN.txt and
 ' OUT.txt (else both beside it); IN.txt and the answer OUT.txt are UTF-8 "Key=Value" lines; the
 ' answer carries CTK_RCode ("0000" done, "0001" refused, "0002" unknown request), RMSG
-' (comma-separated reply data), ErrorMsg when refused, CTK_TxnID, TKNo, TKPrice. It is written to
+' (comma-separated reply data), ErrorMsg when refused, CTK_TxnID, TKNo. It is written to
 ' a temp name and renamed.
 ' What it answers, by TxnType (service TKAPID is kept in the records):
 '   PAYMENT / ORDERPAY           approve TxnAmt (> 0): RMSG "TxnID,Amount", CTK_TxnID = TxnID;
@@ -180,8 +180,8 @@ Public Module bmCTK
             loTK(psTK) = String.Join(",", lsT)
             SaveState("CTK.tickets", loTK)
         End If
+        ' No TKPrice: the POS reads one as "ticket expired, redeem at this price" (ProcItem_TK).
         poAns("TKNo") = psTK
-        poAns("TKPrice") = lsT(1)
         poAns("RMSG") = lsT(0) & "," & psTK & "," & lsT(1) & "," & lsT(2) & "," & lsT(3)
     End Sub
 

@@ -1,0 +1,137 @@
+Imports System.IO
+Imports Xunit
+
+' Pay items, card and e-payments, member balance and IC card at checkout: JOBS.md part C, jobs 26-29.
+Public Class PayItemTests
+
+    ' fgTmp column of the line note (fmAP03 FGTMP_ItemNote)
+    Private Const ITEMNOTE As Integer = 10
+
+    Public Sub New()
+        Harness.Init()
+        ' The checkout reads fmPOControl.PayType; making that form reports grid errors of its own
+        ' (part D), which are not this group's: they are made here once and set aside.
+        If Not mbPOControl Then
+            Dim lvPO = Harness.Forms.fmPOControl
+            Harness.Unexpected.RemoveAll(Function(s) s.Contains("fgList_AfterRowColChange"))
+            mbPOControl = True
+        End If
+    End Sub
+
+    Private Shared mbPOControl As Boolean = False
+
+    ''' <summary>Opens the order screen with one 牛肉麵 (180) and goes to the checkout panel.</summary>
+    Private Function OpenCheck() As fmAP03
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ''' <summary>Queues typing psText into the next input dialog of type T and pressing OK.</summary>
+    Private Sub TypeIn(Of T As Form)(ByVal psText As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
+                           f.Controls.OfType(Of TextBox)().First().Text = psText
+                           Dim lvOK = Harness.FindButton(f, "OK")
+                           f.BeginInvoke(New Action(AddressOf lvOK.PerformClick))
+                           Return True
+                       End Function)
+    End Sub
+
+    ''' <summary>Queues a click on a button of the next form T that opens a dialog itself: the click
+    ''' runs after the answer is taken, so the dialog it opens gets the next answer.</summary>
+    Private Sub ClickLater(Of T As Form)(ByVal psButtonText As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
+                           Dim lvButton = Harness.FindButton(f, psButtonText)
+                           If lvButton Is Nothing OrElse Not lvButton.CanSelect Then Return False
+                           f.BeginInvoke(New Action(AddressOf lvButton.PerformClick))
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function LastRow(ByVal pvForm As fmAP03, ByVal piCol As Integer) As String
+        Return pvForm.fgTmp(pvForm.fgTmp.Rows - 1, piCol) & ""
+    End Function
+
+    ' Job 26: a ticket pay item (CtrlFlag TK) redeems the typed ticket through CTK (ProcItem_TK),
+    ' adds the ticket line and logs it in VCARDLOG.
+    <Fact>
+    Public Sub TicketItemRedeemsThroughCTK()
+        Dim lsTK As String = "G5" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsTK & "=P003,100,sold,禮券" & vbCrLf)
+        Dim lvForm = OpenCheck()
+        TypeIn(Of frmANumKey)(lsTK)
+        Harness.ClickButton(lvForm.pnlPayItem, "票券")
+        Assert.Equal("票券", LastRow(lvForm, 1))
+        Assert.Equal(lsTK, LastRow(lvForm, ITEMNOTE))
+        Assert.Equal(-100D, CDec(ValFS(LastRow(lvForm, 4))))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '票券核銷' AND CardNo = '" & lsTK & "'")))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 27: LINE Pay as tender 2: 收款 charges it through CTK (ProcExtPayment, LPAY/PAYMENT) and
+    ' the check is saved with the amount in PayAmt2.
+    <Fact>
+    Public Sub LinePayChargedThroughCTK()
+        Dim lsBar As String = "LP" & (Now.Ticks Mod 100000000L)
+        Dim lvForm = OpenCheck()
+        lvForm.cmdPayAmt2.PerformClick()
+        TypeIn(Of frmANumKey)(lsBar)
+        lvForm.cmdCheck.PerformClick()
+        Application.DoEvents()
+        Assert.Contains("LPAY/PAYMENT TKNo=" & lsBar, File.ReadAllText(FSPath("C:\CTK\CTK.log")))
+        Assert.Equal(180D, CDec(Harness.Scalar("SELECT PayAmt2 FROM OCHECK ORDER BY RNo DESC LIMIT 1")))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 28: a member deduction item (CtrlFlag VD) opens fmDeductVIP on the member's FITSCRM
+    ' balance; the amount typed is written to DWNPAY and added as a negative line.
+    <Fact>
+    Public Sub MemberDeductionFromCRM()
+        Dim lvCRM As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=FITSCRM;SERVER=" & goFC.Param("VIPHost") & ";PORT=5432;UID=fits;")
+        lvCRM.Execute("DELETE FROM DWNPAY WHERE CustNo = 'G5VIP'")
+        lvCRM.Execute("DELETE FROM CUST WHERE CustNo = 'G5VIP'")
+        lvCRM.Execute("INSERT INTO CUST (CustNo, CustName) VALUES ('G5VIP', '會員G5')")
+        lvCRM.Execute("INSERT INTO DWNPAY (CustNo, PayType, Amt, Remark) VALUES ('G5VIP', '儲值', 500, '儲值')")
+        Dim lvForm = OpenCheck()
+        lvForm.lblVipNo.Text = "G5VIP"
+        ClickLater(Of fmDeductVIP)("會員扣點-開發票")
+        TypeIn(Of frmNumKey)("150")
+        ClickLater(Of fmDeductVIP)("確定抵扣")
+        Harness.Click(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlPayItem, "會員抵扣")
+        Console.WriteLine("VDLOG " & String.Join(" / ", Harness.Unexpected))
+        Assert.Equal(-150D, CDec(ValFS(LastRow(lvForm, 4))))
+        Assert.Equal(350D, CDec(lvCRM.Execute("SELECT SUM(Amt) FROM DWNPAY WHERE CustNo = 'G5VIP'")(0)))
+        Assert.Empty(Harness.Unexpected)
+        lvCRM.Close()
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 29: with an IC card system (BatchKey), IC抵扣 takes the order amount from the card on the
+    ' reader through BKICCard (registry BK3\ICCard) and adds the deduction line.
+    <Fact>
+    Public Sub ICCardDeduction()
+        File.WriteAllText(Path.Combine(App.Path, "BKICCard.state"), "CardNo=IC000000G5" & vbCrLf & "Balance=100" & vbCrLf)
+        Harness.Forms.fmAP03.Dispose()
+        gsBatchKey = "G5"
+        Try
+            Dim lvForm = OpenCheck()
+            lvForm.cmdExtPay.PerformClick()
+            Console.WriteLine("ICGRID " & String.Join("|", Enumerable.Range(1, lvForm.fgTmp.Rows - 1).Select(Function(i) lvForm.fgTmp(i, ITEMNOTE) & "")))
+            Console.WriteLine("ICLOG " & String.Join(" / ", Harness.Unexpected))
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            gsBatchKey = ""
+        End Try
+    End Sub
+
+End Class
