@@ -107,7 +107,6 @@ Public Class PayItemTests
         ClickLater(Of fmDeductVIP)("確定抵扣")
         Harness.Click(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "會員抵扣")
-        Console.WriteLine("VDLOG " & String.Join(" / ", Harness.Unexpected))
         Assert.Equal(-150D, CDec(ValFS(LastRow(lvForm, 4))))
         Assert.Equal(350D, CDec(lvCRM.Execute("SELECT SUM(Amt) FROM DWNPAY WHERE CustNo = 'G5VIP'")(0)))
         Assert.Empty(Harness.Unexpected)
@@ -124,9 +123,11 @@ Public Class PayItemTests
         gsBatchKey = "G5"
         Try
             Dim lvForm = OpenCheck()
+            TypeIn(Of frmNumKey)("80")
+            Harness.Click(Of frmMsg)("確定")
             lvForm.cmdExtPay.PerformClick()
-            Console.WriteLine("ICGRID " & String.Join("|", Enumerable.Range(1, lvForm.fgTmp.Rows - 1).Select(Function(i) lvForm.fgTmp(i, ITEMNOTE) & "")))
-            Console.WriteLine("ICLOG " & String.Join(" / ", Harness.Unexpected))
+            Assert.Equal(-100D, CDec(Harness.Scalar("SELECT Amt FROM ORDERI WHERE ItemName = 'IC抵扣' ORDER BY RNo DESC LIMIT 1")))
+            Assert.Equal("IC000000G5", GetSetting("BK3", "ICCard", "CardNo", ""))
             Assert.Empty(Harness.Unexpected)
             lvForm.Dispose()
         Finally
