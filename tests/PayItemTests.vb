@@ -135,4 +135,27 @@ Public Class PayItemTests
         End Try
     End Sub
 
+    ' Job 26: with a stored-value card system (SVCTYPE), 儲值抵扣 deducts the typed amount on the card
+    ' machine (DoSVCPay -> ProcSVC, files in SVC_DIR), logs it in VCARDLOG (81) and adds the line.
+    <Fact>
+    Public Sub StoredValueDeduction()
+        File.WriteAllText(FSPath("C:\SVC\SVC.cards"), "SV000G5=1000,0" & vbCrLf)
+        File.AppendAllText(FSPath("C:\CTK\CTK.members"), "SV000G5=會員SV,0" & vbCrLf)
+        Dim lvForm = OpenCheck()
+        AP03.bmSVC.gvSVCTYPE = "Y"
+        bmVIP.SVC_DIR = "C:\SVC"
+        Try
+            Process.Start("mono", """" & FSPath("C:\SVC\SVC.exe") & """ 20")
+            TypeIn(Of frmNumKey)("100")
+            Harness.ClickButton(lvForm.pnlPayItem, "儲值抵扣")
+            Assert.Equal(-100D, CDec(ValFS(LastRow(lvForm, 4))))
+            Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '81' AND CardNo = 'SV000G5' AND TxnPoint = 900")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            AP03.bmSVC.gvSVCTYPE = ""
+            bmVIP.SVC_DIR = ""
+            lvForm.Dispose()
+        End Try
+    End Sub
+
 End Class

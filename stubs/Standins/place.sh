@@ -20,4 +20,5 @@ mkdir -p "$ROOT/D/UDongle2/ICERData"
 put "$ROOT/C/GoBK/GoOrder.exe"
 put "$ROOT/C/GoBK/ddpost.exe"
 put "$ROOT/C/EDC/EDC.exe"
+put "$ROOT/C/SVC/SVC.exe"
 for n in BKICCard InvPost BKPrintInv APSendHQ BKPunch; do put "$APP/$n.exe"; done
