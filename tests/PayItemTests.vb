@@ -141,6 +141,7 @@ Public Class PayItemTests
     Public Sub StoredValueDeduction()
         File.WriteAllText(FSPath("C:\SVC\SVC.cards"), "SV000G5=1000,0" & vbCrLf)
         File.AppendAllText(FSPath("C:\CTK\CTK.members"), "SV000G5=會員SV,0" & vbCrLf)
+        Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM VCARDLOG"))
         Dim lvForm = OpenCheck()
         AP03.bmSVC.gvSVCTYPE = "Y"
         bmVIP.SVC_DIR = "C:\SVC"
@@ -149,7 +150,7 @@ Public Class PayItemTests
             TypeIn(Of frmNumKey)("100")
             Harness.ClickButton(lvForm.pnlPayItem, "儲值抵扣")
             Assert.Equal(-100D, CDec(ValFS(LastRow(lvForm, 4))))
-            Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '81' AND CardNo = 'SV000G5' AND TxnPoint = 900")))
+            Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '81' AND CardNo = 'SV000G5' AND TxnPoint = 900 AND RNo > " & liRNo)))
             Assert.Empty(Harness.Unexpected)
         Finally
             AP03.bmSVC.gvSVCTYPE = ""
