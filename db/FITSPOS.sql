@@ -574,7 +574,10 @@ INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (1, 4, 'A4', 'r', 6, 0),
  (1, 5, '外帶', '', 0, 0),
  (2, 1, 'B1', '', 4, 0),
- (2, 2, 'B2', '', 8, 0);
+ (2, 2, 'B2', '', 8, 0),
+ (1, 21, 'G3A', '', 4, 0),
+ (1, 22, 'G3B', '', 4, 0),
+ (1, 23, '外送+', '', 0, 0);
 
 -- Menu. Types < 900 are the menu buttons; a type named 支付... holds the pay items.
 -- MENUNOTE: notes of a menu type (TypeNo = the type); TypeNo 1001 rows are notes of one item

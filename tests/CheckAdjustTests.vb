@@ -1,0 +1,61 @@
+Imports Xunit
+
+' Adjusting the order and the bill on the order screen fmAP03: JOBS.md part B, jobs 14-21.
+Public Class CheckAdjustTests
+
+    Public Sub New()
+        Harness.Init()
+    End Sub
+
+    ' A sent order of table G3B (own keys): one ORDERH row and the lines (item, qty, price).
+    Private Sub SentOrder(ByVal psPID As String, ByVal ParamArray pvLines() As Object)
+        goFC.Execute("DELETE FROM ORDERI WHERE OrderPID = '" & psPID & "'")
+        goFC.Execute("DELETE FROM ORDERH WHERE OrderPID = '" & psPID & "'")
+        goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, OrderDate) VALUES ('" & psPID & "', 'G3B', 1, current_date)")
+        For i = 0 To pvLines.Length - 1 Step 3
+            goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderDate, OrderTime, DelMark) VALUES ('" &
+                         psPID & "', 'G3B', 1, 1, '" & pvLines(i) & "', " & pvLines(i + 1) & ", " & pvLines(i + 2) & ", " & pvLines(i + 1) * pvLines(i + 2) & ", current_date, '12:00', '0')")
+        Next
+    End Sub
+
+    ' Types psValue into the next frmNumKey and clicks OK.
+    Private Sub NumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function OpenForm() As fmAP03
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ' Job 14: 退單 returns part of a sent line with a reason from xxCODE RETURNCODE.
+    <Fact>
+    Public Sub ItemReturnLowersSentLine()
+        SentOrder("G3B-1", "牛肉麵", 3, 180)
+        Dim lvForm = OpenForm()
+        lvForm.DispOrderI("G3B-1")
+        lvForm.fgTmp.Row = 1
+        NumKey("1")
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
+                           CType(f, frmCombo).fgCode.Row = 2
+                           CType(f, frmCombo).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdItemReturn.Visible = True     ' as POSOrder shows it for a sent order
+        lvForm.cmdItemReturn.PerformClick()
+        Assert.Equal(2D, lvForm.fgTmp(1, 3))
+        Assert.Equal("1", Harness.Scalar("SELECT DelMark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty > 0"))
+        Assert.Equal("出餐太慢", Harness.Scalar("SELECT Remark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty < 0"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+End Class
