@@ -28,6 +28,16 @@ Public Class CheckAdjustTests
                        End Function)
     End Sub
 
+    ' Picks row piRow of the next frmCombo list.
+    Private Sub Pick(ByVal piRow As Integer)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
+                           CType(f, frmCombo).fgCode.Row = piRow
+                           CType(f, frmCombo).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
     Private Function OpenForm() As fmAP03
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
@@ -43,17 +53,27 @@ Public Class CheckAdjustTests
         lvForm.DispOrderI("G3B-1")
         lvForm.fgTmp.Row = 1
         NumKey("1")
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
-                           CType(f, frmCombo).fgCode.Row = 2
-                           CType(f, frmCombo).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        Pick(2)
         lvForm.cmdItemReturn.Visible = True     ' as POSOrder shows it for a sent order
         lvForm.cmdItemReturn.PerformClick()
         Assert.Equal(2D, lvForm.fgTmp(1, 3))
         Assert.Equal("1", Harness.Scalar("SELECT DelMark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty > 0"))
         Assert.Equal("出餐太慢", Harness.Scalar("SELECT Remark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty < 0"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 15: 招待 makes a sent line free with a reason from xxCODE FREETYPE/FreeTypeCode.
+    <Fact>
+    Public Sub FreeMakesSentLineFree()
+        SentOrder("G3B-2", "紅茶", 1, 50)
+        Dim lvForm = OpenForm()
+        lvForm.DispOrderI("G3B-2")
+        lvForm.fgTmp.Row = 1
+        Pick(2)
+        lvForm.cmdFree.PerformClick()
+        Assert.Equal("0.00|F|試吃", Harness.Scalar("SELECT Amt || '|' || DelMark || '|' || Remark FROM ORDERI WHERE OrderPID = 'G3B-2'"))
+        Assert.Equal("0", lvForm.lblOrderAmt.Text)
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
