@@ -39,6 +39,7 @@ Public Class CheckAdjustTests
     End Sub
 
     Private Function OpenForm() As fmAP03
+        Harness.Forms.fmAP03.Dispose()      ' a fresh order screen, whatever an earlier test left
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
         Application.DoEvents()
@@ -74,6 +75,31 @@ Public Class CheckAdjustTests
         lvForm.cmdFree.PerformClick()
         Assert.Equal("0.00|F|試吃", Harness.Scalar("SELECT Amt || '|' || DelMark || '|' || Remark FROM ORDERI WHERE OrderPID = 'G3B-2'"))
         Assert.Equal("0", lvForm.lblOrderAmt.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 16: 多項折扣 prices all new lines down, 單項折價 adds a discount line, and a line
+    ' already discounted refuses 單項折扣 with the code's message.
+    <Fact>
+    Public Sub LineDiscounts()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        Pick(2)                                         ' Discount codes by code desc: 95%, 90%, 80%
+        lvForm.cmdMultiDiscount.PerformClick()
+        Assert.Equal(162D, CDec(lvForm.fgTmp(1, 4)))
+        Assert.Equal(135D, CDec(lvForm.fgTmp(2, 4)))
+        Harness.ClickButton(lvForm.pnlMenu, "炒青菜")
+        lvForm.fgTmp.Row = 3
+        Pick(3)
+        lvForm.cmdItemDO.PerformClick()
+        Assert.Equal(-16D, CDec(lvForm.fgTmp(4, 4)))
+        Assert.Equal("361", lvForm.lblOrderAmt.Text)
+        lvForm.fgTmp.Row = 1
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdItemDiscount.PerformClick()
+        Assert.Contains("本品項已折扣過", Harness.Forms.frmMsg.lblMsg.Text)
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
