@@ -562,6 +562,10 @@ INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
 INSERT INTO xxUSER (UserID, UserName, Pwd, GrpID) VALUES
  ('ADMIN', '系統管理員', upper(encode(sha256(convert_to('1234', 'UTF8')), 'hex')), 'ADMIN');
 
+-- A member of this store (CUST, looked up by the 會員 button): 10% off.
+INSERT INTO CUST (CustNo, CustName, Tel1, Mobile, DiscRate, FmComID) VALUES
+ ('M0001', '王小明', '0223456789', '0912345678', 90, '');
+
 INSERT INTO SHIFT (ShiftID, ShiftName) VALUES ('1', '早班'), ('2', '晚班');
 
 INSERT INTO TBLAREA (AreaNo, AreaName) VALUES (1, '一樓'), (2, '二樓');

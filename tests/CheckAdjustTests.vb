@@ -38,6 +38,20 @@ Public Class CheckAdjustTests
                        End Function)
     End Sub
 
+    ' Types psValue into the next frmANumKey and clicks OK.
+    Private Sub ANumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmANumKey).txtInput.Text = psValue
+                           CType(f, frmANumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Sub DoubleClick(ByVal pvControl As Control)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvControl, {EventArgs.Empty})
+    End Sub
+
     Private Function OpenForm() As fmAP03
         Harness.Forms.fmAP03.Dispose()      ' a fresh order screen, whatever an earlier test left
         Dim lvForm = Harness.Forms.fmAP03
@@ -100,6 +114,24 @@ Public Class CheckAdjustTests
         Harness.Click(Of frmMsg)("確定")
         lvForm.cmdItemDiscount.PerformClick()
         Assert.Contains("本品項已折扣過", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17: 會員 finds the member in CUST, shows it and gives its 10% discount; a double click
+    ' on the member number clears it.
+    <Fact>
+    Public Sub MemberLookupAndClear()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        ANumKey("M0001")
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Contains("王小明", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Equal("M0001", lvForm.lblVipNo.Text)
+        Assert.Equal("18", lvForm.lblDiscount.Text)
+        DoubleClick(lvForm.lblVipNo)
+        Assert.Equal("", lvForm.lblVipNo.Text)
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
