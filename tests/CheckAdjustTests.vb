@@ -136,4 +136,20 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
+    ' Job 17 on the floor map: a number that is no CustNo is searched in names and phones, and
+    ' the member picked from the list is shown.
+    <Fact>
+    Public Sub TableScreenMemberSearch()
+        Dim lvForm = Harness.Forms.fmTblInfo
+        lvForm.Show()
+        Application.DoEvents()
+        ANumKey("0912")
+        Harness.Click(Of frmSelect)("OK")
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdVIPNo.PerformClick()
+        Assert.Contains("會員姓名:王小明", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
 End Class
