@@ -101,8 +101,10 @@ Public Class FitsGrid
         End Set
     End Property
 
+    ' A row outside the grid (-1, the cursor of a list without rows) reads as empty.
     Default Public Property Item(ByVal piRow As Integer, ByVal pvCol As Object) As Object
         Get
+            If piRow < 0 OrElse piRow >= moGrid.Rows Then Return ""
             Return moGrid(piRow, ColIndex(pvCol))
         End Get
         Set(ByVal value As Object)

@@ -128,7 +128,7 @@ L1:     Call bmBase.ErrorProc("frmANumKey.Input") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click

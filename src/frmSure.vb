@@ -73,7 +73,7 @@ L1:     Call bmBase.ErrorProc("frmSure.ShowMsg") : Resume L0
 
     Private Sub cmdYes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdYes.Click
         mbYes = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
     End Sub
 
     Private Sub cmdNo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNo.Click

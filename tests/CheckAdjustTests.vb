@@ -152,4 +152,34 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
+    ' Job 18: 折扣 takes 10% off the bill (fmDiscountType), 應收 lowers the amount due with a
+    ' DiscTrim reason, and a double click on the amount due cuts it down to tens.
+    <Fact>
+    Public Sub BillDiscountAndAmountDue()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmDiscountType OrElse Not f.Visible Then Return False
+                           CType(f, fmDiscountType).lstCode.SelectedIndex = 1       ' 90%
+                           CType(f, fmDiscountType).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdDiscount.PerformClick()
+        Assert.Equal("33", lvForm.lblDiscount.Text)
+        Assert.Equal("297", lvForm.lblCheckAmt.Text)
+        NumKey("295")
+        Pick(1)
+        lvForm.cmdCheckAmt.PerformClick()
+        Assert.Equal("35", lvForm.lblDiscount.Text)
+        Assert.Equal("9折.取整折讓", lvForm.cmdDiscount.Tag)
+        Harness.Click(Of frmSure)("是")
+        DoubleClick(lvForm.lblCheckAmt)
+        Assert.Equal("290", lvForm.lblCheckAmt.Text)
+        Assert.Equal("40", lvForm.lblDiscount.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
 End Class
