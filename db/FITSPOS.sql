@@ -562,6 +562,10 @@ INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
 INSERT INTO xxUSER (UserID, UserName, Pwd, GrpID) VALUES
  ('ADMIN', '系統管理員', upper(encode(sha256(convert_to('1234', 'UTF8')), 'hex')), 'ADMIN');
 
+-- A member of this store (CUST, looked up by the 會員 button): 10% off.
+INSERT INTO CUST (CustNo, CustName, Tel1, Mobile, DiscRate, FmComID) VALUES
+ ('M0001', '王小明', '0223456789', '0912345678', 90, '');
+
 INSERT INTO SHIFT (ShiftID, ShiftName) VALUES ('1', '早班'), ('2', '晚班');
 
 INSERT INTO TBLAREA (AreaNo, AreaName) VALUES (1, '一樓'), (2, '二樓');
@@ -574,7 +578,10 @@ INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (1, 4, 'A4', 'r', 6, 0),
  (1, 5, '外帶', '', 0, 0),
  (2, 1, 'B1', '', 4, 0),
- (2, 2, 'B2', '', 8, 0);
+ (2, 2, 'B2', '', 8, 0),
+ (1, 21, 'G3A', '', 4, 0),
+ (1, 22, 'G3B', '', 4, 0),
+ (1, 23, '外送+', '', 0, 0);
 
 -- Menu. Types < 900 are the menu buttons; a type named 支付... holds the pay items.
 -- MENUNOTE: notes of a menu type (TypeNo = the type); TypeNo 1001 rows are notes of one item

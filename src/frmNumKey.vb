@@ -128,7 +128,7 @@ L1:     Call bmBase.ErrorProc("frmNumKey.ShowInput") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Close()   ' Close (not Hide) ends ShowDialog: under Mono a Hide leaves the calling dialog disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click

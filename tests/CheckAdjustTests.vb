@@ -1,0 +1,185 @@
+Imports Xunit
+
+' Adjusting the order and the bill on the order screen fmAP03: JOBS.md part B, jobs 14-21.
+Public Class CheckAdjustTests
+
+    Public Sub New()
+        Harness.Init()
+    End Sub
+
+    ' A sent order of table G3B (own keys): one ORDERH row and the lines (item, qty, price).
+    Private Sub SentOrder(ByVal psPID As String, ByVal ParamArray pvLines() As Object)
+        goFC.Execute("DELETE FROM ORDERI WHERE OrderPID = '" & psPID & "'")
+        goFC.Execute("DELETE FROM ORDERH WHERE OrderPID = '" & psPID & "'")
+        goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, OrderDate) VALUES ('" & psPID & "', 'G3B', 1, current_date)")
+        For i = 0 To pvLines.Length - 1 Step 3
+            goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderDate, OrderTime, DelMark) VALUES ('" &
+                         psPID & "', 'G3B', 1, 1, '" & pvLines(i) & "', " & pvLines(i + 1) & ", " & pvLines(i + 2) & ", " & pvLines(i + 1) * pvLines(i + 2) & ", current_date, '12:00', '0')")
+        Next
+    End Sub
+
+    ' Types psValue into the next frmNumKey and clicks OK.
+    Private Sub NumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Picks row piRow of the next frmCombo list.
+    Private Sub Pick(ByVal piRow As Integer)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
+                           CType(f, frmCombo).fgCode.Row = piRow
+                           CType(f, frmCombo).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Types psValue into the next frmANumKey and clicks OK.
+    Private Sub ANumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmANumKey).txtInput.Text = psValue
+                           CType(f, frmANumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Sub DoubleClick(ByVal pvControl As Control)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvControl, {EventArgs.Empty})
+    End Sub
+
+    Private Function OpenForm() As fmAP03
+        Harness.Forms.fmAP03.Dispose()      ' a fresh order screen, whatever an earlier test left
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ' Job 14: 退單 returns part of a sent line with a reason from xxCODE RETURNCODE.
+    <Fact>
+    Public Sub ItemReturnLowersSentLine()
+        SentOrder("G3B-1", "牛肉麵", 3, 180)
+        Dim lvForm = OpenForm()
+        lvForm.DispOrderI("G3B-1")
+        lvForm.fgTmp.Row = 1
+        NumKey("1")
+        Pick(2)
+        lvForm.cmdItemReturn.Visible = True     ' as POSOrder shows it for a sent order
+        lvForm.cmdItemReturn.PerformClick()
+        Assert.Equal(2D, lvForm.fgTmp(1, 3))
+        Assert.Equal("1", Harness.Scalar("SELECT DelMark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty > 0"))
+        Assert.Equal("出餐太慢", Harness.Scalar("SELECT Remark FROM ORDERI WHERE OrderPID = 'G3B-1' AND Qty < 0"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 15: 招待 makes a sent line free with a reason from xxCODE FREETYPE/FreeTypeCode.
+    <Fact>
+    Public Sub FreeMakesSentLineFree()
+        SentOrder("G3B-2", "紅茶", 1, 50)
+        Dim lvForm = OpenForm()
+        lvForm.DispOrderI("G3B-2")
+        lvForm.fgTmp.Row = 1
+        Pick(2)
+        lvForm.cmdFree.PerformClick()
+        Assert.Equal("0.00|F|試吃", Harness.Scalar("SELECT Amt || '|' || DelMark || '|' || Remark FROM ORDERI WHERE OrderPID = 'G3B-2'"))
+        Assert.Equal("0", lvForm.lblOrderAmt.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 16: 多項折扣 prices all new lines down, 單項折價 adds a discount line, and a line
+    ' already discounted refuses 單項折扣 with the code's message.
+    <Fact>
+    Public Sub LineDiscounts()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        Pick(2)                                         ' Discount codes by code desc: 95%, 90%, 80%
+        lvForm.cmdMultiDiscount.PerformClick()
+        Assert.Equal(162D, CDec(lvForm.fgTmp(1, 4)))
+        Assert.Equal(135D, CDec(lvForm.fgTmp(2, 4)))
+        Harness.ClickButton(lvForm.pnlMenu, "炒青菜")
+        lvForm.fgTmp.Row = 3
+        Pick(3)
+        lvForm.cmdItemDO.PerformClick()
+        Assert.Equal(-16D, CDec(lvForm.fgTmp(4, 4)))
+        Assert.Equal("361", lvForm.lblOrderAmt.Text)
+        lvForm.fgTmp.Row = 1
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdItemDiscount.PerformClick()
+        Assert.Contains("本品項已折扣過", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17: 會員 finds the member in CUST, shows it and gives its 10% discount; a double click
+    ' on the member number clears it.
+    <Fact>
+    Public Sub MemberLookupAndClear()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        ANumKey("M0001")
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Contains("王小明", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Equal("M0001", lvForm.lblVipNo.Text)
+        Assert.Equal("18", lvForm.lblDiscount.Text)
+        DoubleClick(lvForm.lblVipNo)
+        Assert.Equal("", lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17 on the floor map: a number that is no CustNo is searched in names and phones, and
+    ' the member picked from the list is shown.
+    <Fact>
+    Public Sub TableScreenMemberSearch()
+        Dim lvForm = Harness.Forms.fmTblInfo
+        lvForm.Show()
+        Application.DoEvents()
+        ANumKey("0912")
+        Harness.Click(Of frmSelect)("OK")
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdVIPNo.PerformClick()
+        Assert.Contains("會員姓名:王小明", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 18: 折扣 takes 10% off the bill (fmDiscountType), 應收 lowers the amount due with a
+    ' DiscTrim reason, and a double click on the amount due cuts it down to tens.
+    <Fact>
+    Public Sub BillDiscountAndAmountDue()
+        Dim lvForm = OpenForm()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmDiscountType OrElse Not f.Visible Then Return False
+                           CType(f, fmDiscountType).lstCode.SelectedIndex = 1       ' 90%
+                           CType(f, fmDiscountType).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdDiscount.PerformClick()
+        Assert.Equal("33", lvForm.lblDiscount.Text)
+        Assert.Equal("297", lvForm.lblCheckAmt.Text)
+        NumKey("295")
+        Pick(1)
+        lvForm.cmdCheckAmt.PerformClick()
+        Assert.Equal("35", lvForm.lblDiscount.Text)
+        Assert.Equal("9折.取整折讓", lvForm.cmdDiscount.Tag)
+        Harness.Click(Of frmSure)("是")
+        DoubleClick(lvForm.lblCheckAmt)
+        Assert.Equal("290", lvForm.lblCheckAmt.Text)
+        Assert.Equal("40", lvForm.lblDiscount.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+End Class
