@@ -37,7 +37,7 @@ Public Module bmBase
         Return "'" & Replace(NzStr(pvText), "'", "''") & "'"
     End Function
 
-    ''' <summary>SQL date literal 'yyyy-MM-dd' (with the time when it has one), as
+    ''' <summary>SQL date literal 'yyyy/MM/dd' (with the time when it has one), as
     ''' FitsConnection.QuotDate writes it. Empty gives NULL. Arg 2, when not empty, is a FormatFS
     ''' format for the literal.</summary>
     Public Function QuotDate(ByVal pvDate As Object, Optional ByVal psFmt As String = "") As String
@@ -45,8 +45,8 @@ Public Module bmBase
         If NzStr(pvDate).Trim = "" Then Return "NULL"
         If Not ToDateFS(pvDate, ldDate) Then Return QuotStr(pvDate)
         If psFmt Is Nothing OrElse psFmt = "" Then
-            If ldDate.TimeOfDay.Ticks = 0 Then Return "'" & ldDate.ToString("yyyy-MM-dd", mCI) & "'"
-            Return "'" & ldDate.ToString("yyyy-MM-dd HH:mm:ss", mCI) & "'"
+            If ldDate.TimeOfDay.Ticks = 0 Then Return "'" & ldDate.ToString("yyyy/MM/dd", mCI) & "'"
+            Return "'" & ldDate.ToString("yyyy/MM/dd HH:mm:ss", mCI) & "'"
         End If
         Return "'" & FormatFS(ldDate, psFmt) & "'"
     End Function

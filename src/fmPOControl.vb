@@ -750,7 +750,7 @@ L1:
 
         lsData = ""
 
-        swLog = New StreamReader(sEndwLog2, Encoding.Default)
+        swLog = New StreamReader(FSPath(sEndwLog2), Encoding.Default)
         Do While swLog.EndOfStream = False
             lsData = swLog.ReadLine()
             If lsData.Trim <> "" Then
@@ -792,7 +792,7 @@ L1:
             Exit Function
         End If
 
-        swLog = New StreamReader(sEndwLog, Encoding.Default)
+        swLog = New StreamReader(FSPath(sEndwLog), Encoding.Default)
         Do While swLog.EndOfStream = False
             lsData = swLog.ReadLine()
             If lsData.Trim <> "" Then

@@ -438,7 +438,7 @@ Err_Renamed:
         ' Read a copy, so this reader never holds OUT.txt open.
         FileCopy(stFileName, stFileName2)
         stMsg = ""
-        RdSt = New System.IO.StreamReader(stFileName2, System.Text.Encoding.Default)
+        RdSt = New System.IO.StreamReader(FSPath(stFileName2), System.Text.Encoding.Default)
         Do While Not RdSt.EndOfStream
             stMsg = RdSt.ReadLine
             If stMsg.Trim <> "" Then
@@ -478,7 +478,7 @@ Err_Renamed:
         End If
 
 
-        RdSt = New System.IO.StreamReader(stFileName, System.Text.Encoding.Default)
+        RdSt = New System.IO.StreamReader(FSPath(stFileName), System.Text.Encoding.Default)
         Do While Not RdSt.EndOfStream
             stMsg = RdSt.ReadLine
             If stMsg.Trim <> "" Then

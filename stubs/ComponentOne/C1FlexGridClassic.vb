@@ -624,7 +624,9 @@ Namespace C1.Win.C1FlexGrid.Classic
             Dim lRange As New CellRange()
             lRange.r1 = piRow : lRange.r2 = piRow
             lRange.c1 = piCol : lRange.c2 = piCol
-            RaiseEvent AfterRowColChange(Me, New RangeEventArgs(lRange))
+            ' A cursor that left the grid (row -1, when the rows are cleared) is no current cell:
+            ' no handler is told of it.
+            If piRow >= 0 Then RaiseEvent AfterRowColChange(Me, New RangeEventArgs(lRange))
         End Sub
 
         ' Keeps the cursor inside the grid after a change of size.
