@@ -19,6 +19,12 @@ Public Class PreOrderTests
     Private Sub Delete()
         goFC.Execute("delete from PO_I where OrderNo like 'G6PO%'")
         goFC.Execute("delete from PO_H where OrderNo like 'G6PO%'")
+        goFC.Execute("delete from OCHECK where CheckNo in (select RefCheckNo from ORDERI where TblName = 'G6T1')")
+        goFC.Execute("delete from VCARDLOG where CardNo like 'G6PO%'")
+        goFC.Execute("delete from ORDERH where TblName = 'G6T1'")
+        goFC.Execute("delete from ORDERI where TblName = 'G6T1'")
+        goFC.Execute("delete from TBLINFO where TblName = 'G6T1'")
+        goFC.Execute("delete from xxPARAM where ParamID = 'PO_Area'")
     End Sub
 
     ' A PO_H row for today with two PO_I lines (2 x 60 + 1 x 30 = 150).
@@ -67,6 +73,58 @@ Public Class PreOrderTests
         Assert.Equal("已取貨", Status("G6PO1"))
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
+    End Sub
+
+    ' Job 33 on the floor map: an NIDI order is accepted through CTK and taken onto a free table of
+    ' the area PO_Area as a check (OCHECK), an open order (ORDERH) and its lines (ORDERI).
+    <Fact>
+    Public Sub OnlineOrderTakenOntoTable()
+        AddPO("G6PO2", "ND", "", "2")
+        goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (96, 1, 'G6T1', 0)")
+        goFC.Execute("insert into xxPARAM (ParamID, ParamValue) values ('PO_Area', '96')")
+        Harness.Forms.fmPOControl.Dispose()     ' reads PO_Area when made
+        Dim lvMap = Harness.Forms.fmTblInfo
+        Try
+            lvMap.Show()
+            Application.DoEvents()
+            OnPOControl("G6PO2", "帶入點單")
+            lvMap.cmdPOQuery.Visible = True
+            lvMap.cmdPOQuery.PerformClick()
+            Dim lsCheckNo = Harness.Scalar("select CheckNo from ORDERH where TblName = 'G6T1'") & ""
+            Assert.NotEqual("", lsCheckNo)
+            Assert.Equal(150D, CDec(Harness.Scalar("select CheckAmt from OCHECK where CheckNo = " & QuotStr(lsCheckNo))))
+            Assert.Equal(2, CInt(Harness.Scalar("select count(*) from ORDERI where TblName = 'G6T1' and ItemCode in ('A01', 'B01')")))
+            Assert.Equal("G6T1-1", Harness.Scalar("select OrderPID from ORDERH where TblName = 'G6T1'") & "")
+            Assert.Equal("已取貨", Status("G6PO2"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvMap.Dispose()
+            Harness.Forms.fmPOControl.Dispose()
+        End Try
+    End Sub
+
+    ' Job 33: an accepted NIDI order is cancelled on the platform after the user confirms; it
+    ' leaves the list of open orders.
+    <Fact>
+    Public Sub AcceptedOrderCancelled()
+        AddPO("G6PO3", "ND", "已接單")
+        OnPOControl("G6PO3", "取消訂單")
+        Harness.Click(Of frmSure)("是")
+        OnPOControl("G6PO3", "離開", Function(f) Not f.cmdCancel.Visible)
+        Assert.False(Harness.Forms.fmPOControl.ShowForm())
+        Assert.Equal("取消", Status("G6PO3"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 33: a new GO order is refused on the platform (GoOrder.exe deny).
+    <Fact>
+    Public Sub NewOrderRejected()
+        AddPO("G6PO4", "TGV2", "")
+        OnPOControl("G6PO4", "拒絕訂單")
+        OnPOControl("G6PO4", "離開", Function(f) Not f.cmdReject.Visible)
+        Assert.False(Harness.Forms.fmPOControl.ShowForm())
+        Assert.Equal("已取消", Status("G6PO4"))
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
 End Class
