@@ -50,6 +50,28 @@ Public Class PreOrderTests
                        End Function)
     End Sub
 
+    ' Answers the next frmMsg that shows psText with 確定.
+    Private Sub OnMsg(ByVal psText As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmMsg OrElse Not f.Visible OrElse CType(f, frmMsg).lblMsg.Text <> psText Then Return False
+                           CType(f, frmMsg).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Answers fmPOFinish: selects the order's row and clicks 完成訂單 (posted), then leaves it.
+    Private Sub OnPOFinish(ByVal psOrderNo As String, ByVal psMsg As String)
+        Harness.Answer(Function(f)
+                           Dim lvForm = TryCast(f, fmPOFinish)
+                           If lvForm Is Nothing OrElse Not lvForm.Visible Then Return False
+                           lvForm.fgList.Row = lvForm.fgList.FindRow(psOrderNo, 1, 1)
+                           lvForm.BeginInvoke(Sub() Harness.ClickButton(lvForm, "完成訂單"))
+                           Return True
+                       End Function)
+        OnMsg(psMsg)
+        Harness.Click(Of fmPOFinish)("離開")
+    End Sub
+
     Private Function Status(ByVal psOrderNo As String) As String
         Return Harness.Scalar("select Status from PO_H where OrderNo = " & QuotStr(psOrderNo)) & ""
     End Function
@@ -124,6 +146,36 @@ Public Class PreOrderTests
         OnPOControl("G6PO4", "離開", Function(f) Not f.cmdReject.Visible)
         Assert.False(Harness.Forms.fmPOControl.ShowForm())
         Assert.Equal("已取消", Status("G6PO4"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 34: 訂單完成 on the floor map tells the GO platform that a picked-up order is finished
+    ' and marks it (PO_H.InvType F).
+    <Fact>
+    Public Sub PickedUpOrderFinished()
+        AddPO("G6PO5", "TGV2", "已取貨")
+        ' the platform knows the order as accepted (GoOrder.exe keeps its orders in GoOrder.state)
+        IO.File.AppendAllText(FSPath("C:\GoBK\GoOrder.state"), msGoID & "=accept" & vbCrLf)
+        Dim lvMap = Harness.Forms.fmTblInfo
+        Try
+            lvMap.Show()
+            OnPOFinish("G6PO5", "訂單完成通知成功")
+            lvMap.cmdPOFinish.Visible = True    ' shown with ShowMPOStatus = Y
+            lvMap.cmdPOFinish.PerformClick()
+            Assert.Equal("F", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO5'") & "")
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvMap.Dispose()
+        End Try
+    End Sub
+
+    ' Job 34: an order that the platform refuses to finish (never accepted there) stays open.
+    <Fact>
+    Public Sub FinishRefusedByPlatform()
+        AddPO("G6PO6", "TGV2", "已取貨")
+        OnPOFinish("G6PO6", "主機回覆錯誤,請重試或聯絡客服")
+        Harness.Forms.fmPOFinish.ShowForm()
+        Assert.Equal("", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO6'") & "")
         Assert.Empty(Harness.Unexpected)
     End Sub
 
