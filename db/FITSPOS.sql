@@ -598,6 +598,20 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
  (901, 2, 'P002', '禮券',    '', '', -100, 0, 0);
 
+-- Customer orders and deposits (PO_H/PO_I): menu items that fmAP03's cmdMenuItem_Click runs by
+-- name (預點單 AddOrder_MPO, 預付訂金 PrePayToPO, 訂金單 AddOrderPrePay, 訂單訂金 AddOrderPayed,
+-- 訂單提貨 AddOrderPO_I, 客訂單提領 PO_PICK_NoTxn, 轉訂單 CallToPO).
+INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
+ (35, '訂單', '', '', '', '');
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
+ (35, 1, 'PO01', '預點單',     '', '', 0, 0, 0),
+ (35, 2, 'PO02', '預付訂金',   '', '', 0, 0, 0),
+ (35, 3, 'PO03', '訂金單',     '', '', 0, 0, 0),
+ (35, 4, 'PO04', '訂單訂金',   '', '', 0, 0, 0),
+ (35, 5, 'PO05', '訂單提貨',   '', '', 0, 0, 0),
+ (35, 6, 'PO06', '客訂單提領', '', '', 0, 0, 0),
+ (35, 7, 'PO07', '轉訂單',     '', '', 0, 0, 0);
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),

@@ -19,6 +19,8 @@ Public Class PreOrderTests
     Private Sub Delete()
         goFC.Execute("delete from PO_I where OrderNo like 'G6PO%'")
         goFC.Execute("delete from PO_H where OrderNo like 'G6PO%'")
+        goFC.Execute("delete from PO_I where OrderNo in (select OrderNo from PO_H where CustName = 'G6客')")
+        goFC.Execute("delete from PO_H where CustName = 'G6客'")
         goFC.Execute("delete from OCHECK where CheckNo in (select RefCheckNo from ORDERI where TblName = 'G6T1')")
         goFC.Execute("delete from VCARDLOG where CardNo like 'G6PO%'")
         goFC.Execute("delete from ORDERH where TblName = 'G6T1'")
@@ -70,6 +72,33 @@ Public Class PreOrderTests
                        End Function)
         OnMsg(psMsg)
         Harness.Click(Of fmPOFinish)("離開")
+    End Sub
+
+    ' A fresh order screen with the menu items of type 訂單 on show.
+    Private Function OrderScreen() As fmAP03
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Harness.ClickButton(lvForm.pnlMenu, "訂單")
+        Return lvForm
+    End Function
+
+    ' Answers the search prompt (frmANumKey) with psText, then picks the first listed order
+    ' (frmSelect) and confirms it (frmSure).
+    Private Sub OnSearchPickConfirm(ByVal psText As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmANumKey).txtInput.Text = psText
+                           CType(f, frmANumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmSelect OrElse Not f.Visible Then Return False
+                           CType(f, frmSelect).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        Harness.Click(Of frmSure)("是")
     End Sub
 
     Private Function Status(ByVal psOrderNo As String) As String
@@ -177,6 +206,85 @@ Public Class PreOrderTests
         Harness.Forms.fmPOFinish.ShowForm()
         Assert.Equal("", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO6'") & "")
         Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 35, 訂單提貨: a pre-order found by its number comes onto the order screen with its
+    ' deposit taken off and its items.
+    <Fact>
+    Public Sub PickUpOrderBringsDepositAndItems()
+        AddPO("G6PO7", "P", "")
+        goFC.Execute("update PO_H set PayedAmt = 50 where OrderNo = 'G6PO7'")
+        Dim lvForm = OrderScreen()
+        OnSearchPickConfirm("G6PO7")
+        Harness.ClickButton(lvForm.pnlMenu, "訂單提貨")
+        Assert.Equal("訂單提貨", lvForm.fgTmp(1, 1) & "")
+        Assert.Equal(-50D, CDec(lvForm.fgTmp(1, 4)))
+        Assert.Equal("牛肉麵", lvForm.fgTmp(2, 1) & "")
+        Assert.Equal("紅茶", lvForm.fgTmp(3, 1) & "")
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 35, 客訂單提領: a paid-up customer order is handed over without a sale (PO_H 已取貨).
+    <Fact>
+    Public Sub PaidOrderPickedUpWithoutSale()
+        AddPO("G6PO8", "P", "")
+        goFC.Execute("update PO_H set PayedAmt = 150 where OrderNo = 'G6PO8'")
+        Dim lvForm = OrderScreen()
+        OnSearchPickConfirm("G6PO8")
+        Harness.ClickButton(lvForm.pnlMenu, "客訂單提領")
+        Assert.Equal("已取貨", Status("G6PO8"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 35, 客訂單提領: an order not paid up is refused with the code's own message.
+    <Fact>
+    Public Sub UnpaidOrderNotPickedUp()
+        AddPO("G6PO9", "P", "")
+        Dim lvForm = OrderScreen()
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmANumKey).txtInput.Text = "G6PO9"
+                           CType(f, frmANumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmSelect OrElse Not f.Visible Then Return False
+                           CType(f, frmSelect).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        OnMsg("本單尚未付清, 無法取貨")
+        Harness.ClickButton(lvForm.pnlMenu, "客訂單提領")
+        Assert.Equal("", Status("G6PO9"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 35, 轉訂單: the items on the order screen become a customer order (PO_H, PO_I) for the
+    ' date and customer entered.
+    <Fact>
+    Public Sub OrderTurnedIntoCustomerOrder()
+        Dim lvForm = OrderScreen()
+        Harness.ClickButton(lvForm.pnlMenu, "主餐")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "訂單")
+        Harness.Click(Of frmDate)("OK")
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
+                           CType(f, fmToPO).txtCustName.Text = "G6客"
+                           CType(f, fmToPO).txtTEL1.Text = "0912345678"
+                           CType(f, fmToPO).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        Harness.ClickButton(lvForm.pnlMenu, "轉訂單")
+        Dim lsOrderNo = Harness.Scalar("select OrderNo from PO_H where CustName = 'G6客'") & ""
+        Assert.NotEqual("", lsOrderNo)
+        Assert.Equal(180D, CDec(Harness.Scalar("select Amt from PO_H where OrderNo = " & QuotStr(lsOrderNo))))
+        Assert.Equal("牛肉麵", Harness.Scalar("select ItemName from PO_I where OrderNo = " & QuotStr(lsOrderNo)) & "")
+        Assert.Equal(1, lvForm.fgTmp.Rows)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
     End Sub
 
 End Class
