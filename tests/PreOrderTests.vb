@@ -84,20 +84,33 @@ Public Class PreOrderTests
         Return lvForm
     End Function
 
-    ' Answers the search prompt (frmANumKey) with psText, then picks the first listed order
-    ' (frmSelect) and confirms it (frmSure).
-    Private Sub OnSearchPickConfirm(ByVal psText As String)
+    ' Answers the search prompt (frmANumKey) with psText.
+    Private Sub OnInput(ByVal psText As String)
         Harness.Answer(Function(f)
                            If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
                            CType(f, frmANumKey).txtInput.Text = psText
                            CType(f, frmANumKey).cmdOK.PerformClick()
                            Return True
                        End Function)
+    End Sub
+
+    ' Picks the order psOrderNo in the list of orders (frmSelect).
+    Private Sub OnPick(ByVal psOrderNo As String)
         Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmSelect OrElse Not f.Visible Then Return False
-                           CType(f, frmSelect).cmdOK.PerformClick()
+                           Dim lvList = TryCast(f, frmSelect)
+                           If lvList Is Nothing OrElse Not lvList.Visible Then Return False
+                           For Each lvRow As DataGridViewRow In lvList.dgList.Rows
+                               If lvRow.Cells(0).Value & "" = psOrderNo Then lvList.dgList.CurrentCell = lvRow.Cells(0)
+                           Next
+                           lvList.cmdOK.PerformClick()
                            Return True
                        End Function)
+    End Sub
+
+    ' Searches psOrderNo, picks it and confirms it (frmSure).
+    Private Sub OnSearchPickConfirm(ByVal psOrderNo As String)
+        OnInput(psOrderNo)
+        OnPick(psOrderNo)
         Harness.Click(Of frmSure)("是")
     End Sub
 
@@ -243,17 +256,8 @@ Public Class PreOrderTests
     Public Sub UnpaidOrderNotPickedUp()
         AddPO("G6PO9", "P", "")
         Dim lvForm = OrderScreen()
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmANumKey).txtInput.Text = "G6PO9"
-                           CType(f, frmANumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmSelect OrElse Not f.Visible Then Return False
-                           CType(f, frmSelect).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        OnInput("G6PO9")
+        OnPick("G6PO9")
         OnMsg("本單尚未付清, 無法取貨")
         Harness.ClickButton(lvForm.pnlMenu, "客訂單提領")
         Assert.Equal("", Status("G6PO9"))
@@ -283,6 +287,88 @@ Public Class PreOrderTests
         Assert.Equal(180D, CDec(Harness.Scalar("select Amt from PO_H where OrderNo = " & QuotStr(lsOrderNo))))
         Assert.Equal("牛肉麵", Harness.Scalar("select ItemName from PO_I where OrderNo = " & QuotStr(lsOrderNo)) & "")
         Assert.Equal(1, lvForm.fgTmp.Rows)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 35, 預付訂金: a deposit taken without items becomes a PP order (PO_H) and a sale line.
+    <Fact>
+    Public Sub DepositBecomesPrePayOrder()
+        Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
+        Dim lvForm = OrderScreen()
+        Try
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
+                               CType(f, fmToPO).txtCustName.Text = "G6客"
+                               CType(f, fmToPO).txtPayedAmt.Text = "100"
+                               CType(f, fmToPO).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Harness.ClickButton(lvForm.pnlMenu, "預付訂金")
+            Dim lsOrderNo = Harness.Scalar("select OrderNo from PO_H where CustName = 'G6客' and OrderType = 'PP'") & ""
+            Assert.StartsWith("PP", lsOrderNo)
+            Assert.Equal(100D, CDec(Harness.Scalar("select Amt from PO_H where OrderNo = " & QuotStr(lsOrderNo))))
+            Assert.Equal("預付訂金", lvForm.fgTmp(1, 1) & "")
+            Assert.Equal(100D, CDec(lvForm.fgTmp(1, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            SaveSetting("AP601", "LASTPO", "ORDERNO", lsLast)
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 35, 訂金單: a PP deposit order is taken off the sale as a negative line.
+    <Fact>
+    Public Sub PrePayOrderTakenOff()
+        AddPO("G6POA", "PP", "")
+        goFC.Execute("update PO_H set PayedAmt = 100 where OrderNo = 'G6POA'")
+        Dim lvForm = OrderScreen()
+        OnSearchPickConfirm("G6POA")
+        Harness.ClickButton(lvForm.pnlMenu, "訂金單")
+        Assert.Equal("訂金單", lvForm.fgTmp(1, 1) & "")
+        Assert.Equal(-100D, CDec(lvForm.fgTmp(1, 4)))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 35, 訂單訂金: the deposit of one of today's orders is sold as a line of its amount.
+    <Fact>
+    Public Sub OrderDepositSold()
+        Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
+        SaveSetting("AP601", "LASTPO", "ORDERNO", "")
+        AddPO("G6POB", "P", "")
+        goFC.Execute("update PO_H set PayedAmt = 60, OrderDate = current_date where OrderNo = 'G6POB'")
+        Dim lvForm = OrderScreen()
+        Try
+            OnPick("G6POB")
+            Harness.ClickButton(lvForm.pnlMenu, "訂單訂金")
+            Assert.Equal("訂單訂金", lvForm.fgTmp(1, 1) & "")
+            Assert.Equal(60D, CDec(lvForm.fgTmp(1, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            SaveSetting("AP601", "LASTPO", "ORDERNO", lsLast)
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 35, 預點單: a pre-order found by the customer's phone is confirmed, marked picked up and
+    ' its items come onto the order screen.
+    <Fact>
+    Public Sub PreOrderFoundByPhone()
+        AddPO("G6POC", "MP", "")
+        goFC.Execute("update PO_H set Tel1 = '0987654321' where OrderNo = 'G6POC'")
+        Dim lvForm = OrderScreen()
+        OnInput("%0987654321%")    ' %...% searches name, remark and phone
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmSelect_MPO OrElse Not f.Visible Then Return False
+                           CType(f, fmSelect_MPO).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+        Harness.Click(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "預點單")
+        Assert.Equal("已取貨", Status("G6POC"))
+        Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+        Assert.Equal("紅茶", lvForm.fgTmp(2, 1) & "")
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
