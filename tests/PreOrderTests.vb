@@ -373,4 +373,31 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
+    ' Job 35, 訂單訂金 for IXLATO (AddOrderPayedAmt_IXLATO): part of an order's total, typed in, is
+    ' sold as a deposit line tied to the order.
+    <Fact>
+    Public Sub IxlatoDepositSold()
+        AddPO("G6POD", "P", "")
+        Dim lvForm = OrderScreen()
+        Dim lsApp = gvCustApp
+        gvCustApp = "IXLATO"
+        Try
+            OnInput("G6POD")
+            OnPick("G6POD")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                               CType(f, frmNumKey).txtInput.Text = "100"
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Harness.ClickButton(lvForm.pnlMenu, "訂單訂金")
+            Assert.Equal(100D, CDec(lvForm.fgTmp(1, 4)))
+            Assert.Equal("PO:G6POD", lvForm.fgTmp(1, 10) & "")
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            gvCustApp = lsApp
+            lvForm.Dispose()
+        End Try
+    End Sub
+
 End Class
