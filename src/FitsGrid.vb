@@ -103,6 +103,7 @@ Public Class FitsGrid
 
     Default Public Property Item(ByVal piRow As Integer, ByVal pvCol As Object) As Object
         Get
+            If piRow < 0 Then Return ""   'no cursor row (an emptied grid raises AfterRowColChange with row -1)
             Return moGrid(piRow, ColIndex(pvCol))
         End Get
         Set(ByVal value As Object)

@@ -1,0 +1,108 @@
+Imports Xunit
+
+' Checkout on the order screen fmAP03 (counter service): JOBS.md part C, jobs 22-25 and 30-32.
+Public Class CheckoutTests
+    Implements IDisposable
+
+    Private ReadOnly mvMsgs As New List(Of String)
+    Private ReadOnly mvSaved As New List(Of String())
+
+    Public Sub New()
+        Harness.Init()
+        Harness.Forms.fmAP03 = Nothing    'a fresh order screen: its constructor reads the settings
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each lvKey In mvSaved
+            If lvKey(3) Is Nothing Then DeleteSetting(lvKey(0), lvKey(1), lvKey(2)) Else SaveSetting(lvKey(0), lvKey(1), lvKey(2), lvKey(3))
+        Next
+        Harness.Forms.fmAP03 = Nothing
+    End Sub
+
+    ' Sets a registry value for this test; Dispose puts the old one back.
+    Private Sub Setting(ByVal psApp As String, ByVal psSection As String, ByVal psKey As String, ByVal psValue As String)
+        Dim lsOld As String = GetSetting(psApp, psSection, psKey, Chr(0))
+        mvSaved.Insert(0, {psApp, psSection, psKey, If(lsOld = Chr(0), Nothing, lsOld)})
+        SaveSetting(psApp, psSection, psKey, psValue)
+    End Sub
+
+    ' Queues: the next form of type T gets its text recorded in mvMsgs and its button clicked.
+    Private Sub Reply(Of T As Form)(ByVal psButton As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
+                           mvMsgs.Add(Harness.AllText(f))
+                           Harness.FindButton(f, psButton).PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Queues: the next frmNumKey gets psValue typed and OK.
+    Private Sub Type(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           mvMsgs.Add(Harness.AllText(f))
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function Order(ParamArray psItems() As String) As fmAP03
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        For Each lsItem In psItems
+            Harness.ClickButton(lvForm.pnlMenu, lsItem)
+        Next
+        Return lvForm
+    End Function
+
+    Private Function LastCheck(ByVal psCols As String) As String
+        Return Harness.Scalar("SELECT concat_ws('|', " & psCols & ") FROM OCHECK ORDER BY RNo DESC LIMIT 1") & ""
+    End Function
+
+    Private Function PrintedText(ByVal psCheckNo As String) As String
+        For Each lsFile In IO.Directory.GetFiles(gPrintDir).OrderByDescending(Function(s) IO.File.GetLastWriteTime(s))
+            Dim lsText = IO.File.ReadAllText(lsFile)
+            If lsText.Contains(psCheckNo) Then Return lsText
+        Next
+        Return ""
+    End Function
+
+    ' Job 25: 收款 in cash with 200 for 180: OCHECK paid, the order stamped, the change shown, the bill printed.
+    <Fact>
+    Public Sub CashPaymentSavesCheckAndPrintsBill()
+        Setting("AP7", "KP", "BillPrinter", "TM88")
+        Setting("AP7", "WS", "DrawerType", "TM88")
+        Setting("AP7", "WS", "DrawerPort", "LPT9")
+        Dim lvForm = Order("牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Type("200")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|180.00|0.00|0.00|0.00|180.00|180.00", LastCheck("CheckNo, OrderAmt, Service, Discount, Tax, CheckAmt, CashAmt"))
+        Assert.Equal(1L, Harness.Scalar("SELECT count(*) FROM ORDERH WHERE CheckNo = '" & lsCheckNo & "' AND OrderAmt = 180 AND BillTime <> ''"))
+        Assert.Equal("單號:" & lsCheckNo & vbCrLf & vbCrLf & "現收:200, 找零:20 ", mvMsgs(1))
+        Dim lsBill = PrintedText(lsCheckNo)
+        Assert.Contains("牛肉麵(大)                   1       180", lsBill)
+        Assert.Contains("現收:200, 找零:20", lsBill)
+        Assert.NotEmpty(IO.Directory.GetFiles(gPrintDir, "DRAWER_LPT9_*"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 25: cash short of the amount due gets the code's message and saves nothing.
+    <Fact>
+    Public Sub ShortCashIsRefused()
+        Dim lvForm = Order("排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Dim lsLast = LastCheck("CheckNo")
+        Type("30")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Assert.Equal("現收金額:30, 少於現金應收額 ", mvMsgs(1))
+        Assert.Equal(lsLast, LastCheck("CheckNo"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+End Class
