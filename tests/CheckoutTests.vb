@@ -6,6 +6,7 @@ Public Class CheckoutTests
 
     Private ReadOnly mvMsgs As New List(Of String)
     Private ReadOnly mvSaved As New List(Of String())
+    Private ReadOnly mvUndo As New List(Of String)
 
     Public Sub New()
         Harness.Init()
@@ -13,6 +14,9 @@ Public Class CheckoutTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each lsSQL In mvUndo
+            goFC.Execute(lsSQL)
+        Next
         For Each lvKey In mvSaved
             If lvKey(3) Is Nothing Then DeleteSetting(lvKey(0), lvKey(1), lvKey(2)) Else SaveSetting(lvKey(0), lvKey(1), lvKey(2), lvKey(3))
         Next
@@ -26,12 +30,21 @@ Public Class CheckoutTests
         SaveSetting(psApp, psSection, psKey, psValue)
     End Sub
 
+    ' Sets an xxPARAM value for this test; Dispose puts the old one back.
+    Private Sub Param(ByVal psID As String, ByVal psValue As String)
+        Dim lvOld = Harness.Scalar("SELECT ParamValue FROM xxPARAM WHERE ParamID = '" & psID & "'")
+        mvUndo.Insert(0, If(lvOld Is Nothing, "DELETE FROM xxPARAM WHERE ParamID = '" & psID & "'",
+                            "UPDATE xxPARAM SET ParamValue = '" & lvOld & "' WHERE ParamID = '" & psID & "'"))
+        goFC.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('" & psID & "', '" & psValue & "') ON CONFLICT (ParamID) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+    End Sub
+
     ' Queues: the next form of type T gets its text recorded in mvMsgs and its button clicked.
     Private Sub Reply(Of T As Form)(ByVal psButton As String)
         Harness.Answer(Function(f)
                            If TypeOf f IsNot T OrElse Not f.Visible Then Return False
                            mvMsgs.Add(Harness.AllText(f))
-                           Harness.FindButton(f, psButton).PerformClick()
+                           Dim lvButton = Harness.FindButton(f, psButton)
+                           f.BeginInvoke(Sub() lvButton.PerformClick())   'after this tick: the click may open the next dialog
                            Return True
                        End Function)
     End Sub
@@ -68,6 +81,43 @@ Public Class CheckoutTests
         Next
         Return ""
     End Function
+
+    ' Job 22: 結帳 opens the checkout panel with the amounts; 續點 goes back to ordering.
+    <Fact>
+    Public Sub ShowCheckAndBackToOrder()
+        Dim lvForm = Order("牛肉麵", "排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.True(lvForm.pnlCheck.Visible)
+        Assert.Equal("330", lvForm.lblCheckAmt.Text)
+        Assert.Equal("330", lvForm.lblCashAmt.Text)
+        lvForm.cmdOrder.PerformClick()
+        Assert.False(lvForm.pnlCheck.Visible)
+        Assert.True(lvForm.pnlMenu.Visible)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 22: with CheckMode 2 the bill is confirmed in fmCheck (tax ID, pay type, amount) and paid at once.
+    <Fact>
+    Public Sub CheckMode2ConfirmsInFmCheck()
+        Param("CheckMode", "2")
+        Dim lvForm = Order("牛肉麵")
+        Reply(Of frmSure)("否")
+        Reply(Of frmSure)("是")
+        Type("12345675")
+        Reply(Of frmMsg)("確定")
+        Reply(Of frmCombo)("OK")
+        Reply(Of fmCheck)("確認")
+        Reply(Of frmSure)("是")
+        Type("")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.Contains("12345675", mvMsgs(5))
+        Assert.Contains("現金", mvMsgs(5))
+        Assert.Contains("180", mvMsgs(5))
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|180.00|180.00", LastCheck("CheckNo, CheckAmt, CashAmt"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
 
     ' Job 25: 收款 in cash with 200 for 180: OCHECK paid, the order stamped, the change shown, the bill printed.
     <Fact>
