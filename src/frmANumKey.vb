@@ -128,11 +128,11 @@ L1:     Call bmBase.ErrorProc("frmANumKey.Input") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
     End Sub
 End Class

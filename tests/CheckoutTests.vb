@@ -10,6 +10,7 @@ Public Class CheckoutTests
 
     Public Sub New()
         Harness.Init()
+        Harness.Unexpected.Clear()
         Harness.Forms.fmAP03 = Nothing    'a fresh order screen: its constructor reads the settings
     End Sub
 
@@ -116,6 +117,66 @@ Public Class CheckoutTests
         Assert.Contains("180", mvMsgs(5))
         Dim lsCheckNo = LastCheck("CheckNo")
         Assert.Equal(lsCheckNo & "|180.00|180.00", LastCheck("CheckNo, CheckAmt, CashAmt"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 23: 快速收款 saves the bill in one step, cash with change.
+    <Fact>
+    Public Sub FastCashCheckout()
+        Dim lvForm = Order("雞腿飯")
+        Type("500")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCashCheck.PerformClick()
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|160.00|160.00", LastCheck("CheckNo, CheckAmt, CashAmt"))
+        Assert.Equal("單號:" & lsCheckNo & vbCrLf & vbCrLf & "現收:500, 找零:340 ", mvMsgs(1))
+        Assert.Equal(0, lvForm.fgTmp.Rows - 1)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 24: cash 130 and voucher (pay type 4) 200 on a bill of 330; the cash takes 200, change 70.
+    <Fact>
+    Public Sub SplitTenders()
+        Dim lvForm = Order("牛肉麵", "排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Type("130")
+        lvForm.cmdCashAmt.PerformClick()
+        Type("200")
+        lvForm.cmdPayAmt4.PerformClick()
+        Assert.Equal("200", lvForm.lblPayAmt4.Text)
+        Type("200")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|330.00|130.00|200.00", LastCheck("CheckNo, CheckAmt, CashAmt, PayAmt4"))
+        Assert.Equal("單號:" & lsCheckNo & vbCrLf & vbCrLf & "現收:200, 找零:70 ", mvMsgs(3))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 24: cash above the amount due gets the code's message and is not taken.
+    <Fact>
+    Public Sub CashOverAmountRefused()
+        Dim lvForm = Order("炒青菜")
+        lvForm.cmdShowCheck.PerformClick()
+        Type("999")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCashAmt.PerformClick()
+        Assert.Equal("超過結帳金額 ", mvMsgs(1))
+        Assert.Equal("80", lvForm.lblCashAmt.Text)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 24: an area with a pay type (xxCODE AreaPayType) moves the amount from cash to that pay type.
+    <Fact>
+    Public Sub AreaPayTypeMovesAmount()
+        goFC.Execute("INSERT INTO xxCODE (CodeType, Code, Dscp) VALUES ('AreaPayType', '4', '1')")
+        mvUndo.Add("DELETE FROM xxCODE WHERE CodeType = 'AreaPayType'")
+        Dim lvForm = Order("牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.Equal("180", lvForm.lblPayAmt4.Text)
+        Assert.Equal("", lvForm.lblCashAmt.Text)
+        lvForm.cmdCheck.PerformClick()
+        Assert.Equal("180.00|0.00|180.00", LastCheck("CheckAmt, CashAmt, PayAmt4"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
