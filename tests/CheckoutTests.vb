@@ -7,6 +7,7 @@ Public Class CheckoutTests
     Private ReadOnly mvMsgs As New List(Of String)
     Private ReadOnly mvSaved As New List(Of String())
     Private ReadOnly mvUndo As New List(Of String)
+    Private mbDone As Boolean = False
 
     Public Sub New()
         Harness.Init()
@@ -15,6 +16,11 @@ Public Class CheckoutTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        mbDone = True   'answers this test queued and no dialog took are now dropped
+        Dim ldEnd = Now.AddMilliseconds(300)
+        Do While Now < ldEnd
+            Application.DoEvents()
+        Loop
         For Each lsSQL In mvUndo
             goFC.Execute(lsSQL)
         Next
@@ -42,6 +48,7 @@ Public Class CheckoutTests
     ' Queues: the next form of type T gets its text recorded in mvMsgs and its button clicked.
     Private Sub Reply(Of T As Form)(ByVal psButton As String)
         Harness.Answer(Function(f)
+                           If mbDone Then Return True
                            If TypeOf f IsNot T OrElse Not f.Visible Then Return False
                            mvMsgs.Add(Harness.AllText(f))
                            Dim lvButton = Harness.FindButton(f, psButton)
@@ -53,6 +60,7 @@ Public Class CheckoutTests
     ' Queues: the next frmNumKey gets psValue typed and OK.
     Private Sub Type(ByVal psValue As String)
         Harness.Answer(Function(f)
+                           If mbDone Then Return True
                            If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
                            mvMsgs.Add(Harness.AllText(f))
                            CType(f, frmNumKey).txtInput.Text = psValue
@@ -177,6 +185,55 @@ Public Class CheckoutTests
         Assert.Equal("", lvForm.lblCashAmt.Text)
         lvForm.cmdCheck.PerformClick()
         Assert.Equal("180.00|0.00|180.00", LastCheck("CheckAmt, CashAmt, PayAmt4"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Sets the paper-invoice printer (BK3\IP) before the order screen is made.
+    Private Sub InvoiceSettings()
+        Setting("BK3", "IP", "PrintInvoice", "Y")
+        Setting("BK3", "IP", "InvPrintType", "RP420")
+        Setting("BK3", "IP", "InvPrintPort", "LPT8")
+        Setting("BK3", "IP", "NextInvNo", "ZZ00000001")
+        Setting("BK3", "IP", "MaxInvNo", "ZZ00000050")
+        mvUndo.Add("DELETE FROM INVOICE WHERE InvNo LIKE 'ZZ%'")
+        For Each lsFile In IO.Directory.GetFiles(gPrintDir, "INV_LPT8_ZZ*")
+            IO.File.Delete(lsFile)
+        Next
+    End Sub
+
+    ' Jobs 30 and 25: 統編 takes a tax ID; 收款 issues the invoice with it and moves the next number on.
+    <Fact>
+    Public Sub TaxIdGoesOnTheInvoice()
+        InvoiceSettings()
+        Dim lvForm = Order("排骨飯")
+        Assert.True(lvForm.chkPrintInv.Checked)
+        lvForm.cmdShowCheck.PerformClick()
+        Type("12345675")
+        lvForm.cmdInvBNo.PerformClick()
+        Assert.Equal("12345675", lvForm.lblInvBNo.Text)
+        Type("")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|12345675|150.00", Harness.Scalar("SELECT concat_ws('|', CheckNo, BNo, InvAmt) FROM INVOICE WHERE InvNo = 'ZZ00000001'"))
+        Assert.Equal("ZZ00000002", GetSetting("BK3", "IP", "NextInvNo", ""))
+        Dim lsInv = IO.File.ReadAllText(IO.Directory.GetFiles(gPrintDir, "INV_LPT8_ZZ00000001_*").Single)
+        Assert.Contains("買方 12345675", lsInv)
+        Assert.Contains("總計 150", lsInv)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 30: a tax ID that is not 8 digits gets the code's message and is not kept.
+    <Fact>
+    Public Sub ShortTaxIdRefused()
+        InvoiceSettings()
+        Dim lvForm = Order("排骨飯")
+        lvForm.cmdShowCheck.PerformClick()
+        Type("1234")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdInvBNo.PerformClick()
+        Assert.Equal("必需輸入8碼數字 ", mvMsgs(1))
+        Assert.Equal("", lvForm.lblInvBNo.Text)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
