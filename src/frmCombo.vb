@@ -158,6 +158,6 @@ L1:     Call bmBase.ErrorProc("frmCombo.Pick") : Resume L0
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
     End Sub
 End Class
