@@ -10,15 +10,18 @@ Option Explicit On
 ' What it answers, by TxnType (service TKAPID is kept in the records):
 '   PAYMENT / ORDERPAY           approve TxnAmt (> 0): RMSG "TxnID,Amount", CTK_TxnID = TxnID;
 '                                kept in CTK.payments ("TxnID,TKAPID,Amount,CheckNo")
-'   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo): RMSG "TxnID,-Amount"
+'   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
+'                                CTK_Request): RMSG "TxnID,-Amount"
 '   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
 '                                added to the member: RMSG "Added,Total"
 '   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining"
-'   REDEEM (OCBS)                request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
+'   REDEEM (OCBS) / DEDUCTPT     request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
 '   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / TKINFO / USEGIFT / QUERYTK / 禮券銷售 / 禮券核銷
 '                                a ticket (TKNo or the first field of CTK_Request): RMSG
 '                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
-'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold
+'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold;
+'                                LNTK TKNo "OPDate,TxnNo,Code,Qty,RefTxnNo": the ticket is Code, and
+'                                a RefTxnNo (the redemption's TxnNo) takes its use back
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
 '                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
 '   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
@@ -68,7 +71,8 @@ Public Module bmCTK
         Dim lsAPID As String = Req(poReq, "TKAPID")
         Dim lsType As String = Req(poReq, "TxnType").ToUpperInvariant
         Dim lsR() As String = Split(Req(poReq, "CTK_Request"), ",")
-        Dim lsTK As String = Split(Req(poReq, "TKNo"), ",")(0)
+        Dim lsTKF() As String = Split(Req(poReq, "TKNo"), ",")
+        Dim lsTK As String = lsTKF(0)
         Dim ldAmt As Decimal = NumOf(Req(poReq, "TxnAmt"))
         Dim loPay As Dictionary(Of String, String) = ReadState("CTK.payments")
         Dim loVIP As Dictionary(Of String, String) = ReadState("CTK.members")
@@ -94,7 +98,7 @@ Public Module bmCTK
                 SaveState("CTK.members", loVIP)
                 poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
 
-            Case "CASHDIST", "REDEEM"
+            Case "CASHDIST", "REDEEM", "DEDUCTPT"
                 If lsType = "REDEEM" AndAlso lsAPID <> "OCBS" Then
                     Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
                     Exit Sub
@@ -120,7 +124,11 @@ Public Module bmCTK
             Case "TKINFO", "QUERYTK"
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "")
             Case "REDEEMTK", "TKREDEEM"
-                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                If lsAPID = "LNTK" AndAlso lsTKF.Length > 2 Then
+                    Ticket(poReq, poAns, lsTKF(2), If(lsTKF.Length > 4 AndAlso lsTKF(4) <> "", "back", "used"))
+                Else
+                    Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                End If
             Case "REFUNDTK"
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "back")
             Case "USEGIFT", "禮券核銷"
@@ -144,7 +152,7 @@ Public Module bmCTK
 
             Case Else
                 If lsType.Contains("REFUND") OrElse lsType.Contains("CANCEL") OrElse lsType.Contains("VOID") Then
-                    lsID = If(Req(poReq, "CTK_TxnID") <> "", Req(poReq, "CTK_TxnID"), lsTK)
+                    lsID = If(Req(poReq, "CTK_TxnID") <> "", Req(poReq, "CTK_TxnID"), If(lsTK <> "", lsTK, lsR(0)))
                     If Not loPay.ContainsKey(lsID) Then Refuse(poAns, "0001", "payment not found " & lsID) : Exit Sub
                     poAns("CTK_TxnID") = lsID
                     poAns("RMSG") = lsID & ",-" & Split(loPay(lsID), ",")(1)

@@ -1,0 +1,213 @@
+Imports Xunit
+
+' The refunds of the after-sale screen fmOPQuery not covered in AfterSaleTests (JOBS.md job 41:
+' JKO Pay, 12CM points, LINE vouchers, iPASS), through the CTK stand-in, and the order screen's
+' 查詢 in table service (job 36). Each test writes its own rows (check number G11...) and removes them.
+Public Class RefundTests
+    Implements IDisposable
+
+    Private Const CHK As String = "G11CHK01"
+    Private mvForm As fmOPQuery
+
+    Public Sub New()
+        Harness.Init()
+        RemoveRows()
+        Exec("insert into VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnPoint, TxnDate, POSID, UserID, Remark)" &
+             " values ('" & CHK & "', 'PAYMENT', 'G11CARD', 300, 3, " & goFC.QuotDate(gOPDate) & ", '" & gPOSID & "', 'ADMIN', '')")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mvForm IsNot Nothing Then mvForm.Dispose()
+        RemoveRows()
+    End Sub
+
+    Private Sub RemoveRows()
+        Exec("delete from VCARDLOG where RefCheckNo like 'G11%'")
+        Exec("delete from ORDERH where OrderPID like 'G11%'")
+        Exec("delete from ORDERI where OrderPID like 'G11%'")
+        Exec("delete from TBLINFO where TblName = 'G11'")
+    End Sub
+
+    Private Shared Sub Exec(ByVal psSQL As String)
+        goFC.Execute(psSQL)
+    End Sub
+
+    ' Opens the screen as the order screen's 查詢 does, leaves the modal ShowForm through 離開 and
+    ' shows the same form again on the card log tab with the test's row picked.
+    Private Function Open() As fmOPQuery
+        Dim lsFlag As String = ""
+        mvForm = New fmOPQuery
+        Harness.Click(Of fmOPQuery)("離開")
+        mvForm.ShowForm(lsFlag)
+        mvForm.Show()
+        Application.DoEvents()
+        mvForm.tabPage.SelectedIndex = 5
+        PickRow()
+        Return mvForm
+    End Function
+
+    Private Sub PickRow()
+        Dim liRow As Integer = mvForm.fgVCardLog.FindRow(CHK, 1, 1)
+        Assert.True(liRow > 0, "no row " & CHK)
+        mvForm.fgVCardLog.Row = liRow
+    End Sub
+
+    Private Shared Sub SetLog(ByVal psSet As String)
+        Exec("update VCARDLOG set " & psSet & " where RefCheckNo = '" & CHK & "'")
+    End Sub
+
+    ' Answers the next dialog of type T whose text holds psText with the button psButton.
+    Private Shared Sub Reply(Of T As Form)(ByVal psText As String, ByVal psButton As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible OrElse Not Harness.AllText(f).Contains(psText) Then Return False
+                           Harness.FindButton(f, psButton).PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' A payment the CTK stand-in approved; its transaction ID.
+    Private Shared Function Paid(ByVal psAPID As String) As String
+        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = psAPID, .TxnType = "PAYMENT", .TxnAmt = 300, .CheckNo = CHK}
+        Assert.True(bmCTK.ProcCTK(lvCTK))
+        Return lvCTK.CTK_TxnID
+    End Function
+
+    ' A state file of the CTK stand-in (CTK.payments, CTK.tickets, CTK.members).
+    Private Shared Function CTKState(ByVal psFile As String) As String
+        Dim lsFile = FSPath("C:\CTK\" & psFile)
+        Return If(IO.File.Exists(lsFile), IO.File.ReadAllText(lsFile), "")
+    End Function
+
+    ' Sets a parameter for the test and gives back the value it had.
+    Private Shared Function SetParam(ByVal psID As String, ByVal psValue As String) As String
+        SetParam = goFC.Param(psID, "")
+        Exec("delete from xxPARAM where ParamID = '" & psID & "'")
+        Exec("insert into xxPARAM (ParamID, ParamValue) values ('" & psID & "', '" & psValue & "')")
+    End Function
+
+    ' 街口退款 refunds the JKO payment through CTK; without the store code (JKOSID) it is refused.
+    <Fact>
+    Public Sub RefundJKOS()
+        Dim lsTxnID = Paid("JKOS")
+        SetLog("CardNo = '" & lsTxnID & "', Remark = 'JKOS-G11'")
+        Dim lsOld = SetParam("JKOSID", "")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmSure)("確定要發動沖銷?", "是")
+            Reply(Of frmMsg)("未設定街口支付店代號", "確定")
+            lvForm.cmdVoidJKOS.PerformClick()
+            Assert.Contains(lsTxnID, CTKState("CTK.payments"))
+            SetParam("JKOSID", "G11JK")
+            Reply(Of frmSure)("確定要發動沖銷?", "是")
+            lvForm.cmdVoidJKOS.PerformClick()
+            Assert.DoesNotContain(lsTxnID, CTKState("CTK.payments"))
+        Finally
+            SetParam("JKOSID", lsOld)
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' 12CM會員沖正 of an accrual without reference takes the points back from the member (DEDUCTPT)
+    ' and marks the row; a second reversal is refused.
+    <Fact>
+    Public Sub Reverse12CMPoints()
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), "G11VIP=G11,10" & vbCrLf)
+        SetLog("TxnType = '12CM累點', CardNo = 'G11VIP', Remark = '12CM'")
+        Dim lsOld = SetParam("TKAPID", "12CM")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmMsg)("取消交易成功", "確定")
+            lvForm.cmdVoid12CM.PerformClick()
+            Assert.Contains("G11VIP=G11,7", CTKState("CTK.members"))
+            Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+            PickRow()
+            Reply(Of frmMsg)("該筆交易已沖正", "確定")
+            lvForm.cmdVoid12CM.PerformClick()
+        Finally
+            SetParam("TKAPID", lsOld)
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' 票券沖正 takes back the use of a redeemed LINE voucher (LNTK) and marks the row; a second
+    ' reversal is refused.
+    <Fact>
+    Public Sub ReverseLineVoucher()
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), "G11LN1=A01,100,used,Line券" & vbCrLf)
+        SetLog("TxnType = 'Line購券核銷', CardNo = 'G11LN1', Remark = 'LNTK:G11LN1,1,250101120000G11LN1'")
+        Dim lvForm = Open()
+        Reply(Of frmMsg)("取消核銷成功", "確定")
+        lvForm.cmdVoidTK.PerformClick()
+        Assert.Contains("G11LN1=A01,100,sold", CTKState("CTK.tickets"))
+        Assert.Equal("已沖正", Harness.Scalar("select POSID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        PickRow()
+        Reply(Of frmMsg)("該筆資料已沖正", "確定")
+        lvForm.cmdVoidTK.PerformClick()
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' IPASS退款 refunds the iPASS payment through CTK and marks the row; a second refund is refused.
+    <Fact>
+    Public Sub RefundIPASS()
+        Dim lsTxnID = Paid("PASS")
+        SetLog("Remark = 'PASS:" & lsTxnID & "'")
+        Exec("insert into xxCODE (CodeType, Code, Dscp) values ('PayType', 'G11', 'IPASSMONEY')")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmSure)("確定要發動沖銷?", "是")
+            lvForm.cmdVoidIPASS.PerformClick()
+            Assert.DoesNotContain(lsTxnID, CTKState("CTK.payments"))
+            Assert.Equal("已沖正", Harness.Scalar("select UserID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+            PickRow()
+            Reply(Of frmMsg)("該筆資料已沖正", "確定")
+            lvForm.cmdVoidIPASS.PerformClick()
+        Finally
+            Exec("delete from xxCODE where CodeType = 'PayType' and Code = 'G11'")
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 36 (table service): the order screen's 查詢 shows the seated table's open order lines
+    ' (fmQryOrder) and leaves the order screen usable.
+    <Fact>
+    Public Sub TableQueryShowsTheOrder()
+        Dim lsOld = gsTableService
+        Exec("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 98, 'G11', 1)")
+        Exec("insert into ORDERH (OrderPID, TblName, TblSeq, AreaNo, TblNo, CustTotal, OrderAmt, CheckNo, BillTime) values ('G11-1', 'G11', 1, 1, 98, 1, 150, '', '')")
+        Exec("insert into ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderTime, OrderUserID)" &
+             " values ('G11-1', 'G11', 1, 1, 'G11麵', 1, 150, 150, '11:50', 'ADMIN')")
+        Dim lvOrder = Harness.Forms.fmAP03
+        Dim lsLines As String = "", lbEnabled As Boolean = False
+        Try
+            gsTableService = "Y"
+            Harness.Answer(Function(f)
+                               If f IsNot lvOrder OrElse Not f.Visible Then Return False
+                               lvOrder.BeginInvoke(Sub() lvOrder.cmdQuery.PerformClick())
+                               Return True
+                           End Function)
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmQryOrder OrElse Not f.Visible Then Return False
+                               For Each lvItem As ListViewItem In CType(f, fmQryOrder).lvList.Items
+                                   lsLines &= lvItem.SubItems(1).Text & "x" & lvItem.SubItems(2).Text & " "
+                               Next
+                               CType(f, fmQryOrder).cmdExit.PerformClick()
+                               Return True
+                           End Function)
+            Harness.Answer(Function(f)
+                               If f IsNot lvOrder OrElse Not f.Visible OrElse Application.OpenForms.OfType(Of fmQryOrder).Any(Function(q) q.Visible) Then Return False
+                               lbEnabled = lvOrder.Enabled
+                               lvOrder.BeginInvoke(Sub() lvOrder.cmdExit.PerformClick())
+                               Return True
+                           End Function)
+            lvOrder.POSOrder("1", "98", "G11", 1)
+        Finally
+            gsTableService = lsOld
+            lvOrder.Dispose()
+            Harness.Forms.fmTblInfo.Dispose()
+        End Try
+        Assert.Equal("G11麵x1 ", lsLines)
+        Assert.True(lbEnabled)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+End Class
