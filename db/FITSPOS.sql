@@ -583,7 +583,8 @@ INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap)
  (1,   '主餐', '', '大', '中', '小'),
  (2,   '飲料', '', '大', '中', '小'),
  (3,   '點心', '', '',   '',   ''),
- (901, '支付', '', '',   '',   '');
+ (901, '支付', '', '',   '',   ''),
+ (8,   '功能', '', '',   '',   '');
 
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
  (1, 1, 'A001', '牛肉麵',   '', 'A', 180, 160, 140),
@@ -596,7 +597,9 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (3, 1, 'C001', '蛋糕',     '', 'B', 120, 0, 0),
  (3, 2, 'C002', '布丁',     '', 'B', 60, 0, 0),
  (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
- (901, 2, 'P002', '禮券',    '', '', -100, 0, 0);
+ (901, 2, 'P002', '禮券',    '', '', -100, 0, 0),
+ (8, 1, 'F001', '悠遊卡設定', '', '', 0, 0, 0),
+ (8, 2, 'F002', '會員系統', '', '', 0, 0, 0);
 
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),

@@ -265,6 +265,9 @@ ENDHIQVip:
                     Call DoICCard("", msTblName, 0, 0, sVoucherID, vLogRno, 0)
                 Case _T("IC查詢", "")
                     Call DoICCard("Query", msTblName, 0, 0, sVoucherID, vLogRno, 0)
+                Case _T("悠遊卡設定", "")
+                    Call fmUCardPay3.ShowForm()
+                    GoTo EndSub
                 Case _T("載具輸入", ""), _T("統編輸入", "")
                     Call Do_InputInvInfo(sAddItem)
                 Case _T("會員系統", "")

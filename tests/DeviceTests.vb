@@ -53,6 +53,13 @@ Public Class DeviceTests
         Return True
     End Function
 
+    ' Clicks the button from the message loop, not inside the answering timer: for a button
+    ' whose work opens more dialogs.
+    Private Function Later(ByVal pvForm As Form, ByVal psText As String) As Boolean
+        pvForm.BeginInvoke(New Action(AddressOf Harness.FindButton(pvForm, psText).PerformClick))
+        Return True
+    End Function
+
     ' Job 42: the drawer button asks the user's password and sends the drawer pulse to the port.
     <Fact>
     Public Sub CashDrawerKicks()
@@ -65,6 +72,28 @@ Public Class DeviceTests
     Public Sub CashDrawerWrongPassword()
         Assert.Equal("", KickDrawer("9999", True))
         Assert.Contains("密碼檢查錯誤", msMsg)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Opens the EasyCard maintenance from the function menu item 悠遊卡設定 of the order screen,
+    ' clicks psButton there, answers the form's messages (kept in msMsg) and leaves.
+    Private Sub UCardMaint(ByVal psButton As String)
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Harness.ClickButton(lvForm.pnlMenu, "功能")
+        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is fmUCardPay3 AndAlso Later(f, psButton))
+        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
+        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is fmUCardPay3 AndAlso Later(f, "離開"))
+        Harness.ClickButton(lvForm.pnlMenu, "悠遊卡設定")
+    End Sub
+
+    ' Job 43: 連線 SignOn exchanges the sign-on with the card reader program and keeps the date.
+    <Fact>
+    Public Sub UCardSignOn()
+        SaveSetting("BK35", "UDongle", "SignOn", "")
+        UCardMaint("連線 SignOn")
+        Assert.Equal(Format(Now, "yyyy/MM/dd"), GetSetting("BK35", "UDongle", "SignOn", ""))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
