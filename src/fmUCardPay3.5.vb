@@ -186,7 +186,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
         ' Encoding.UTF8 writes a byte order mark at the start of the file.
-        sr = New System.IO.StreamWriter(psFileName, False, Encoding.UTF8)
+        sr = New System.IO.StreamWriter(FSPath(psFileName), False, Encoding.UTF8)
         lsICER_INI = ""
         lsICER_INI = "<?xml version=" & QuotStrDQ("1.0") & " encoding=" & QuotStrDQ("UTF-8") & " standalone=" & QuotStrDQ("yes") & "?>"
         lsICER_INI = lsICER_INI & vbCrLf & "<TransXML>"
@@ -306,7 +306,7 @@ ErrorHandler:
         Me.Enabled = False
         lsICER_INIData = ""
         lsResult = ""
-        sr = New StreamReader(lsSampleINIFile, Encoding.UTF8)
+        sr = New StreamReader(FSPath(lsSampleINIFile), Encoding.UTF8)
         ' Lines are joined again with CRLF, so every line break in the output is CRLF whatever the
         ' sample used.
         Do While sr.EndOfStream = False
@@ -326,7 +326,7 @@ ErrorHandler:
         lsICER_INIData = Replace(lsICER_INIData, "[UCard_TCPHostIP]", txtHostIP.Text)
         lsICER_INIData = Replace(lsICER_INIData, "[UCard_TCPPort]", txtTCPPort.Text)
 
-        sw = New System.IO.StreamWriter(lsICER_INIFile, False, Encoding.UTF8)
+        sw = New System.IO.StreamWriter(FSPath(lsICER_INIFile), False, Encoding.UTF8)
         sw.WriteLine(lsICER_INIData)
         sw.Close()
         lsErrMsg = "已產生卡機參數檔:" & lsICER_INIFile

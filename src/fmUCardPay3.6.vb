@@ -145,7 +145,7 @@ Partial Public Class fmUCardPay3
             bmADODB.vSQL = bmADODB.vSQL & "" & QuotStr("UCARD_CLEAR", False) & ", "
             ' ActionID holds the operation date as yyyy/MM/dd and Remark holds the batch number.
             ' Reprints look records up by that same date format.
-            bmADODB.vSQL = bmADODB.vSQL & "" & QuotStr(Format(gOPDate, "yyyy/MM/dd"), False) & ", "
+            bmADODB.vSQL = bmADODB.vSQL & "" & QuotStr(Format(CDate(gOPDate), "yyyy/MM/dd"), False) & ", "
             bmADODB.vSQL = bmADODB.vSQL & "" & QuotStr(vPrnData, False) & ", "
             bmADODB.vSQL = bmADODB.vSQL & "" & QuotStr(vRemark, False) & ", "
             bmADODB.vSQL = bmADODB.vSQL & "" & gGetDate & ") "

@@ -24,15 +24,10 @@ Public Class DeviceTests
         Try
             gvCashDrawerPassword = "USER"
             gUserPwd = Harness.Scalar("select Pwd from xxUSER where UserID='ADMIN'") & ""
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
-                               CType(f, frmANumKey).txtInput.Text = psPwd
-                               CType(f, frmANumKey).cmdOK.PerformClick()
-                               Return True
-                           End Function)
-            If pbMsg Then Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
+            Keys(psPwd)
+            If pbMsg Then Ok()
             lvForm.Show()
-            Application.DoEvents()
+            Ready(lvForm)
             lvForm.cmdCashDrawer.PerformClick()
             PortRead(lhPeer, lsBuf, 5, 500)
         Finally
@@ -53,13 +48,6 @@ Public Class DeviceTests
         Return True
     End Function
 
-    ' Clicks the button from the message loop, not inside the answering timer: for a button
-    ' whose work opens more dialogs.
-    Private Function Later(ByVal pvForm As Form, ByVal psText As String) As Boolean
-        pvForm.BeginInvoke(New Action(AddressOf Harness.FindButton(pvForm, psText).PerformClick))
-        Return True
-    End Function
-
     ' Job 42: the drawer button asks the user's password and sends the drawer pulse to the port.
     <Fact>
     Public Sub CashDrawerKicks()
@@ -75,26 +63,99 @@ Public Class DeviceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Opens the EasyCard maintenance from the function menu item 悠遊卡設定 of the order screen,
-    ' clicks psButton there, answers the form's messages (kept in msMsg) and leaves.
-    Private Sub UCardMaint(ByVal psButton As String)
+    ' Clicks the button from the message loop, not inside the answering timer (its work opens
+    ' more dialogs), on its tab page, once the form is enabled.
+    Private Sub OnForm(Of T As Form)(ByVal psButton As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot T OrElse Not f.Visible OrElse Not f.Enabled Then Return False
+                           Dim lvButton As Button = Harness.FindButton(f, psButton)
+                           Dim lvPage As Control = lvButton
+                           Do Until lvPage Is Nothing
+                               If TypeOf lvPage Is TabPage Then CType(lvPage.Parent, TabControl).SelectedTab = lvPage
+                               lvPage = lvPage.Parent
+                           Loop
+                           f.BeginInvoke(New Action(AddressOf lvButton.PerformClick))
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Types psValue into the next keypad (frmNumKey or frmANumKey) and presses OK.
+    Private Sub Keys(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If Not f.Visible Then Return False
+                           If TypeOf f Is frmNumKey Then CType(f, frmNumKey).txtInput.Text = psValue : Return Click(f, "OK")
+                           If TypeOf f Is frmANumKey Then CType(f, frmANumKey).txtInput.Text = psValue : Return Click(f, "OK")
+                           Return False
+                       End Function)
+    End Sub
+
+    ' Waits (at most 2 s) until the form is enabled again after the dialogs it showed.
+    Private Sub Ready(ByVal pvForm As Form)
+        Dim ldEnd = Now.AddSeconds(2)
+        Do
+            Application.DoEvents()
+        Loop Until pvForm.Enabled OrElse Now > ldEnd
+    End Sub
+
+    ' Answers the next message box (its text kept in msMsg).
+    Private Sub Ok()
+        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
+    End Sub
+
+    ' Opens the EasyCard maintenance from the function menu item 悠遊卡設定 of the order screen;
+    ' returns when it is left. The answers for its buttons are queued before.
+    Private Sub UCardMaint()
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
-        Application.DoEvents()
+        Ready(lvForm)
         Harness.ClickButton(lvForm.pnlMenu, "功能")
-        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is fmUCardPay3 AndAlso Later(f, psButton))
-        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
-        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is fmUCardPay3 AndAlso Later(f, "離開"))
         Harness.ClickButton(lvForm.pnlMenu, "悠遊卡設定")
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 43: 連線 SignOn exchanges the sign-on with the card reader program and keeps the date.
     <Fact>
     Public Sub UCardSignOn()
         SaveSetting("BK35", "UDongle", "SignOn", "")
-        UCardMaint("連線 SignOn")
+        OnForm(Of fmUCardPay3)("連線 SignOn") : Ok() : OnForm(Of fmUCardPay3)("離開")
+        UCardMaint()
         Assert.Equal(Format(Now, "yyyy/MM/dd"), GetSetting("BK35", "UDongle", "SignOn", ""))
-        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' 查詢票卡記錄 shows the card on the reader.
+    <Fact>
+    Public Sub UCardQueryCard()
+        OnForm(Of fmUCardPay3)("查詢票卡記錄") : OnForm(Of fmUCardPay3)("離開")
+        UCardMaint()
+        Assert.Equal("1000000000000001", Harness.Forms.fmUCardPay3.txtCardNo.Text)
+    End Sub
+
+    ' 退款 puts the amount back on the card and logs it in UCARDLOG2; the form then closes.
+    <Fact>
+    Public Sub UCardRefund()
+        Dim liCount = CInt(Harness.Scalar("select count(*) from UCARDLOG2 where TxnType = '退款'"))
+        OnForm(Of fmUCardPay3)("退款") : Keys("100") : Harness.Click(Of frmSure)("是") : Ok() : Ok() : Ok()
+        UCardMaint()
+        Assert.Contains("退款完成", msMsg)
+        Assert.Equal(liCount + 1, CInt(Harness.Scalar("select count(*) from UCARDLOG2 where TxnType = '退款'")))
+    End Sub
+
+    ' The settings (port, host, TCP port) go into the reader's parameter file.
+    <Fact>
+    Public Sub UCardSettingsFile()
+        OnForm(Of fmUCardPay3)("卡機連接埠")
+        Harness.Answer(Function(f)
+                           If Not f.Visible OrElse TypeOf f IsNot frmCombo Then Return False
+                           CType(f, frmCombo).fgCode.Row = 5
+                           Return Click(f, "OK")
+                       End Function)
+        OnForm(Of fmUCardPay3)("IP位址") : Keys("127.0.0.1")
+        OnForm(Of fmUCardPay3)("TCP連接埠") : Keys("7000")
+        OnForm(Of fmUCardPay3)("產生CMAS卡機參數檔") : Ok() : OnForm(Of fmUCardPay3)("離開")
+        UCardMaint()
+        Dim lsFile = IO.File.ReadAllText(FSPath("D:\UDongle2\ICERINI.xml"))
+        Assert.Contains("<ComPort>3</ComPort>", lsFile)
+        Assert.Contains("<CMAS_Port>7000</CMAS_Port>", lsFile)
     End Sub
 
 End Class

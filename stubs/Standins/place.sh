@@ -16,7 +16,7 @@ put() { mkdir -p "$(dirname "$1")"; cp "$EXE" "$1"; }
 put "$ROOT/C/CTK/CTK.exe"
 put "$ROOT/C/APICTK/APICTK.EXE"
 put "$ROOT/D/UDongle2/ICERAPI.exe"
-mkdir -p "$ROOT/D/UDongle2/ICERData"
+mkdir -p "$ROOT/D/UDongle2/ICERData" "$ROOT/C/BKClient"
 put "$ROOT/C/GoBK/GoOrder.exe"
 put "$ROOT/C/GoBK/ddpost.exe"
 put "$ROOT/C/EDC/EDC.exe"
