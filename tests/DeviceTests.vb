@@ -110,6 +110,7 @@ Public Class DeviceTests
         Ready(lvForm)
         Harness.ClickButton(lvForm.pnlMenu, "功能")
         Harness.ClickButton(lvForm.pnlMenu, "悠遊卡設定")
+        lvForm.Dispose()
         Assert.Empty(Harness.Unexpected)
     End Sub
 
