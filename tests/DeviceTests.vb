@@ -102,15 +102,37 @@ Public Class DeviceTests
         Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
     End Sub
 
-    ' Opens the EasyCard maintenance from the function menu item 悠遊卡設定 of the order screen;
-    ' returns when it is left. The answers for its buttons are queued before.
-    Private Sub UCardMaint()
+    ' Clicks the function menu item psItem (type 功能) of the order screen; returns when what it
+    ' opened is left. The answers for its dialogs are queued before.
+    Private Sub FunctionItem(ByVal psItem As String)
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
         Ready(lvForm)
         Harness.ClickButton(lvForm.pnlMenu, "功能")
-        Harness.ClickButton(lvForm.pnlMenu, "悠遊卡設定")
+        Harness.ClickButton(lvForm.pnlMenu, psItem)
         lvForm.Dispose()
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' The EasyCard maintenance, from its function menu item.
+    Private Sub UCardMaint()
+        FunctionItem("悠遊卡設定")
+    End Sub
+
+    ' Opens the floor map with the parameter psParam set to Y and clicks its button psButton.
+    Private Sub FloorTool(ByVal psParam As String, ByVal psButton As String)
+        Dim lvOld As Object = ""
+        goFC.GetParamValue(psParam, lvOld)
+        goFC.SetParamValue(psParam, "Y")
+        Dim lvForm As New fmTblInfo
+        goFC.SetParamValue(psParam, lvOld)
+        Try
+            lvForm.Show()
+            Ready(lvForm)
+            Harness.ClickButton(lvForm, psButton)
+        Finally
+            lvForm.Dispose()
+        End Try
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -157,6 +179,47 @@ Public Class DeviceTests
         Dim lsFile = IO.File.ReadAllText(FSPath("D:\UDongle2\ICERINI.xml"))
         Assert.Contains("<ComPort>3</ComPort>", lsFile)
         Assert.Contains("<CMAS_Port>7000</CMAS_Port>", lsFile)
+    End Sub
+
+    ' Job 44: 出勤打卡 on the floor map starts the time clock, which punches the user.
+    <Fact>
+    Public Sub BKPunchPunches()
+        Dim lsFile = IO.Path.Combine(App.Path, "..", "DAT", "BKPunch" & Format(Now, "yyyyMM") & ".Log")
+        Dim liLines = If(IO.File.Exists(lsFile), IO.File.ReadAllLines(lsFile).Length, 0)
+        SaveSetting("SYS", "ID", "UserID", "ADMIN")
+        FloorTool("TblShowBKPunch", "出勤打卡")
+        Dim ldEnd = Now.AddSeconds(8)
+        Do Until (IO.File.Exists(lsFile) AndAlso IO.File.ReadAllLines(lsFile).Length > liLines) OrElse Now > ldEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Contains(",ADMIN,", IO.File.ReadAllLines(lsFile).Last)
+    End Sub
+
+    ' 出單查詢 lists today's kitchen-print error file.
+    <Fact>
+    Public Sub KPQueryShowsErrors()
+        Dim lsErr = FSPath(gBK35EXEPATH & "\KP_ERR_" & gvNoByDate & ".TXT")
+        Dim lsText As String = ""
+        IO.File.WriteAllText(lsErr, "KP1 離線")
+        Harness.Answer(Function(f)
+                           If Not f.Visible OrElse TypeOf f IsNot fmKPQuery Then Return False
+                           lsText = CType(f, fmKPQuery).txtErr.Text
+                           Return Click(f, "離開")
+                       End Function)
+        Try
+            FloorTool("UseKPortSrv", "出單查詢")
+        Finally
+            IO.File.Delete(lsErr)
+        End Try
+        Assert.Equal("KP1 離線", lsText)
+    End Sub
+
+    ' 會員系統 opens the member web page; with no browser here the start fails, is logged and
+    ' nothing breaks.
+    <Fact>
+    Public Sub MemberSystemPage()
+        FunctionItem("會員系統")
+        Assert.Contains("StartDoc: http://127.0.0.1:3233", IO.File.ReadAllText(IO.Path.Combine(LogDir(), "AP03_" & Format(Now, "yyyyMMdd") & ".log")))
     End Sub
 
 End Class
