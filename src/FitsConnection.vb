@@ -17,6 +17,9 @@ Public Class FitsConnection
     Private mdColumns As New Dictionary(Of String, Dictionary(Of String, Type))(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New(ByVal psConnStr As String)
+        ' The HR connections the code makes to a fixed SQL Server address (OLEDB, catalog Switch)
+        ' go to the Switch database of the settings (SwitchConnectionString) instead.
+        If InStr(psConnStr, "Provider=SQLOLEDB", CompareMethod.Text) > 0 Then psConnStr = bmMain.gSwitchConnStr
         msConnStr = psConnStr
         Try
             moCn = New OdbcConnection(psConnStr)

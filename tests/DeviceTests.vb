@@ -222,4 +222,17 @@ Public Class DeviceTests
         Assert.Contains("StartDoc: http://127.0.0.1:3233", IO.File.ReadAllText(IO.Path.Combine(LogDir(), "AP03_" & Format(Now, "yyyyMMdd") & ".log")))
     End Sub
 
+    ' Job 45: the HR connections of bmDRADAVEX (OLEDB to a fixed SQL Server address) read the Switch
+    ' database of the settings: the affiliated company picked is its VAT number.
+    <Fact>
+    Public Sub SwitchCompanyPick()
+        Harness.Answer(Function(f)
+                           If Not f.Visible OrElse TypeOf f IsNot frmCombo Then Return False
+                           CType(f, frmCombo).fgCode.Row = 1
+                           Return Click(f, "OK")
+                       End Function)
+        Assert.Equal("12345675", DRADAVEX_getCompanyID("E"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
