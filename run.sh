@@ -8,6 +8,11 @@ bash db/setup.sh
 dotnet build src/AP03.vbproj -nologo -v q
 dotnet build stubs/Standins/Standins.vbproj -nologo -v q -c Release
 bash stubs/Standins/place.sh src/bin/Debug/net48/drives
+# the serial devices: pseudo-terminal pairs, the program's end first (point AP7\WS DrawerPort /
+# CDPort and AP7\Weight WeightPort at /tmp/ap03-drawer0, /tmp/ap03-cd0, /tmp/ap03-scale0)
+for d in drawer cd scale; do
+    [ -e /tmp/ap03-${d}0 ] || socat pty,raw,echo=0,link=/tmp/ap03-${d}0 pty,raw,echo=0,link=/tmp/ap03-${d}1 &
+done
 export MONO_IOMAP=all
 if [ -z "$DISPLAY" ]; then
     exec xvfb-run -a mono src/bin/Debug/net48/AP03.exe

@@ -1,11 +1,11 @@
 Imports Xunit
 
 ' Devices and tools: JOBS.md part F. The serial drawer test needs a pseudo-terminal pair:
-' socat -d -d pty,raw,echo=0,link=/tmp/g8dr0 pty,raw,echo=0,link=/tmp/g8dr1
+' socat -d -d pty,raw,echo=0,link=/tmp/ap03-drawer0 pty,raw,echo=0,link=/tmp/ap03-drawer1
 Public Class DeviceTests
 
-    Private Const DrawerPort As String = "/tmp/g8dr0"
-    Private Const DrawerPeer As String = "/tmp/g8dr1"
+    Private Const DrawerPort As String = "/tmp/ap03-drawer0"
+    Private Const DrawerPeer As String = "/tmp/ap03-drawer1"
 
     Public Sub New()
         Harness.Init()
