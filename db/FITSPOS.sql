@@ -532,7 +532,10 @@ INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
  ('CorpName',        'AP03 Test Restaurant', ''),
  ('CustName',        'AP03 Test Restaurant', ''),
  ('FuncA',           '',          ''),
- ('FuncB',           '',          '');
+ ('FuncB',           '',          ''),
+ ('JKOSID',          'JK001',     '街口支付 store code'),
+ ('UPayType',        'Y',         'Y: 悠遊付 through CTK'),
+ ('IPASS_StoreID',   'IP001',     'IPASS MONEY store code');
 
 -- Codes (xxCODE). PayType: codes 1-4 are the main pay types (captions of OCHECK.PayAmt1..4),
 -- 5-8 the further pay buttons; cash is the CashAmt column and has no code. Remark 'X' hides a code.
@@ -542,6 +545,9 @@ INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
  ('PayType', '3', '街口支付', ''),
  ('PayType', '4', '禮券',     ''),
  ('PayType', '5', '銀聯卡',   ''),
+ ('PayType', '6', '悠遊卡3',  ''),
+ ('PayType', '7', '悠遊付',   ''),
+ ('PayType', '8', 'IPASSMONEY', ''),
  ('CardType', 'VISA',   'VISA',   ''),
  ('CardType', 'MASTER', 'MASTER', ''),
  ('CardType', 'JCB',    'JCB',    ''),

@@ -225,7 +225,7 @@ ErrHand:
         sData_R = ""
         ' Only the presence of the RESCHK marker is tested, but the data is read from the RES
         ' file, so the host must finish RES before it creates RESCHK.
-        sr = New System.IO.StreamReader(mvFileName_RES, System.Text.Encoding.Default)
+        sr = New System.IO.StreamReader(bmBase.FSPath(mvFileName_RES), System.Text.Encoding.Default)
         Do Until sr.EndOfStream = True
             sData_R = sData_R & sr.ReadLine() & vbCrLf
         Loop
