@@ -618,6 +618,21 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, CtrlFlag, Price1) VALU
  (901, 4, 'P004', '會員抵扣', 'VD', 0),
  (901, 5, 'P005', '儲值抵扣', '',   0);
 
+-- More pay items of job 26: P-10 = 10 member points (CUST.TPoint) a piece; OCBS/TAOD/12CM/LNTK/HIQ
+-- coupons through CTK (OCBS and TAOD when xxPARAM TKAPID names them); TS/TU = ticket sale/use on
+-- the BHQ ticket database (TKTYPE Dscp = the item name; TU without its last two characters);
+-- VA = member top-up on FITSCRM, taken on the order screen (typed code P014), refused here.
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, CtrlFlag, Price1) VALUES
+ (901, 6,  'P006', '會員點數',         'P-10', -10),
+ (901, 7,  'P007', 'OCBS點數折抵',     '',     0),
+ (901, 8,  'P008', '優惠券抵用',       '',     0),
+ (901, 9,  'P009', '12CM票券',         '',     0),
+ (901, 10, 'P010', 'Line購好券',       '',     0),
+ (901, 11, 'P011', '墨攻禮券抵扣',     '',     0),
+ (901, 12, 'P012', 'Hi-Q健康禮券',     'TS',   500),
+ (901, 13, 'P013', 'Hi-Q健康禮券使用', 'TU',   -500),
+ (901, 14, 'P014', '會員加值',         'VA',   500);
+
 -- Customer orders and deposits (PO_H/PO_I): menu items that fmAP03's cmdMenuItem_Click runs by
 -- name (預點單 AddOrder_MPO, 預付訂金 PrePayToPO, 訂金單 AddOrderPrePay, 訂單訂金 AddOrderPayed,
 -- 訂單提貨 AddOrderPO_I, 客訂單提領 PO_PICK_NoTxn, 轉訂單 CallToPO).

@@ -140,4 +140,229 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' fgTmp columns: 1 item name, 4 amount, 10 the line note (fmAP03 FGTMP_ItemNote)
+    Private Function LastRow(ByVal pvForm As fmAP03) As String
+        Dim liRow As Integer = pvForm.fgTmp.Rows - 1
+        Return pvForm.fgTmp(liRow, 1) & "|" & ValFS(pvForm.fgTmp(liRow, 4) & "") & "|" & pvForm.fgTmp(liRow, 10)
+    End Function
+
+    ''' <summary>A new key for this run (ticket, member), so that runs do not meet.</summary>
+    Private Function NewKey(ByVal psPrefix As String) As String
+        Return psPrefix & (Now.Ticks Mod 100000000L)
+    End Function
+
+    ''' <summary>A ticket in the issuer's list of the CTK stand-in: "ItemCode,Price,Status,Name".</summary>
+    Private Sub CTKTicket(ByVal psTK As String, ByVal psData As String)
+        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), psTK & "=" & psData & vbCrLf)
+    End Sub
+
+    ''' <summary>A member of the CTK stand-in with its points.</summary>
+    Private Sub CTKMember(ByVal psVIP As String, ByVal piPoints As Integer)
+        File.AppendAllText(FSPath("C:\CTK\CTK.members"), psVIP & "=會員G10," & piPoints & vbCrLf)
+    End Sub
+
+    ''' <summary>Sets xxPARAM TKAPID (read when the order screen is made) for one test.</summary>
+    Private Sub TKAPID(ByVal psValue As String)
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = '" & psValue & "' WHERE ParamID = 'TKAPID'")
+        Harness.Forms.fmAP03.Dispose()
+    End Sub
+
+    ' Job 26: 全部招待 comps every sent line of the bill with the picked reason (OrderI Amt 0, F).
+    <Fact>
+    Public Sub AllFree()
+        goFC.Execute("DELETE FROM ORDERI WHERE OrderPID = 'G10A-1'")
+        goFC.Execute("DELETE FROM ORDERH WHERE OrderPID = 'G10A-1'")
+        goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, OrderDate) VALUES ('G10A-1', 'G10A', 1, current_date)")
+        goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderDate, OrderTime, DelMark) VALUES ('G10A-1', 'G10A', 1, 1, '牛肉麵', 1, 180, 180, current_date, '12:00', '')")
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        lvForm.DispOrderI("G10A-1")
+        lvForm.cmdShowCheck.PerformClick()
+        Harness.Click(Of frmCombo)("OK")
+        Harness.ClickButton(lvForm.pnlPayItem, "全部招待")
+        Assert.Equal("0|F|招待", Harness.Scalar("SELECT concat_ws('|', Amt::int, DelMark, Remark) FROM ORDERI WHERE OrderPID = 'G10A-1'"))
+        Assert.Equal(0D, CDec(lvForm.lblCheckAmt.Tag))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 26: a P- item takes 10 member points a piece from CUST.TPoint (VIP_PointProc), logs them in
+    ' VIPPOINTI and adds the line; more points than the member has get the code's message.
+    <Fact>
+    Public Sub MemberPoints()
+        goFC.Execute("DELETE FROM CUST WHERE CustNo = 'G10VIP'")
+        goFC.Execute("DELETE FROM VIPPOINTI WHERE VIPNo = 'G10VIP'")
+        goFC.Execute("INSERT INTO CUST (CustNo, CustName, TPoint) VALUES ('G10VIP', '會員G10', 50)")
+        Dim lvForm = OpenCheck()
+        lvForm.lblVipNo.Text = "G10VIP"
+        TypeIn(Of frmNumKey)("2")
+        Harness.Click(Of frmSure)("是")
+        Harness.ClickButton(lvForm.pnlPayItem, "會員點數")
+        Assert.Equal("會員點數|-20|G10VIP", LastRow(lvForm))
+        Assert.Equal("30|-20", Harness.Scalar("SELECT c.TPoint::int || '|' || p.Point::int FROM CUST c, VIPPOINTI p WHERE c.CustNo = 'G10VIP' AND p.VIPNo = c.CustNo"))
+        TypeIn(Of frmNumKey)("6")
+        ReplyMsg()
+        Harness.ClickButton(lvForm.pnlPayItem, "會員點數")
+        Assert.Contains("點數不足, 無法抵扣60點", mvMsgs.Single())
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 26: a VA item typed on the order screen tops the member up on FITSCRM (VIP_AddSendAmtProc:
+    ' DWNPAY, VCARDLOG 會員加值); on the checkout panel the code refuses it with its message.
+    <Fact>
+    Public Sub MemberTopUp()
+        Dim lvCRM As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=FITSCRM;SERVER=" & goFC.Param("VIPHost") & ";PORT=5432;UID=fits;")
+        lvCRM.Execute("DELETE FROM DWNPAY WHERE CustNo = 'G10VIP'")
+        lvCRM.Execute("DELETE FROM CUST WHERE CustNo = 'G10VIP'")
+        lvCRM.Execute("INSERT INTO CUST (CustNo, CustName) VALUES ('G10VIP', '會員G10')")
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        lvForm.lblVipNo.Text = "G10VIP"
+        ReplyMsg()
+        Dim lvKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each lcKey As Char In "P014" & vbCr
+            lvKeyPress.Invoke(lvForm, {New KeyPressEventArgs(lcKey)})
+        Next
+        Assert.Equal("會員加購完成:G10VIP", mvMsgs(0).Trim)
+        Assert.Equal("會員加值|500|G10VIP", LastRow(lvForm))
+        Assert.Equal(500D, CDec(lvCRM.Execute("SELECT SUM(Amt) FROM DWNPAY WHERE CustNo = 'G10VIP'")(0)))
+        Assert.Equal("500", Harness.Scalar("SELECT TxnAmt::int::text FROM VCARDLOG WHERE TxnType = '會員加值' AND CardNo = 'G10VIP' ORDER BY RNo DESC LIMIT 1"))
+        lvCRM.Close()
+        lvForm.cmdShowCheck.PerformClick()
+        ReplyMsg()
+        Harness.ClickButton(lvForm.pnlPayItem, "會員加值")
+        Assert.Equal("加值操作請在點單畫面", mvMsgs(1).Trim)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 26: with TKAPID OCBS, OCBS點數折抵 spends the member's points on CTK (CASHDIST) for the typed
+    ' amount; without a member the code asks for the member lookup first.
+    <Fact>
+    Public Sub OCBSPoints()
+        TKAPID("OCBS")
+        Try
+            Dim lsVIP As String = NewKey("OC")
+            CTKMember(lsVIP, 100)
+            Dim lvForm = OpenCheck()
+            ReplyMsg()
+            Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
+            Assert.Equal("請先作VIP查詢", mvMsgs(0).Trim)
+            lvForm.lblVipNo.Text = lsVIP
+            TypeIn(Of frmNumKey)("30")
+            ReplyMsg()
+            Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
+            Assert.Contains("剩餘點數:70", mvMsgs(1))
+            Assert.Equal("OCBS點數折抵|-30|", LastRow(lvForm))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            TKAPID("")
+        End Try
+    End Sub
+
+    ' Job 26: with TKAPID TAOD, 優惠券抵用 gets the member's token and redeems the coupon on CTK
+    ' (USEGIFT); the coupon's product becomes the line.
+    <Fact>
+    Public Sub TAODCoupon()
+        TKAPID("TAOD")
+        Try
+            Dim lsVIP As String = NewKey("TA"), lsTK As String = NewKey("TC")
+            CTKMember(lsVIP, 0)
+            CTKTicket(lsTK, "P003,100,sold,TAOD券")
+            Dim lvForm = OpenCheck()
+            lvForm.lblVipNo.Text = lsVIP
+            TypeIn(Of frmANumKey)(lsTK)
+            Harness.ClickButton(lvForm.pnlPayItem, "優惠券抵用")
+            Assert.Equal("票券|-100|", LastRow(lvForm))
+            Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '優惠券抵用' AND Remark = 'TAOD:" & lsTK & "'")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            TKAPID("")
+        End Try
+    End Sub
+
+    ' Job 26: 12CM票券 looks the coupon up and redeems its batch on CTK; its product and count
+    ' become the line.
+    <Fact>
+    Public Sub TwelveCMCoupon()
+        Dim lsVIP As String = NewKey("CM"), lsTK As String = NewKey("12")
+        CTKTicket(lsTK, "P003,1,sold,12CM券")
+        Dim lvForm = OpenCheck()
+        lvForm.lblVipNo.Text = lsVIP
+        TypeIn(Of frmANumKey)(lsTK)
+        Harness.ClickButton(lvForm.pnlPayItem, "12CM票券")
+        Assert.Equal("票券|-100|" & lsTK, LastRow(lvForm))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT TxnPoint FROM VCARDLOG WHERE TxnType = '12CM票券' AND CardNo = '" & lsVIP & "'")))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 26: Line購好券 redeems the typed coupon on CTK (LNTK/TKREDEEM); a coupon already used gets
+    ' the service's refusal.
+    <Fact>
+    Public Sub LineCoupon()
+        Dim lsTK As String = NewKey("LN")
+        CTKTicket(lsTK, "P003,100,sold,Line券")
+        Dim lvForm = OpenCheck()
+        TypeIn(Of frmANumKey)(lsTK)
+        Harness.ClickButton(lvForm.pnlPayItem, "Line購好券")
+        Assert.Equal("票券|-100|" & lsTK, LastRow(lvForm))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = 'Line購券核銷' AND CardNo = '" & lsTK & "'")))
+        TypeIn(Of frmANumKey)(lsTK)
+        ReplyMsg()
+        Harness.ClickButton(lvForm.pnlPayItem, "Line購好券")
+        Assert.Equal("ticket " & lsTK & " is used", mvMsgs.Single().Trim)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 26: 墨攻禮券抵扣 looks each scanned voucher up on CTK (HIQT/QUERYTK) and adds it as a
+    ' negative line; the same voucher scanned again gets 本票券重複入帳.
+    <Fact>
+    Public Sub HIQVoucher()
+        Dim lsTK As String = NewKey("HQ")
+        CTKTicket(lsTK, "P003,100,sold,Hi-Q健康禮券")
+        Dim lvForm = OpenCheck()
+        TypeIn(Of frmANumKey)(lsTK)
+        TypeIn(Of frmANumKey)(lsTK)
+        ReplyMsg()
+        Harness.ClickButton(lvForm.pnlPayItem, "墨攻禮券抵扣")
+        Assert.Equal("Hi-Q健康抵扣|-100|" & lsTK & "/" & lsTK, LastRow(lvForm))
+        Assert.Equal("本票券重複入帳", mvMsgs.Single().Trim)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ''' <summary>Queues entering the range in fmTK2 and pressing 確認.</summary>
+    Private Sub TicketRange(ByVal psFrom As String, ByVal psTo As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmTK2 OrElse Not f.Visible Then Return False
+                           Dim lvTK = CType(f, fmTK2)
+                           lvTK.txtTKNoS.Text = psFrom
+                           lvTK.txtTKNoE.Text = psTo
+                           f.BeginInvoke(New Action(AddressOf lvTK.cmdOK.PerformClick))
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Job 26: a TS item sells a ticket range on the BHQ ticket database (fmTK2: tk_i rows, tk_h
+    ' count); a TU item then uses them, and a used ticket is refused with the code's message.
+    <Fact>
+    Public Sub TicketSaleAndUse()
+        Dim lsPre As String = NewKey("G")
+        Dim lvBHQ As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=BHQ;SERVER=" & goFC.Param("TKHost") & ";PORT=5432;UID=IDSA;")
+        Dim lvForm = OpenCheck()
+        TicketRange(lsPre & "00001", lsPre & "00002")
+        Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券")
+        Assert.Equal("Hi-Q健康禮券|1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
+        Assert.Equal(2, CInt(lvBHQ.Execute("SELECT COUNT(*) FROM TK_I WHERE TKNo LIKE '" & lsPre & "%' AND TKType = 'H1' AND TKPrice = 500")(0)))
+        TicketRange(lsPre & "00001", lsPre & "00002")
+        Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券使用")
+        Assert.Equal("Hi-Q健康禮券使用|-1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
+        Assert.Equal(2, CInt(lvBHQ.Execute("SELECT COUNT(*) FROM TK_I WHERE TKNo LIKE '" & lsPre & "%' AND UStoreID <> ''")(0)))
+        TicketRange(lsPre & "00001", lsPre & "00001")
+        ReplyMsg()
+        Harness.Click(Of fmTK2)("離開")
+        Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券使用")
+        Assert.Equal("票號不可使用,請檢查", mvMsgs.Single().Trim)
+        lvBHQ.Execute("DELETE FROM TK_I WHERE TKNo LIKE '" & lsPre & "%'")
+        lvBHQ.Close()
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class

@@ -13,12 +13,18 @@ Option Explicit On
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo): RMSG "TxnID,-Amount"
 '   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
 '                                added to the member: RMSG "Added,Total"
-'   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining"
+'   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining,Amount"
+'                                (one point pays 1)
+'   GETTOKEN (TAOD)              member (CTK_Request): RMSG "Token,SecretKey" made from its number
 '   REDEEM (OCBS)                request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
 '   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / TKINFO / USEGIFT / QUERYTK / 禮券銷售 / 禮券核銷
 '                                a ticket (TKNo or the first field of CTK_Request): RMSG
 '                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
-'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold
+'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold;
+'                                LNTK TKREDEEM reads the ticket from the third TKNo field; 12CM
+'                                QUERYTK answers the ticket's batch (its number) and REDEEMTK of
+'                                the batch "ItemCode@Hash@POSID@Price"; HIQT QUERYTK answers
+'                                "Name,Price,TKNo,TKNo,UseFlag" (a voucher of its own type, unused)
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
 '                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
 '   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
@@ -111,7 +117,7 @@ Public Module bmCTK
                 loVIP(lsVIP) = String.Join(",", lsM)
                 SaveState("CTK.members", loVIP)
                 If lsType = "CASHDIST" Then
-                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
+                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1) & "," & ldPts.ToString("0")
                 Else
                     lsID = "CP" & Now.ToString("yyMMddHHmmss")
                     poAns("RMSG") = lsID & "," & ldPts.ToString("0") & "," & lsM(1) & "," & lsID & "," & lsVIP
@@ -119,8 +125,23 @@ Public Module bmCTK
 
             Case "TKINFO", "QUERYTK"
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "")
+                If lsAPID = "12CM" AndAlso Not poAns.ContainsKey("CTK_RCode") Then poAns("RMSG") = poAns("TKNo")
+                If lsAPID = "HIQT" AndAlso Not poAns.ContainsKey("CTK_RCode") Then
+                    lsM = Split(poAns("RMSG"), ",")
+                    poAns("RMSG") = lsM(4) & "," & lsM(2) & "," & lsM(1) & "," & lsM(1) & ","
+                End If
             Case "REDEEMTK", "TKREDEEM"
+                If lsAPID = "LNTK" Then lsTK = (Req(poReq, "TKNo") & ",,").Split(","c)(2)
+                If lsAPID = "12CM" Then lsTK = lsR(0)
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                If lsAPID = "12CM" AndAlso Not poAns.ContainsKey("CTK_RCode") Then
+                    lsM = Split(poAns("RMSG"), ",")
+                    poAns("RMSG") = lsM(0) & "@" & HashOf(lsM(1)).ToString("x8") & "@" & Req(poReq, "POSID") & "@" & lsM(2)
+                End If
+            Case "GETTOKEN"
+                lsM = Member(loVIP, lsR(0), False)
+                If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsR(0)) : Exit Sub
+                poAns("RMSG") = "TK" & HashOf(lsR(0)).ToString("x8") & ",SK" & HashOf("SK" & lsR(0)).ToString("x8")
             Case "REFUNDTK"
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "back")
             Case "USEGIFT", "禮券核銷"
