@@ -14,6 +14,16 @@ Public Class CardPayTests
     ' Each test ends with the order screen closed, so the next one starts on a new one.
     Public Sub Dispose() Implements IDisposable.Dispose
         Harness.Forms.fmAP03.Dispose()
+        If msCardState IsNot Nothing Then File.WriteAllText(FSPath("D:\UDongle2\ICERAPI.state"), msCardState)
+    End Sub
+
+    Private msCardState As String
+
+    ' Puts a card with this balance on the EasyCard reader; Dispose puts the old one back.
+    Private Sub SetCard(ByVal piBalance As Integer)
+        Dim lsFile = FSPath("D:\UDongle2\ICERAPI.state")
+        msCardState = If(File.Exists(lsFile), File.ReadAllText(lsFile), "")
+        File.WriteAllText(lsFile, msCardState & "CardNo=1000000000000G10" & vbCrLf & "Balance=" & piBalance & vbCrLf)
     End Sub
 
     ''' <summary>Opens the order screen with one 牛肉麵 (180) and goes to the checkout panel.</summary>
@@ -118,7 +128,7 @@ Public Class CardPayTests
     ' ICERAPI) and logs the deduction in UCARDLOG2.
     <Fact>
     Public Sub EasyCardDeduct()
-        File.WriteAllText(FSPath("D:\UDongle2\ICERAPI.state"), "CardNo=1000000000000G10" & vbCrLf & "Balance=500" & vbCrLf)
+        SetCard(500)
         Dim lvForm = OpenCheck()
         PayWith(lvForm, lvForm.cmdPayAmt6)
         Assert.Equal("6", LastCheck("PayType"))
@@ -130,7 +140,7 @@ Public Class CardPayTests
     ' and the check is not saved.
     <Fact>
     Public Sub EasyCardBalanceTooLow()
-        File.WriteAllText(FSPath("D:\UDongle2\ICERAPI.state"), "CardNo=1000000000000G10" & vbCrLf & "Balance=100" & vbCrLf)
+        SetCard(100)
         Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM OCHECK"))
         Dim lvForm = OpenCheck()
         ReplyMsg()

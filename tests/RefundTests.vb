@@ -177,7 +177,7 @@ Public Class RefundTests
         Exec("insert into ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderTime, OrderUserID)" &
              " values ('G11-1', 'G11', 1, 1, 'G11麵', 1, 150, 150, '11:50', 'ADMIN')")
         Dim lvOrder = Harness.Forms.fmAP03
-        Dim lsLines As String = "", lbEnabled As Boolean = False
+        Dim lsLines As String = "", lbEnabled As Boolean = False, ldClosed As Date = Nothing
         Try
             gsTableService = "Y"
             Harness.Answer(Function(f)
@@ -195,6 +195,8 @@ Public Class RefundTests
                            End Function)
             Harness.Answer(Function(f)
                                If f IsNot lvOrder OrElse Not f.Visible OrElse Application.OpenForms.OfType(Of fmQryOrder).Any(Function(q) q.Visible) Then Return False
+                               If ldClosed = Nothing Then ldClosed = Now
+                               If Not lvOrder.Enabled AndAlso Now < ldClosed.AddSeconds(1) Then Return False
                                lbEnabled = lvOrder.Enabled
                                lvOrder.BeginInvoke(Sub() lvOrder.cmdExit.PerformClick())
                                Return True
