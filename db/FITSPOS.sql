@@ -626,6 +626,21 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (35, 6, 'PO06', '客訂單提領', '', '', 0, 0, 0),
  (35, 7, 'PO07', '轉訂單',     '', '', 0, 0, 0);
 
+-- Invoice menu items and tables (jobs 30-32): 載具輸入/統編輸入 Do_InputInvInfo, 發票重開 InvVoidSet,
+-- 問卷網址 the questionnaire QR slip; tables 預開發票 genInvoiceTxnS, 補開發票 GenInvoiceNoTxn, 補帳.
+INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
+ (312, '發票', '', '', '', '');
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
+ (312, 1, 'IV01', '載具輸入', '', '', 0, 0, 0),
+ (312, 2, 'IV02', '統編輸入', '', '', 0, 0, 0),
+ (312, 3, 'IV03', '發票重開', '', '', 0, 0, 0),
+ (312, 4, 'IV04', '問卷網址', '', '', 0, 0, 0);
+INSERT INTO TBLAREA (AreaNo, AreaName) VALUES (3, '發票');
+INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
+ (3, 1, '預開發票', '', 0, 0),
+ (3, 2, '補開發票', '', 0, 0),
+ (3, 3, '補帳', '', 0, 0);
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),
