@@ -367,6 +367,11 @@ Public Class BKInvoice
             loRS = ParamQuery(Nothing, "SELECT CheckAmt, Service, PayType FROM OCHECK WHERE CheckNo = ?", CheckNo)
             If loRS.EOF Then msErrorMsg = _T("帳單號碼錯誤", "") & ":" & CheckNo : Return False
             If Trim(INVE_SetInvAmt) <> "" Then ldSetAmt = CDec(ValFS(INVE_SetInvAmt))
+            If ldSetAmt = 0 And CDec(ValFS(loRS(0))) = 0 Then
+                ' 補開發票 (GenInvoiceNoTxn) saves the check at 0 and the typed amount as the item remark "TblName:amount".
+                Dim loRem As FitsRS = ParamQuery(Nothing, "SELECT Remark FROM ORDERI WHERE RefCheckNo = ? AND Remark LIKE '%:%'", CheckNo)
+                If Not loRem.EOF Then ldSetAmt = CDec(ValFS(Mid(NzStr(loRem(0)), InStrRev(NzStr(loRem(0)), ":") + 1)))
+            End If
             loCheck.CheckNo = CheckNo
             loCheck.PayType = NzStr(loRS(2))
             loInv.InvNo = lsInvNo

@@ -310,4 +310,107 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Queues: the next floor map picks the table psName (area 3 發票), or is left when psName is "".
+    Private Sub PickTable(ByVal psName As String)
+        Harness.Answer(Function(f)
+                           If mbDone Then Return True
+                           If TypeOf f IsNot fmTblInfo OrElse Not f.Visible Then Return False
+                           If psName = "" Then
+                               f.BeginInvoke(Sub() f.DialogResult = DialogResult.Cancel)
+                               Return True
+                           End If
+                           CType(f, fmTblInfo).tabPage.SelectedIndex = 2
+                           Dim lvButton = Harness.FindButton(f, psName)
+                           If lvButton Is Nothing Then Return False
+                           f.BeginInvoke(Sub() lvButton.PerformClick())
+                           Return True
+                       End Function)
+    End Sub
+
+    ' The rows the special tables leave are taken away again.
+    Private Sub UndoTable(ByVal psName As String)
+        mvUndo.Add("DELETE FROM ORDERI WHERE TblName = '" & psName & "'")
+        mvUndo.Add("DELETE FROM ORDERH WHERE TblName = '" & psName & "'")
+        mvUndo.Add("UPDATE TBLINFO SET SeqCount = 0 WHERE TblName = '" & psName & "'")
+    End Sub
+
+    ' Job 31, table 預開發票: one item is sold and invoiced at once (OCHECK, ORDERH, ORDERI, INVOICE).
+    <Fact>
+    Public Sub PreIssuedInvoice()
+        PaperSettings()
+        UndoTable("預開發票")
+        Dim lvForm = Order()
+        PickTable("預開發票")
+        lvForm.cmdTbl.PerformClick()
+        Assert.Equal("預開發票", lvForm.cmdTbl.Text)
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        Reply(Of frmSure)("是")
+        PickTable("")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.StartsWith("請確認要預開1張發票," & vbCrLf & "品項: 排骨飯", mvMsgs(0))
+        Dim lsCheckNo = LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|150.00|150.00", LastCheck("CheckNo, CheckAmt, CashAmt"))
+        Assert.Equal("排骨飯|150.00|補單", Harness.Scalar("SELECT concat_ws('|', ItemName, Amt, KPort) FROM ORDERI WHERE RefCheckNo = '" & lsCheckNo & "'"))
+        Assert.Equal(lsCheckNo & "|150.00", Harness.Scalar("SELECT concat_ws('|', CheckNo, InvAmt) FROM INVOICE WHERE InvNo = 'ZX00000001'"))
+        Assert.Contains("總計 150", Printed("INV_LPT6_ZX00000001_*"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 31, table 預開發票: more than one item gets the code's message.
+    <Fact>
+    Public Sub PreIssuedInvoiceOneItemOnly()
+        Dim lvForm = Order()
+        PickTable("預開發票")
+        lvForm.cmdTbl.PerformClick()
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.Equal("預開發票只能點選單一品項.. ", mvMsgs(0))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 31, table 補開發票 on the floor map (table service): an invoice for a typed tax ID and amount.
+    <Fact>
+    Public Sub BackDatedInvoiceFromFloorMap()
+        PaperSettings()
+        UndoTable("補開發票")
+        gsTableService = "Y"
+        Dim lvMap = Harness.Forms.fmTblInfo
+        Try
+            lvMap.Show()
+            lvMap.tabPage.SelectedIndex = 2
+            Application.DoEvents()
+            Type("12345675")
+            Type("500")
+            Harness.FindButton(lvMap, "補開發票").PerformClick()
+            Dim lsCheckNo = LastCheck("CheckNo")
+            Assert.Equal("補開發票:500", Harness.Scalar("SELECT Remark FROM ORDERI WHERE RefCheckNo = '" & lsCheckNo & "'"))
+            Assert.Equal(lsCheckNo & "|12345675|500.00", Harness.Scalar("SELECT concat_ws('|', CheckNo, BNo, InvAmt) FROM INVOICE WHERE InvNo = 'ZX00000001'"))
+            Assert.Contains("總計 500", Printed("INV_LPT6_ZX00000001_*"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvMap.Dispose()
+        End Try
+    End Sub
+
+    ' Job 31, table 補開發票: a tax ID that is not 8 digits gets the code's message.
+    <Fact>
+    Public Sub BackDatedInvoiceShortTaxId()
+        gsTableService = "Y"
+        Dim lvMap = Harness.Forms.fmTblInfo
+        Try
+            lvMap.Show()
+            lvMap.tabPage.SelectedIndex = 2
+            Application.DoEvents()
+            Type("1234")
+            Reply(Of frmMsg)("確定")
+            Harness.FindButton(lvMap, "補開發票").PerformClick()
+            Assert.Equal("客戶統編必需輸入8碼 ", mvMsgs(1))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvMap.Dispose()
+        End Try
+    End Sub
+
 End Class
