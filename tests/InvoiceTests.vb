@@ -413,4 +413,82 @@ Public Class InvoiceTests
         End Try
     End Sub
 
+    ' Job 31, table 補帳: a bill of an earlier day is saved under that date with its own number (..AB0001).
+    <Fact>
+    Public Sub LateBillEntry()
+        UndoTable("補帳")
+        Dim lsDay = Format(CDate(gOPDate).AddDays(-1), "yyyy/MM/dd")
+        Dim lvForm = Order()
+        PickTable("補帳")
+        lvForm.cmdTbl.PerformClick()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Reply(Of frmDate)("OK", Sub(f) f.calDate.SetDate(CDate(lsDay)))
+        Reply(Of frmCombo)("OK")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Dim lsCheckNo = Harness.Scalar("SELECT CheckNo FROM ORDERH WHERE TblName = '補帳'") & ""
+        Assert.Matches("^" & Format(CDate(lsDay), "yyMMdd") & "AB\d{4}$", lsCheckNo)
+        Assert.Equal(lsDay & "|180.00", Harness.Scalar("SELECT concat_ws('|', to_char(CheckDate, 'YYYY/MM/DD'), CheckAmt) FROM OCHECK WHERE CheckNo = '" & lsCheckNo & "'"))
+        Assert.Equal("補帳|" & lsDay, Harness.Scalar("SELECT concat_ws('|', Remark, to_char(OPDate, 'YYYY/MM/DD')) FROM ORDERH WHERE CheckNo = '" & lsCheckNo & "'"))
+        Assert.Equal("補帳完成後,請到[帳務查詢]作業中執行[重轉DD檔] ", mvMsgs.Last)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 31, table 補帳: a date that is not before the business day gets the code's message.
+    <Fact>
+    Public Sub LateBillEntryNeedsAnEarlierDay()
+        UndoTable("補帳")
+        Dim lvForm = Order()
+        PickTable("補帳")
+        lvForm.cmdTbl.PerformClick()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Reply(Of frmDate)("OK", Sub(f) f.calDate.SetDate(CDate(gOPDate)))
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Assert.Equal("補帳日期錯誤 ", mvMsgs(1))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 31, menu item 發票重開: the invoice of a paid bill is voided and its items come back for a
+    ' new invoice; 收款 issues the next number for them.
+    <Fact>
+    Public Sub InvoiceReissued()
+        PaperSettings()
+        Dim lvForm = Order("牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Type("")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Dim lsFirst = LastCheck("CheckNo")
+        Harness.ClickButton(lvForm.pnlMenu, "發票")
+        Type("ZX00000001")
+        Reply(Of frmSure)("是")
+        Harness.ClickButton(lvForm.pnlMenu, "發票重開")
+        Assert.Equal("X", Harness.Scalar("SELECT DelMark FROM INVOICE WHERE InvNo = 'ZX00000001'"))
+        Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+        Assert.Equal(Drawing.Color.Coral, lvForm.lblTitle.BackColor)
+        lvForm.cmdShowCheck.PerformClick()
+        Type("")
+        Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Assert.Contains("發票號碼:ZX00000001", mvMsgs(3))
+        Assert.Equal("180.00", Harness.Scalar("SELECT InvAmt FROM INVOICE WHERE InvNo = 'ZX00000002'") & "")
+        Assert.Contains("總計 180", Printed("INV_LPT6_ZX00000002_*"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 31, 發票重開: a number that is not 10 characters gets the code's message.
+    <Fact>
+    Public Sub InvoiceReissueNeedsTenCharacters()
+        Dim lvForm = Order()
+        Harness.ClickButton(lvForm.pnlMenu, "發票")
+        Type("ZX1")
+        Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "發票重開")
+        Assert.Equal("輸入號碼錯誤:ZX1 ", mvMsgs(1))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
