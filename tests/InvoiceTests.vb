@@ -491,4 +491,70 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Opens the order screen modally (POSOrder, table service) on the sent order G12T-1 (牛肉麵 x 2)
+    ' and runs pvSteps on it; the screen is left afterwards.
+    Private Sub OnTable(ByVal pvSteps As Action(Of fmAP03))
+        gsTableService = "Y"
+        UndoTable("G12T")
+        mvUndo.Add("DELETE FROM TBLINFO WHERE TblName = 'G12T'")
+        goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, SeqCount) VALUES (3, 9, 'G12T', 1)")
+        goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, AreaNo, TblNo, OrderAmt, CustTotal, OrderDate) VALUES ('G12T-1', 'G12T', 1, 3, 9, 360, 2, current_date)")
+        goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderDate, OrderTime, DelMark) VALUES ('G12T-1', 'G12T', 1, 1, '牛肉麵', 2, 180, 360, current_date, '12:00', '')")
+        Dim lvForm = Harness.Forms.fmAP03
+        Harness.Answer(Function(f)
+                           If mbDone Then Return True
+                           If f IsNot lvForm OrElse Not f.Visible Then Return False
+                           f.BeginInvoke(Sub()
+                                             pvSteps(lvForm)
+                                             lvForm.DialogResult = DialogResult.Cancel
+                                         End Sub)
+                           Return True
+                       End Function)
+        lvForm.POSOrder("3", "9", "G12T", 1)
+    End Sub
+
+    ' Job 32 (table service): 印帳單 prints the bill of the open table before it is paid.
+    <Fact>
+    Public Sub BillPrintedBeforePaying()
+        Setting("AP7", "KP", "BillPrinter", "TM88")
+        Dim lbVisible As Boolean
+        OnTable(Sub(f)
+                    f.cmdShowCheck.PerformClick()
+                    lbVisible = f.cmdPrintCheck.Visible
+                    f.cmdPrintCheck.PerformClick()
+                End Sub)
+        Assert.True(lbVisible)
+        Dim lsCheckNo = Harness.Scalar("SELECT CheckNo FROM ORDERH WHERE OrderPID = 'G12T-1'") & ""
+        Assert.Equal("360.00|", Harness.Scalar("SELECT concat_ws('|', CheckAmt, BillTime) FROM OCHECK WHERE CheckNo = '" & lsCheckNo & "'"))
+        Dim lsBill = IO.Directory.GetFiles(gPrintDir).Select(Function(x) IO.File.ReadAllText(x)).LastOrDefault(Function(x) x.Contains(lsCheckNo))
+        Assert.Contains("牛肉麵", lsBill)
+        Assert.Contains("360", lsBill)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 32: menu item 問卷網址 prints the questionnaire QR of the open table.
+    <Fact>
+    Public Sub QuestionnaireQrPrinted()
+        Setting("AP7", "KP", "BillPrinter", "TM88")
+        Dim ldStart = Now.AddSeconds(-1)
+        OnTable(Sub(f)
+                    Harness.ClickButton(f.pnlMenu, "發票")
+                    Harness.ClickButton(f.pnlMenu, "問卷網址")
+                End Sub)
+        Dim lsSlip = IO.Directory.GetFiles(gPrintDir).Where(Function(x) IO.File.GetLastWriteTime(x) > ldStart).Select(Function(x) IO.File.ReadAllText(x)).LastOrDefault(Function(x) x.Contains("問卷網址"))
+        Assert.Contains("桌號:G12T-1", lsSlip)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 32: 問卷網址 with no table open gets the code's message.
+    <Fact>
+    Public Sub QuestionnaireNeedsATable()
+        Dim lvForm = Order()
+        Harness.ClickButton(lvForm.pnlMenu, "發票")
+        Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "問卷網址")
+        Assert.Equal("請先開桌 ", mvMsgs(0))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
