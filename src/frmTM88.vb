@@ -98,7 +98,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
         Do While Not lrs.EOF
             AddItem(ItemText(lrs), lrs("Qty"), lrs("Amt"), pbAmt)
             If lrs("Remark") & "" <> "" Then AddLine("  *" & lrs("Remark"))
-            If lrs("DelMark") & "" = "" Then
+            If lrs("DelMark") & "" <> "X" Then
                 ldQty = ldQty + ValNum(lrs("Qty"))
                 ldAmt = ldAmt + ValNum(lrs("Amt"))
             End If
@@ -146,7 +146,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintToGo") : Resume L0
         AddLR(bmBase._T("單號:", "") & psCheckNo, bmBase._T("客數:", "") & lrs("CustTotal"))
         AddLR(bmBase._T("日期:", "") & DateText(lrs("CheckDate")) & " " & lrs("BillTime"), bmBase._T("服務員:", "") & lrs("ServID"))
         AddRule()
-        lrsI = Query("SELECT ItemName, PriceCap, Qty, Amt, Remark, ServType, DelMark FROM ORDERI WHERE RefCheckNo = ? AND (DelMark IS NULL OR DelMark = '') ORDER BY RNo", psCheckNo)
+        lrsI = Query("SELECT ItemName, PriceCap, Qty, Amt, Remark, ServType, DelMark FROM ORDERI WHERE RefCheckNo = ? AND COALESCE(DelMark, '') <> 'X' ORDER BY RNo", psCheckNo)
         Do While Not lrsI.EOF
             AddItem(ItemText(lrsI), lrsI("Qty"), lrsI("Amt"), pbPay)
             If lrsI("Remark") & "" <> "" Then AddLine("  *" & lrsI("Remark"))
@@ -365,7 +365,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.SCLink_PrintQRCode") : Resume L0
         If prs("PriceCap") & "" <> "" Then ItemText = ItemText & "(" & prs("PriceCap") & ")"
         If prs.FieldCount > 5 Then
             If prs("ServType") & "" <> "" Then ItemText = ItemText & "[" & prs("ServType") & "]"
-            If prs("DelMark") & "" <> "" Then ItemText = bmBase._T("(刪)", "") & ItemText
+            If prs("DelMark") & "" = "X" Then ItemText = bmBase._T("(刪)", "") & ItemText
         End If
     End Function
 
