@@ -95,13 +95,13 @@ L1:     Call bmBase.ErrorProc("fmAPLogin.ShowLogin") : Resume L0
         gUserPwd = loRS("Pwd") & ""
         bmBase.WriteLog("fmAPLogin: " & bmBase.gUserID & " logged in")
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
 L0:     Exit Sub
 L1:     Call bmBase.ErrorProc("fmAPLogin.cmdOK_Click") : Resume L0
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

@@ -41,7 +41,7 @@ L1:     Call bmBase.ErrorProc("fmAPMenu.ShowForm") : Resume L0
     End Sub
 
     Private Sub cmdOrder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOrder.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub cmdQuery_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdQuery.Click

@@ -158,7 +158,7 @@ L1:     Call bmBase.ErrorProc("fmChangeTBL.ShowChgTbl") : Resume L0
             NEW_ORDERPID = lsNewPID
         End If
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
 L0:     On Error Resume Next
         If lbTrans Then FitsDB.goFC.RollbackTrans()
         Exit Sub
@@ -167,6 +167,6 @@ L1:     Call bmBase.ErrorProc("fmChangeTBL.cmdOK_Click") : Resume L0
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExit.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

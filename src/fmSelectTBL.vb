@@ -74,11 +74,11 @@ L1:     Call bmBase.ErrorProc("fmSelectTBL.ShowSelect") : Resume L0
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click, lvList.DoubleClick
         If lvList.SelectedItems.Count = 0 Then Exit Sub
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExit.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

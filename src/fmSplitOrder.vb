@@ -113,7 +113,7 @@ L1:     Call bmBase.ErrorProc("fmSplitOrder.ShowForm") : Resume L0
         lsMsg = msOrderPID & "=>" & lsNewPID & " (" & lstItem.CheckedIndices.Count & ")"
         bmADODB.WriteAPLog(App.EXEName, bmBase._T("拆單", ""), lsMsg)
         frmMsg.ShowMsg(bmBase._T("已拆到", "") & ": " & lsNewPID, "", False)
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
 L0:     On Error Resume Next
         If lbTrans Then FitsDB.goFC.RollbackTrans()
         Exit Sub
@@ -121,6 +121,6 @@ L1:     Call bmBase.ErrorProc("fmSplitOrder.cmdOK_Click") : Resume L0
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExit.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

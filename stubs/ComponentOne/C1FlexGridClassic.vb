@@ -631,7 +631,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         Private Sub FixRowCol()
             Dim liRow As Integer = miRow
             Dim liCol As Integer = miCol
-            If liRow >= mlRows.Count Then liRow = If(mlRows.Count > miFixedRows, mlRows.Count - 1, -1)
+            If liRow >= mlRows.Count Then liRow = mlRows.Count - 1
             If liCol >= mlCols.Count Then liCol = If(mlCols.Count > miFixedCols, mlCols.Count - 1, -1)
             UpdateScroll()
             Invalidate()
