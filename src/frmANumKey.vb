@@ -128,11 +128,11 @@ L1:     Call bmBase.ErrorProc("frmANumKey.Input") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

@@ -222,17 +222,17 @@ L1:     Call bmBase.ErrorProc("frmSelect.ShowList") : Resume L0
     Private Sub dgList_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgList.CellDoubleClick
         If e.RowIndex >= 0 And cmdOK.Visible Then
             mbOK = True
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class

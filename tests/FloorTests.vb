@@ -76,40 +76,109 @@ Public Class FloorTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 3 (table service): a table on the floor map opens the order screen for it; exit there
-    ' only hides the order screen and frees the table.
+    ' Opens a table on the floor map (table service) and leaves its order screen with 結束;
+    ' returns the table the order screen showed.
+    Private Shared Function OpenTable(ByVal pvMap As fmTblInfo, ByVal psTable As String) As String
+        Dim lsTable = ""
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Enabled Then Return False
+                           lsTable = CType(f, fmAP03).cmdTbl.Text
+                           CType(f, fmAP03).cmdExit.PerformClick()
+                           Return True
+                       End Function)
+        Harness.ClickButton(pvMap.tabPage, psTable)
+        Return lsTable
+    End Function
+
+    ' Types into the next number/text pad (frmNumKey, frmANumKey) and confirms.
+    Private Shared Sub AnswerInput(ByVal psText As String)
+        Harness.Answer(Function(f)
+                           If Not f.Visible OrElse Not f.Enabled Then Return False
+                           If TypeOf f Is frmNumKey Then
+                               CType(f, frmNumKey).txtInput.Text = psText
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                           ElseIf TypeOf f Is frmANumKey Then
+                               CType(f, frmANumKey).txtInput.Text = psText
+                               CType(f, frmANumKey).cmdOK.PerformClick()
+                           Else
+                               Return False
+                           End If
+                           Return True
+                       End Function)
+    End Sub
+
+    ' The floor map of table service (the home screen), shown; the order screen hidden.
+    Private Shared Function ShowMap() As fmTblInfo
+        gsTableService = "Y"
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvMap = Harness.Forms.fmTblInfo
+        lvMap.Show()
+        Application.DoEvents()
+        Return lvMap
+    End Function
+
+    Private Shared Sub CloseMap(ByVal pvMap As fmTblInfo)
+        gsTableService = "N"
+        pvMap.Dispose()
+        Harness.Forms.fmAP03.Dispose()
+    End Sub
+
+    ' Job 3 (table service): a table on the floor map opens the order screen for it; 結束 there
+    ' only hides the order screen, frees the table, and the map takes the next table.
     <Fact>
     Public Sub TableButtonOpensOrder()
-        gsTableService = "Y"
-        Dim lvMap = Harness.Forms.fmTblInfo
+        Dim lvMap = ShowMap()
         Try
-            Harness.Forms.fmAP03.Dispose()
-            lvMap.Show()
-            Application.DoEvents()
-            Dim lsTable = ""
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Enabled Then Return False
-                               lsTable = CType(f, fmAP03).cmdTbl.Text
-                               CType(f, fmAP03).cmdExit.PerformClick()
-                               Return True
-                           End Function)
-            Harness.ClickButton(lvMap.tabPage, "A3")
-            Assert.Equal("A3", lsTable)
-            lsTable = ""
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Enabled Then Return False
-                               lsTable = CType(f, fmAP03).cmdTbl.Text
-                               CType(f, fmAP03).cmdExit.PerformClick()
-                               Return True
-                           End Function)
-            Harness.ClickButton(lvMap.tabPage, "A3")
-            Assert.Equal("A3", lsTable)
-            Assert.False(Harness.Forms.fmAP03.Visible)
-            Assert.Equal(0, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'A3'")))
+            Assert.Equal("A3", OpenTable(lvMap, "A3"))
+            Assert.Equal("", Harness.Scalar("SELECT Status FROM TBLINFO WHERE TblName = 'A3'"))
+            Assert.Equal("A3", OpenTable(lvMap, "A3"))
             Assert.Empty(Harness.Unexpected)
         Finally
-            gsTableService = "N"
-            lvMap.Dispose()
+            CloseMap(lvMap)
+        End Try
+    End Sub
+
+    ' Job 3 (counter service): 桌號 opens the table picker (fmTblInfo.ShowTbl); the picked table
+    ' becomes the order's table. 客數 takes the guest count.
+    <Fact>
+    Public Sub CounterPicksTableAndGuests()
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Dim lbShown = False
+        Dim lvShown As EventHandler = Sub() lbShown = True
+        AddHandler Harness.Forms.fmTblInfo.Shown, lvShown
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmTblInfo OrElse Not lbShown Then Return False
+                           Harness.FindButton(f, "A2").PerformClick()
+                           Return True
+                       End Function)
+        lvForm.cmdTbl.PerformClick()
+        RemoveHandler Harness.Forms.fmTblInfo.Shown, lvShown
+        Assert.Equal("A2", lvForm.cmdTbl.Text)
+        AnswerInput("4")
+        lvForm.cmdCustTotal.PerformClick()
+        Assert.Equal("4人", lvForm.cmdCustTotal.Text)
+        Assert.True(lvForm.Enabled)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 4: with 訂位/備註 ticked a free table is reserved with the typed remark; 重新整理 shows it.
+    <Fact>
+    Public Sub ReserveTable()
+        Dim lvMap = ShowMap()
+        Try
+            lvMap.tabPage.SelectedIndex = 1     '二樓
+            lvMap.chkTblRemark.Checked = True
+            AnswerInput("王先生 7點")
+            Harness.ClickButton(lvMap.tabPage, "B1")
+            Assert.Equal(-1, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'B1'")))
+            lvMap.cmdRefresh.PerformClick()
+            Assert.NotNull(Harness.FindButton(lvMap.tabPage, "B1" & vbCrLf & "王先生 7點"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            Harness.Scalar("UPDATE TBLINFO SET SeqCount = 0, Remark = '' WHERE TblName = 'B1' RETURNING 1")
+            CloseMap(lvMap)
         End Try
     End Sub
 

@@ -42,6 +42,7 @@ Namespace C1.Win.C1Command
         ' Every page in designer order, hidden ones included.
         Private ReadOnly mlPages As New List(Of C1DockingTabPage)
         Private mbHiding As Boolean
+        Private mbMoved As Boolean
 
         Public Event SelectedIndexChanging(ByVal sender As Object, ByVal e As SelectedIndexChangingEventArgs)
         Public Event SelectedTabChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -74,6 +75,7 @@ Namespace C1.Win.C1Command
                     MyBase.SelectedIndex = -1
                 ElseIf mlPages(value).TabVisible Then
                     MyBase.SelectedTab = mlPages(value)
+                    If mbMoved Then OnSelectedIndexChanged(EventArgs.Empty)
                 End If
             End Set
         End Property
@@ -137,6 +139,10 @@ Namespace C1.Win.C1Command
         End Sub
 
         Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+            ' Hiding or showing pages moves the selection without telling the handlers; the next
+            ' SelectedIndex does.
+            If mbHiding Then mbMoved = True : Exit Sub
+            mbMoved = False
             MyBase.OnSelectedIndexChanged(e)
             RaiseEvent SelectedTabChanged(Me, EventArgs.Empty)
         End Sub
