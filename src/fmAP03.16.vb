@@ -147,7 +147,6 @@ EH:
             fgTmp.Focus()
             ' With table service the form is only hidden, not closed, after the table and work
             ' data are cleared.
-            Me.DialogResult = DialogResult.Cancel   'Mono: ends POSOrder's dialog so the floor map is enabled again
             Me.Hide()
         Else
             msg = _T("確定要離開嗎?", "")

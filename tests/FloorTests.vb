@@ -111,6 +111,7 @@ Public Class FloorTests
     Private Shared Function ShowMap() As fmTblInfo
         gsTableService = "Y"
         Harness.Forms.fmAP03.Dispose()
+        SetTableServiceForms()
         Dim lvMap = Harness.Forms.fmTblInfo
         lvMap.Show()
         Application.DoEvents()
@@ -179,6 +180,115 @@ Public Class FloorTests
         Finally
             Harness.Scalar("UPDATE TBLINFO SET SeqCount = 0, Remark = '' WHERE TblName = 'B1' RETURNING 1")
             CloseMap(lvMap)
+        End Try
+    End Sub
+
+    ' Tables F1 and F2 (area 2) with the open sittings F1-1 (牛肉麵 180) and F2-1 (紅茶 50).
+    Private Shared Sub SeedSittings()
+        DropSittings()
+        goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, SeqCount) VALUES (2, 11, 'F1', 1), (2, 12, 'F2', 1)")
+        goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, AreaNo, TblNo, CustTotal, OrderAmt) VALUES ('F1-1', 'F1', 1, 2, 11, 2, 180), ('F2-1', 'F2', 1, 2, 12, 1, 50)")
+        goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt) VALUES ('F1-1', 'F1', 1, 1, '牛肉麵', 1, 180, 180), ('F1-1', 'F1', 1, 1, '炒青菜', 1, 80, 80), ('F2-1', 'F2', 1, 2, '紅茶', 1, 50, 50)")
+        goFC.Execute("UPDATE ORDERH SET OrderAmt = 260 WHERE OrderPID = 'F1-1'")
+    End Sub
+
+    Private Shared Sub DropSittings()
+        goFC.Execute("DELETE FROM OCHECK WHERE CheckNo IN (SELECT CheckNo FROM ORDERH WHERE TblName IN ('F1', 'F2'))")
+        goFC.Execute("DELETE FROM ORDERI WHERE TblName IN ('F1', 'F2')")
+        goFC.Execute("DELETE FROM ORDERH WHERE TblName IN ('F1', 'F2')")
+        goFC.Execute("DELETE FROM TBLINFO WHERE TblName IN ('F1', 'F2')")
+    End Sub
+
+    ' Opens table F1 on the floor map and runs pvDo on its order screen once it is up; pvAnswers
+    ' queues the answers to the dialogs that pvDo opens.
+    Private Shared Sub OnTableF1(ByVal pvMap As fmTblInfo, ByVal pvDo As Action(Of fmAP03), ByVal pvAnswers As Action)
+        pvMap.tabPage.SelectedIndex = 1     '二樓
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Enabled Then Return False
+                           f.BeginInvoke(New Action(Sub() pvDo(CType(f, fmAP03))))
+                           Return True
+                       End Function)
+        pvAnswers()
+        pvMap.tabPage.SelectedTab.Controls.OfType(Of Button).First(Function(b) CType(b.Tag, TBLINFO).TblName = "F1").PerformClick()
+    End Sub
+
+    ' Job 5: 換桌 moves sitting F1-1 to the free table A4 (fmChangeTBL).
+    <Fact>
+    Public Sub ChangeTableMovesSitting()
+        SeedSittings()
+        Dim lvMap = ShowMap()
+        Try
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmChangeTBL OrElse Not f.Visible Then Return False
+                               Dim lvChg = CType(f, fmChangeTBL)
+                               lvChg.lstFrom.SelectedIndex = lvChg.lstFrom.FindString("F1-1")
+                               lvChg.lstTo.SelectedIndex = lvChg.lstTo.FindStringExact("F2")
+                               f.BeginInvoke(New Action(AddressOf lvChg.cmdOK.PerformClick))
+                               Return True
+                           End Function)
+            Harness.Click(Of frmSure)("是")
+            lvMap.cmdChgTable.PerformClick()
+            Assert.Equal(2, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE OrderPID = 'F2-2' AND TblName = 'F2'")))
+            Assert.Equal("0 2", Harness.Scalar("SELECT string_agg(SeqCount::text, ' ' ORDER BY TblName) FROM TBLINFO WHERE TblName IN ('F1', 'F2')"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            CloseMap(lvMap)
+            DropSittings()
+        End Try
+    End Sub
+
+    ' Job 6: 併桌結帳 moves the balance of F1-1 to F2-1 (fmSelectTBL) and frees F1.
+    <Fact>
+    Public Sub JoinCheckMovesBalance()
+        SeedSittings()
+        Dim lvMap = ShowMap()
+        Try
+            OnTableF1(lvMap, Sub(pvForm)
+                                 pvForm.cmdShowCheck.PerformClick()      '結帳 opens the checkout panel
+                                 pvForm.cmdJoinCheck.PerformClick()
+                             End Sub,
+                      Sub()
+                          Harness.Answer(Function(f)
+                                             If TypeOf f IsNot fmSelectTBL OrElse Not f.Visible Then Return False
+                                             CType(f, fmSelectTBL).lvList.FindItemWithText("F2-1").Selected = True
+                                             CType(f, fmSelectTBL).cmdOK.PerformClick()
+                                             Return True
+                                         End Function)
+                          Harness.Click(Of frmMsg)("確定")
+                      End Sub)
+            Assert.Equal(310D, CDec(Harness.Scalar("SELECT OrderAmt FROM ORDERH WHERE OrderPID = 'F2-1'")))
+            Assert.Equal(0D, CDec(Harness.Scalar("SELECT OrderAmt FROM ORDERH WHERE OrderPID = 'F1-1'")))
+            Assert.Equal(0, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'F1'")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            CloseMap(lvMap)
+            DropSittings()
+        End Try
+    End Sub
+
+    ' Job 7: 拆單 moves the ticked line of F1-1 to the new sitting F1-2 (fmSplitOrder).
+    <Fact>
+    Public Sub SplitOrderMovesLine()
+        SeedSittings()
+        Dim lvMap = ShowMap()
+        Try
+            OnTableF1(lvMap, Sub(pvForm) pvForm.cmdSplitOrder.PerformClick(),
+                      Sub()
+                          Harness.Answer(Function(f)
+                                             If TypeOf f IsNot fmSplitOrder OrElse Not f.Visible Then Return False
+                                             CType(f, fmSplitOrder).lstItem.SetItemChecked(1, True)
+                                             f.BeginInvoke(New Action(AddressOf CType(f, fmSplitOrder).cmdOK.PerformClick))
+                                             Return True
+                                         End Function)
+                          Harness.Click(Of frmMsg)("確定")
+                      End Sub)
+            Assert.Equal("炒青菜", Harness.Scalar("SELECT ItemName FROM ORDERI WHERE OrderPID = 'F1-2'"))
+            Assert.Equal("180.00 80.00", Harness.Scalar("SELECT string_agg(OrderAmt::text, ' ' ORDER BY OrderPID) FROM ORDERH WHERE TblName = 'F1'"))
+            Assert.Equal(2, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'F1'")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            CloseMap(lvMap)
+            DropSittings()
         End Try
     End Sub
 
