@@ -292,4 +292,50 @@ Public Class FloorTests
         End Try
     End Sub
 
+    ' Job 7: 拆帳 splits the balance of F1-1 (260) in two: the new sitting F1-2 takes 130.
+    <Fact>
+    Public Sub SplitCheckInTwo()
+        SeedSittings()
+        Dim lvMap = ShowMap()
+        Try
+            OnTableF1(lvMap, Sub(pvForm)
+                                 pvForm.cmdShowCheck.PerformClick()
+                                 pvForm.cmdSplitCheck.PerformClick()
+                             End Sub,
+                      Sub()
+                          AnswerInput("2")
+                          Harness.Click(Of fmSlipInvoice)("確定拆帳")
+                          Harness.Click(Of frmMsg)("確定")
+                      End Sub)
+            Assert.Equal("130.00 130.00", Harness.Scalar("SELECT string_agg(OrderAmt::text, ' ' ORDER BY OrderPID) FROM ORDERH WHERE TblName = 'F1'"))
+            Assert.Equal(2, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'F1'")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            CloseMap(lvMap)
+            DropSittings()
+        End Try
+    End Sub
+
+    ' Job 7: a FuncA button captioned 拆單 splits one unit of the picked line into a line of its own.
+    <Fact>
+    Public Sub FuncSplitItemTakesOneUnit()
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = '拆單' WHERE ParamID = 'FuncA'")
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvForm = Harness.Forms.fmAP03
+        Try
+            lvForm.Show()
+            Application.DoEvents()
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            lvForm.fgTmp.Row = 1
+            lvForm.cmdQtyAdd.PerformClick()
+            lvForm.fgTmp.Row = 1
+            lvForm.cmdFuncA.PerformClick()
+            Assert.Equal("牛肉麵 1 牛肉麵 1", lvForm.fgTmp(1, 1) & " " & lvForm.fgTmp(1, 3) & " " & lvForm.fgTmp(2, 1) & " " & lvForm.fgTmp(2, 3))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
+            lvForm.Dispose()
+        End Try
+    End Sub
+
 End Class
