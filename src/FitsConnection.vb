@@ -90,6 +90,9 @@ Public Class FitsConnection
         Dim lsNames() As String
         Dim llRows As New List(Of Object())
         Dim lvRow() As Object
+        ' SQL Server's "SELECT TOP n ..." is "SELECT ... LIMIT n" here.
+        Dim loTop = System.Text.RegularExpressions.Regex.Match(psSQL, "^\s*SELECT\s+TOP\s+(\d+)\s", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If loTop.Success Then psSQL = "SELECT " & psSQL.Substring(loTop.Length) & " LIMIT " & loTop.Groups(1).Value
         Using loCmd As New OdbcCommand(psSQL, moCn)
             loCmd.Transaction = moTrans
             If plValues IsNot Nothing Then

@@ -369,7 +369,7 @@ EH:
 
         If FileExists(msRunMsgFile) Then
             If viRunMsg = 0 Then
-                msRunMsg = My.Computer.FileSystem.ReadAllText(msRunMsgFile, System.Text.Encoding.Default)
+                msRunMsg = My.Computer.FileSystem.ReadAllText(FSPath(msRunMsgFile), System.Text.Encoding.Default)
                 If Not msRunMsg = "" Then
                     ' The five trailing spaces leave a gap before the text repeats, and the label
                     ' starts blank so the text scrolls in from the right.

@@ -114,7 +114,7 @@ Partial Public Class fmTblInfo
 
         If iCount = 0 Then
             If FileExists(msRunMsgFile) Then
-                msRunMsg = My.Computer.FileSystem.ReadAllText(msRunMsgFile, System.Text.Encoding.Default)
+                msRunMsg = My.Computer.FileSystem.ReadAllText(FSPath(msRunMsgFile), System.Text.Encoding.Default)
             End If
             If msRunMsg <> "" Then
                 ' The five trailing spaces leave a gap before the message repeats. The label is

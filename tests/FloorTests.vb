@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Reflection
 Imports Xunit
 
@@ -335,6 +336,77 @@ Public Class FloorTests
         Finally
             goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
             lvForm.Dispose()
+        End Try
+    End Sub
+
+    Private Shared Sub SetParam(ByVal psID As String, ByVal psValue As String)
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = '" & psValue & "' WHERE ParamID = '" & psID & "'")
+    End Sub
+
+    ' Job 2: the order screen's timer takes a new business date from xxPARAM, shows 訂單 for an
+    ' open pre-order, counts the held pre-orders on 預點單 and scrolls the notice of RunMsg.txt.
+    <Fact>
+    Public Sub OrderTimerSyncsAndAlerts()
+        Dim lsOPDate = gOPDate, lsNoByDate = gvNoByDate
+        Dim lsNewDate = Format(CDate(gOPDate).AddDays(1), "yyyy/MM/dd")
+        Dim lsMsgFile = FSPath(App.Path & "\..\DAT\RunMsg.txt")
+        Dim lsNotice = "今日公休提早打烊, 請於八點前結帳, 謝謝大家的配合"
+        SetParam("ShowMPOStatus", "Y")
+        SetParam("TblHold", "P")
+        Dim lsShip = Format(CDate(lsNewDate), "yyyy-MM-dd")     'the form the timer's queries compare ShipDate with (QuotDate)
+        goFC.Execute("INSERT INTO PO_H (OrderNo, OrderType, Status, ShipDate) VALUES ('G1PO1', 'ND', '新訂單', '" & lsShip & "'), ('G1HP1', 'HP', '', '" & lsShip & "')")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsMsgFile))
+        IO.File.WriteAllText(lsMsgFile, lsNotice)
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvForm = Harness.Forms.fmAP03
+        Try
+            lvForm.Show()
+            Application.DoEvents()
+            SetParam("OPDate", lsNewDate)
+            For liTick As Integer = 1 To 11
+                Raise(lvForm.Timer1, "OnTick")
+            Next
+            Assert.Equal(lsNewDate, lvForm.lblDate.Text)
+            Assert.True(lvForm.cmdPOQuery.Visible)
+            Assert.Equal("預點單(1)", lvForm.cmdHold.Text)
+            Assert.Contains("請於八點前結帳", lvForm.lblMsg.Text)      'the notice scrolls through the 50 wide message line
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            SetParam("OPDate", lsOPDate)
+            SetParam("ShowMPOStatus", "N")
+            SetParam("TblHold", "")
+            gOPDate = lsOPDate : gvNoByDate = lsNoByDate
+            goFC.Execute("DELETE FROM PO_H WHERE OrderNo IN ('G1PO1', 'G1HP1')")
+            IO.File.Delete(lsMsgFile)
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 2: while the day's KP_ERR file exists the floor map's timer turns the title red, and the
+    ' title opens the file.
+    <Fact>
+    Public Sub KitchenErrorTurnsTitleRed()
+        Dim lsFile = FSPath(gBK35EXEPATH & "\KP_ERR_" & gvNoByDate & ".TXT")
+        IO.File.WriteAllText(lsFile, "KP1 列印失敗 A1 牛肉麵")
+        Dim lvMap = ShowMap()
+        Try
+            For liTick As Integer = 1 To 20
+                Raise(lvMap.Timer1, "OnTick")
+            Next
+            Assert.Equal(Color.Red, lvMap.lblTitle.BackColor)
+            Dim lsText = ""
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmMsg OrElse Not f.Visible Then Return False
+                               lsText = Harness.AllText(f)
+                               CType(f, frmMsg).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Raise(lvMap.lblTitle, "OnClick")
+            Assert.Contains("列印失敗", lsText)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            IO.File.Delete(lsFile)
+            CloseMap(lvMap)
         End Try
     End Sub
 
