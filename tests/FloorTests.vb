@@ -410,4 +410,27 @@ Public Class FloorTests
         End Try
     End Sub
 
+    ' Job 2 (MILK): the daily close stamps the open sitting with the business date, frees its
+    ' table, moves xxPARAM OPDate on and writes the day's DD file.
+    <Fact>
+    Public Sub AutoDailyCloseStampsTheDay()
+        Dim lsOPDate = gOPDate
+        Dim lsDDFile = FSPath(App.Path & "\..\DAT\DD" & Format(CDate(gOPDate), "yyyyMMdd") & "_" & gStoreID & ".TXT")
+        SeedSittings()
+        Dim lvForm = Harness.Forms.fmAP03
+        Try
+            lvForm.AutoDailyClose()
+            Assert.Equal(Format(CDate(lsOPDate).AddDays(1), "yyyy/MM/dd"), Harness.Scalar("SELECT ParamValue FROM xxPARAM WHERE ParamID = 'OPDate'"))
+            Assert.Equal(CDate(lsOPDate), CDate(Harness.Scalar("SELECT OPDate FROM ORDERH WHERE OrderPID = 'F1-1'")))
+            Assert.Equal(0, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'F1'")))
+            Assert.True(IO.File.Exists(lsDDFile))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            SetParam("OPDate", lsOPDate)
+            DropSittings()
+            IO.File.Delete(lsDDFile)
+            lvForm.Dispose()
+        End Try
+    End Sub
+
 End Class
