@@ -234,6 +234,6 @@ L1:     Call bmBase.ErrorProc("frmSelect.ShowList") : Resume L0
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 End Class
