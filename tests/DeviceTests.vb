@@ -114,8 +114,11 @@ Public Class DeviceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' The EasyCard maintenance, from its function menu item.
+    ' The EasyCard maintenance, from its function menu item (the reader signed on today unless a
+    ' test says otherwise).
     Private Sub UCardMaint()
+        If GetSetting("BK35", "UDongle", "SignOn", Chr(0)) = Chr(0) Then SaveSetting("BK35", "UDongle", "SignOn", Format(Now, "yyyy/MM/dd"))
+        Harness.Forms.fmUCardPay3 = Nothing    'a fresh form: a payment may have left the default one on its own tab
         FunctionItem("悠遊卡設定")
     End Sub
 

@@ -353,7 +353,7 @@ Public Class FloorTests
         Dim lsNotice = "今日公休提早打烊, 請於八點前結帳, 謝謝大家的配合"
         SetParam("ShowMPOStatus", "Y")
         SetParam("TblHold", "P")
-        Dim lsShip = Format(CDate(lsNewDate), "yyyy-MM-dd")     'the form the timer's queries compare ShipDate with (QuotDate)
+        Dim lsShip = lsNewDate     'the form the timer's queries compare ShipDate with (QuotDate)
         goFC.Execute("INSERT INTO PO_H (OrderNo, OrderType, Status, ShipDate) VALUES ('G1PO1', 'ND', '新訂單', '" & lsShip & "'), ('G1HP1', 'HP', '', '" & lsShip & "')")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsMsgFile))
         IO.File.WriteAllText(lsMsgFile, lsNotice)
