@@ -635,3 +635,10 @@ INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (2,    3, '半糖',   ''),
  (1001, 1, '加蛋',   '牛肉麵'),
  (1001, 2, '不要蔥', '牛肉麵');
+
+-- Bill discount and promotions (job 18): a double click on the discount types an amount off; the
+-- promotion applies when xxPARAM CalcPromo = Y (two 牛肉麵 or more at 90%).
+INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
+ ('InputDiscountFree', 'Y', 'Y: double click on the discount to type it');
+INSERT INTO PROMOL2 (PromoName, PromoType, PDateB, PDateE, MatchItem, PriceCode, Remark) VALUES
+ ('牛肉麵兩碗9折', '數量', '2000-01-01', '2099-12-31', '牛肉麵', '折扣', '2#90');

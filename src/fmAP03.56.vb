@@ -236,7 +236,7 @@ L2:
         '----算出折扣後的金額=原小計-不折扣項目小計*折扣%
         '4700=5000-500*10%
         Dim lvSubTotal As Decimal
-        lvSubTotal = lblSubTotal.Tag
+        lvSubTotal = lblOrderAmt.Tag
 
         ' Strips "%" so a code such as "10%" parses as 10.
         lcScript = Replace(lcScript, "%", "")

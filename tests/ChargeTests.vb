@@ -1,0 +1,103 @@
+Imports Xunit
+
+' The bill's charges on the order screen fmAP03: JOBS.md part B, jobs 18 (rest) to 21.
+Public Class ChargeTests
+
+    Public Sub New()
+        Harness.Init()
+    End Sub
+
+    Private Sub NumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Sub Pick(ByVal piRow As Integer)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
+                           CType(f, frmCombo).fgCode.Row = piRow
+                           CType(f, frmCombo).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Sub DoubleClick(ByVal pvControl As Control)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvControl, {EventArgs.Empty})
+    End Sub
+
+    Private Sub SetParam(ByVal psID As String, ByVal psValue As String)
+        bmADODB.ParamExecute(Nothing, "UPDATE xxPARAM SET ParamValue = ? WHERE ParamID = ?", psValue, psID)
+    End Sub
+
+    ' A fresh order screen (it reads its parameters when made) with 牛肉麵 180 and 排骨飯 150.
+    Private Function OpenOrder() As fmAP03
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
+        Return lvForm
+    End Function
+
+    ' Job 18: 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
+    <Fact>
+    Public Sub TotalDiscountLine()
+        Dim lvForm = OpenOrder()
+        lvForm.cmdTotalDO.Visible = True
+        Pick(2)
+        lvForm.cmdTotalDO.PerformClick()
+        Assert.Equal("TD90", lvForm.fgTmp(3, 1) & "")
+        Assert.Equal(-33D, CDec(lvForm.fgTmp(3, 4)))
+        Assert.Equal("297", lvForm.lblOrderAmt.Text)
+        Pick(2)
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdTotalDO.PerformClick()
+        Assert.Contains("已作過總額折價", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 18: a double click on the discount (InputDiscountFree = Y) takes a typed amount off.
+    <Fact>
+    Public Sub TypedDiscount()
+        Dim lvForm = OpenOrder()
+        lvForm.cmdShowCheck.PerformClick()
+        NumKey("30")
+        DoubleClick(lvForm.lblDiscount)
+        Assert.Equal("30", lvForm.lblDiscount.Text)
+        Assert.Equal("300", lvForm.lblCheckAmt.Text)
+        Assert.Equal("折讓", lvForm.cmdDiscount.Tag)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 18: with CalcPromo = Y, 結帳 applies the PROMOL2 rule (two 牛肉麵 at 90%) and says so;
+    ' with 不計算促銷 ticked it does not.
+    <Fact>
+    Public Sub PromotionOnAndOff()
+        SetParam("CalcPromo", "Y")
+        Try
+            Dim lvForm = OpenOrder()
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Click(Of frmMsg)("確定")
+            lvForm.cmdShowCheck.PerformClick()
+            Assert.Contains("促銷折價: -36", Harness.Forms.frmMsg.lblMsg.Text)
+            Assert.Equal("474", lvForm.lblCheckAmt.Text)
+            lvForm = OpenOrder()
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            lvForm.ChkNoPromo.Checked = True
+            lvForm.cmdShowCheck.PerformClick()
+            Assert.Equal("510", lvForm.lblCheckAmt.Text)
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            SetParam("CalcPromo", "N")
+        End Try
+    End Sub
+
+End Class
