@@ -44,6 +44,22 @@ Public Class ChargeTests
         Return lvForm
     End Function
 
+    ' A fresh order screen on table psTable, opened as the floor map opens it (POSOrder, modal; hidden
+    ' at once and shown again modeless here).
+    Private Function OpenTable(ByVal psTable As String, ByVal psTblNo As String) As fmAP03
+        Harness.Forms.fmAP03.Dispose()
+        Dim lvForm = Harness.Forms.fmAP03
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Modal Then Return False
+                           f.Hide()
+                           Return True
+                       End Function)
+        lvForm.POSOrder("1", psTblNo, psTable, 0)
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
     ' Job 18: 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
     <Fact>
     Public Sub TotalDiscountLine()
@@ -97,6 +113,47 @@ Public Class ChargeTests
             lvForm.Dispose()
         Finally
             SetParam("CalcPromo", "N")
+        End Try
+    End Sub
+
+    ' Job 19: with CalcService = Y, 結帳 charges 10% service (ServiceRate); 服務費 types another.
+    <Fact>
+    Public Sub ServiceCharge()
+        SetParam("CalcService", "Y")
+        Try
+            Dim lvForm = OpenOrder()
+            lvForm.cmdShowCheck.PerformClick()
+            Assert.Equal("33", lvForm.lblService.Text)
+            Assert.Equal("363", lvForm.lblCheckAmt.Text)
+            NumKey("50")
+            lvForm.cmdService.PerformClick()
+            Assert.Equal("50", lvForm.lblService.Text)
+            Assert.Equal("380", lvForm.lblCheckAmt.Text)
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            SetParam("CalcService", "N")
+        End Try
+    End Sub
+
+    ' Job 19: a table with a minimum charge (TBLINFO RoomPrice 500) asks at 結帳 to add the
+    ' difference as a line.
+    <Fact>
+    Public Sub MinimumCharge()
+        goFC.Execute("DELETE FROM TBLINFO WHERE TblName = 'G9'")
+        goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, RoomPrice) VALUES (1, 91, 'G9', 500)")
+        Try
+            Dim lvForm = OpenTable("G9", "91")
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Click(Of frmSure)("是")
+            lvForm.cmdShowCheck.PerformClick()
+            Assert.Contains("是否要補差額:320", Harness.Forms.frmSure.lblMsg.Text)
+            Assert.Equal("補包廂低消", lvForm.fgTmp(2, 1) & "")
+            Assert.Equal("500", lvForm.lblCheckAmt.Text)
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            goFC.Execute("DELETE FROM TBLINFO WHERE TblName = 'G9'")
         End Try
     End Sub
 
