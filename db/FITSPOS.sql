@@ -642,3 +642,8 @@ INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
  ('InputDiscountFree', 'Y', 'Y: double click on the discount to type it');
 INSERT INTO PROMOL2 (PromoName, PromoType, PDateB, PDateE, MatchItem, PriceCode, Remark) VALUES
  ('牛肉麵兩碗9折', '數量', '2000-01-01', '2099-12-31', '牛肉麵', '折扣', '2#90');
+
+-- Delivery customer (job 20, fmTelCust_T2): the address pickers' towns and streets.
+INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
+ ('TGArea',   '1', '台北市', ''),
+ ('TGStreet', '1', '中山路', '');

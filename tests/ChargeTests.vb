@@ -157,4 +157,59 @@ Public Class ChargeTests
         End Try
     End Sub
 
+    ' Job 20: table 外送+ (app T2) asks for the delivery customer; the caller-ID box is absent, so
+    ' its message shows and the number is typed; OK saves the customer (CUST) and the order
+    ' takes the number as its member number.
+    <Fact>
+    Public Sub DeliveryTableAsksCustomer()
+        Dim lsOld = gvCustApp
+        goFC.Execute("DELETE FROM CUST WHERE CustNo = '0955666777'")
+        gvCustApp = "T2"
+        Try
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmTelCust_T2 OrElse Not f.Modal Then Return False
+                               CType(f, fmTelCust_T2).txtTel.Text = "0955666777"
+                               CType(f, fmTelCust_T2).txtCustName.Text = "林先生"
+                               CType(f, fmTelCust_T2).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Dim lvForm = OpenTable("外送+", "23")
+            Assert.Contains("沒有找到相關函式庫", Harness.Forms.fmTelCust_T2.lblMsg.Text)
+            Assert.Equal("0955666777", lvForm.lblVipNo.Text)
+            Assert.Equal("林先生|0955666777", Harness.Scalar("SELECT CustName || '|' || Mobile FROM CUST WHERE CustNo = '0955666777'"))
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            gvCustApp = lsOld
+            goFC.Execute("UPDATE TBLINFO SET Status = '', Remark = '' WHERE TblName = '外送+'")
+        End Try
+    End Sub
+
+    ' Job 20: the buttons of the customer dialog: 來電 (re-read the box, absent), phone, town and
+    ' street pickers, number and floor, send time (too long refused), OK.
+    <Fact>
+    Public Sub CustomerDialogButtons()
+        goFC.Execute("DELETE FROM CUST WHERE CustNo = '0922333444'")
+        Dim lvForm As New fmTelCust_T2
+        lvForm.Show()
+        lvForm.tabPage.SelectedIndex = 0                ' as ShowForm opens it
+        lvForm.cmdExtention.PerformClick()
+        Assert.Contains("沒有找到相關函式庫", lvForm.lblMsg.Text)
+        NumKey("0922333444") : lvForm.cmdTel.PerformClick()
+        Pick(2) : lvForm.cmdAddr1.PerformClick()        ' row 1 is 新增..
+        Pick(2) : lvForm.cmdAddr20.PerformClick()
+        NumKey("12") : lvForm.cmdAddr24.PerformClick()
+        NumKey("3") : lvForm.cmdAddr25.PerformClick()
+        Assert.Equal("台北市中山路12號3樓", lvForm.txtBillAddr2.Text)
+        NumKey("123456") : Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdSendTime.PerformClick()
+        Assert.Contains("資料太長", Harness.Forms.frmMsg.lblMsg.Text)
+        NumKey("1830") : lvForm.cmdSendTime.PerformClick()
+        Assert.Equal("1830", lvForm.txtSendTime.Text)
+        lvForm.cmdOK.PerformClick()
+        Assert.Equal("台北市中山路12號3樓", Harness.Scalar("SELECT BillAddr2 FROM CUST WHERE CustNo = '0922333444'"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Close()
+    End Sub
+
 End Class
