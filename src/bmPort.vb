@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.IO.Ports
+Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.Text.RegularExpressions
 
@@ -15,6 +16,17 @@ Imports System.Text.RegularExpressions
 Public Module bmPort
 
     Private ReadOnly moPorts As New Dictionary(Of Integer, SerialPort)
+    ' A pseudo-terminal (a socat pair standing in for a device) has no modem lines, so Mono's
+    ' SerialPort cannot open it: it is opened as a file, and read after poll() with the time-out.
+    Private ReadOnly moPtys As New Dictionary(Of Integer, FileStream)
+    Private ReadOnly moPtyTimeOut As New Dictionary(Of Integer, Integer)
+    <StructLayout(LayoutKind.Sequential)> Private Structure PollFd
+        Public fd As Integer
+        Public events As Short
+        Public revents As Short
+    End Structure
+    <DllImport("libc")> Private Function poll(ByRef pFd As PollFd, ByVal nFds As UInteger, ByVal iTimeOut As Integer) As Integer
+    End Function
     Private miNextHandle As Integer = 0
     Private ReadOnly moLatin1 As Encoding = Encoding.GetEncoding(28591)
 
@@ -49,6 +61,19 @@ Public Module bmPort
                 phPort = New IntPtr(miNextHandle)
             End SyncLock
             PortOpen = True
+        Catch ex As IOException When Path.DirectorySeparatorChar = "/"c AndAlso ex.Message.Contains("ioctl")
+            Try
+                Dim loPty As New FileStream(DeviceName(psPort), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+                SyncLock moPorts
+                    miNextHandle += 1
+                    moPtys(miNextHandle) = loPty
+                    moPtyTimeOut(miNextHandle) = If(piTimeOut > 0, piTimeOut, 1000)
+                    phPort = New IntPtr(miNextHandle)
+                End SyncLock
+                PortOpen = True
+            Catch ex2 As Exception
+                WriteLog("PortOpen " & psPort & ": " & ex2.Message)
+            End Try
         Catch ex As Exception
             WriteLog("PortOpen " & psPort & ": " & ex.Message)
         End Try
@@ -62,14 +87,34 @@ Public Module bmPort
         Return loPort
     End Function
 
+    Private Function PtyOf(ByVal phPort As IntPtr) As FileStream
+        Dim loPty As FileStream = Nothing
+        SyncLock moPorts
+            moPtys.TryGetValue(phPort.ToInt32, loPty)
+        End SyncLock
+        Return loPty
+    End Function
+
     ''' <summary>
     ''' Reads up to piCount bytes into arg 2 (as a String, one character per byte). Waits at most the
     ''' port's time-out (arg 4 &gt; 0: that many ms) for the next byte. True when piCount bytes came.
     ''' </summary>
     Public Function PortRead(ByVal phPort As IntPtr, ByRef psBuf As String, ByVal piCount As Integer, Optional ByVal piTimeOut As Integer = 0) As Boolean
         Dim loPort As SerialPort = PortOf(phPort)
+        Dim loPty As FileStream = PtyOf(phPort), loFd As New PollFd With {.events = 1}
         Dim loBuf As New StringBuilder, liByte As Integer
         psBuf = ""
+        If loPty IsNot Nothing Then
+            If piTimeOut > 0 Then moPtyTimeOut(phPort.ToInt32) = piTimeOut
+            loFd.fd = loPty.SafeFileHandle.DangerousGetHandle.ToInt32
+            Do While loBuf.Length < piCount AndAlso poll(loFd, 1, moPtyTimeOut(phPort.ToInt32)) > 0
+                liByte = loPty.ReadByte()
+                If liByte < 0 Then Exit Do
+                loBuf.Append(ChrW(liByte))
+            Loop
+            psBuf = loBuf.ToString
+            Return psBuf.Length >= piCount
+        End If
         If loPort Is Nothing OrElse Not loPort.IsOpen Then Return False
         Try
             If piTimeOut > 0 Then loPort.ReadTimeout = piTimeOut
@@ -88,10 +133,11 @@ Public Module bmPort
 
     ''' <summary>Writes the String (one byte per character) to the port. False on error.</summary>
     Public Function PortPut(ByVal phPort As IntPtr, ByVal psBuf As String) As Boolean
-        Dim loPort As SerialPort = PortOf(phPort)
-        If loPort Is Nothing OrElse Not loPort.IsOpen Then Return False
+        Dim loPort As SerialPort = PortOf(phPort), loPty As FileStream = PtyOf(phPort)
+        If loPty Is Nothing AndAlso (loPort Is Nothing OrElse Not loPort.IsOpen) Then Return False
         Try
             Dim lb() As Byte = moLatin1.GetBytes(If(psBuf, ""))
+            If loPty IsNot Nothing Then loPty.Write(lb, 0, lb.Length) : loPty.Flush() : Return True
             loPort.Write(lb, 0, lb.Length)
             Return True
         Catch ex As Exception
@@ -102,12 +148,14 @@ Public Module bmPort
 
     ''' <summary>Closes the port of the handle (nothing when it is not open).</summary>
     Public Sub PortClose(ByVal phPort As IntPtr)
-        Dim loPort As SerialPort = Nothing
+        Dim loPort As SerialPort = Nothing, loPty As FileStream = Nothing
         SyncLock moPorts
             If moPorts.TryGetValue(phPort.ToInt32, loPort) Then moPorts.Remove(phPort.ToInt32)
+            If moPtys.TryGetValue(phPort.ToInt32, loPty) Then moPtys.Remove(phPort.ToInt32)
         End SyncLock
         Try
             If loPort IsNot Nothing Then loPort.Close() : loPort.Dispose()
+            If loPty IsNot Nothing Then loPty.Dispose()
         Catch ex As Exception
             WriteLog("PortClose: " & ex.Message)
         End Try
@@ -159,7 +207,7 @@ Public Module bmPort
 
     ''' <summary>
     ''' Opens the cash drawer: sends the ESC/POS drawer pulse (1B 70 00 19 FA) to the drawer port. A
-    ''' serial port (COMn, /dev/...) gets the bytes at 9600 baud; any other port name is a printer,
+    ''' serial port (COMn or a path /dev/..., /tmp/...) gets the bytes at 9600 baud; any other port name is a printer,
     ''' and the bytes go to a file DRAWER_&lt;port&gt;_&lt;time&gt;.prn in bmMain.gPrintDir. Arg 1 is
     ''' the drawer type of the setting (AP7\WS\DrawerType), logged.
     ''' </summary>
@@ -169,7 +217,7 @@ Public Module bmPort
         On Error GoTo L1
         If lsPort = "" Then Exit Sub
         WriteLog("OPENCASHDRAWER " & psDrawerType & "/" & lsPort)
-        If lsPort.ToUpperInvariant.StartsWith("COM") Or lsPort.StartsWith("/dev/") Then
+        If lsPort.ToUpperInvariant.StartsWith("COM") Or lsPort.StartsWith("/") Then
             If Not PortOpen(lsPort, lhPort, 9600, 0, 1000, 8) Then
                 frmMsg.ShowMsg(_T("錢箱連接埠開啟錯誤", "") & ":" & lsPort, "", False)
                 Exit Sub

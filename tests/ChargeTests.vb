@@ -212,4 +212,58 @@ Public Class ChargeTests
         lvForm.Close()
     End Sub
 
+    ' Job 21: a SCREEN customer display shows fmCustDisp and fmCustDisp2L at start, and each new
+    ' line with the total.
+    <Fact>
+    Public Sub ScreenCustomerDisplay()
+        gvCDType = "SCREEN"
+        Try
+            Dim lvForm = OpenOrder()
+            Assert.True(Harness.Forms.fmCustDisp.Visible And Harness.Forms.fmCustDisp2L.Visible)
+            Assert.Equal("02. 排骨飯 -> 150.00元 x 1  = 150.00", Harness.Forms.fmCustDisp.lblLine2.Text)
+            Assert.Equal("合計: 330", Harness.Forms.fmCustDisp.lblLine3.Text)
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            gvCDType = ""
+            Harness.Forms.fmCustDisp.Dispose()
+            Harness.Forms.fmCustDisp2L.Dispose()
+        End Try
+    End Sub
+
+    ' Job 21: a serial display (here PD7220 on one end of a pseudo-terminal pair) gets the welcome
+    ' text at start, the total on each new line and the change after a cash checkout.
+    <Fact>
+    Public Sub SerialCustomerDisplay()
+        Dim lvSocat = Process.Start("socat", "-d -d pty,raw,echo=0,link=/tmp/g9cd0 pty,raw,echo=0,link=/tmp/g9cd1")
+        Dim lhPeer As IntPtr, lsOut As String = ""
+        Try
+            For i = 1 To 50
+                If IO.File.Exists("/tmp/g9cd1") Then Exit For
+                Threading.Thread.Sleep(20)
+            Next
+            Assert.True(PortOpen("/tmp/g9cd1", lhPeer, 9600, 0, 300, 8))
+            gvCDType = "PD7220"
+            gvCDPort = "/tmp/g9cd0"
+            Dim lvForm = OpenOrder()
+            lvForm.cmdShowCheck.PerformClick()
+            NumKey("400")
+            Harness.Click(Of frmMsg)("確定")
+            lvForm.cmdCheck.PerformClick()
+            PortRead(lhPeer, lsOut, 1000)
+            Assert.StartsWith(Chr(12) & "<<< Welcome >>>", lsOut)
+            Assert.Contains("Total: 330", lsOut)
+            Assert.EndsWith("Change:70".PadRight(20), lsOut)
+            Assert.Empty(Harness.Unexpected)
+            lvForm.Dispose()
+        Finally
+            gvCDType = ""
+            gvCDPort = ""
+            PortClose(lhPeer)
+            lvSocat.Kill()
+            IO.File.Delete("/tmp/g9cd0")
+            IO.File.Delete("/tmp/g9cd1")
+        End Try
+    End Sub
+
 End Class
