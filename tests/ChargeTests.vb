@@ -64,7 +64,7 @@ Public Class ChargeTests
     <Fact>
     Public Sub TotalDiscountLine()
         Dim lvForm = OpenOrder()
-        lvForm.cmdTotalDO.Visible = True
+        lvForm.cmdTotalDO.Visible = True        ' hidden in the designer; nothing else shows it
         Pick(2)
         lvForm.cmdTotalDO.PerformClick()
         Assert.Equal("TD90", lvForm.fgTmp(3, 1) & "")
