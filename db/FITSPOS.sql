@@ -574,7 +574,10 @@ INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (1, 4, 'A4', 'r', 6, 0),
  (1, 5, '外帶', '', 0, 0),
  (2, 1, 'B1', '', 4, 0),
- (2, 2, 'B2', '', 8, 0);
+ (2, 2, 'B2', '', 8, 0),
+ (2, 11, 'G2A', '', 4, 0),
+ (2, 12, 'G2B', '', 4, 0),
+ (2, 13, 'G2C', '', 4, 0);
 
 -- Menu. Types < 900 are the menu buttons; a type named 支付... holds the pay items.
 -- MENUNOTE: notes of a menu type (TypeNo = the type); TypeNo 1001 rows are notes of one item
@@ -595,8 +598,19 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (2, 3, 'B003', '咖啡',     '', 'B', 90, 80, 0),
  (3, 1, 'C001', '蛋糕',     '', 'B', 120, 0, 0),
  (3, 2, 'C002', '布丁',     '', 'B', 60, 0, 0),
+ (3, 31, 'C031', '仙草凍',  '', 'B', 45, 0, 0),
  (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
  (901, 2, 'P002', '禮券',    '', '', -100, 0, 0);
+
+-- A set meal (S1) and its parts (ItemNo >= 900, Remark = the set): a fixed side and a drink picked
+-- later (稍後...) among the parts of the same CtrlFlag; 組合套餐 makes the lines after a set its parts.
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, CtrlFlag, Remark) VALUES
+ (1, 5,   'A005', '牛肉麵套餐', 'S1', 'A', 220, '',  ''),
+ (1, 6,   '',     '組合套餐',   '',   '',  0,   '',  ''),
+ (1, 901, 'A901', '小菜',       '',   'A', 0,   '',  '牛肉麵套餐'),
+ (1, 902, 'A902', '稍後飲料',   '',   'B', 0,   'D', '牛肉麵套餐'),
+ (1, 903, 'A903', '套餐紅茶',   '',   'B', 0,   'D', '牛肉麵套餐'),
+ (1, 904, 'A904', '套餐綠茶',   '',   'B', 0,   'D', '牛肉麵套餐');
 
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),

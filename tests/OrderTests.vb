@@ -1,20 +1,108 @@
 Imports Xunit
 
-' Ordering on the order screen fmAP03 (counter service): JOBS.md part B.
+' Ordering on the order screen fmAP03: JOBS.md part B (jobs 8-13). Table-service tests run on the
+' tables G2A-G2C of the seed.
 Public Class OrderTests
 
     Public Sub New()
         Harness.Init()
     End Sub
 
-    ' Job 8: a menu button adds its item to the order lines.
-    <Fact>
-    Public Sub MenuButtonAddsItem()
+    ' The counter-service order screen, shown.
+    Private Function OpenQS() As fmAP03
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
         Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+        Return lvForm
+    End Function
+
+    ' Types a code on the order screen as the keyboard or a barcode scanner does (KeyPreview).
+    Private Sub TypeKeys(ByVal pvForm As Form, ByVal psKeys As String)
+        Dim lvOnKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each lc As Char In psKeys
+            lvOnKeyPress.Invoke(pvForm, {New KeyPressEventArgs(lc)})
+        Next
+    End Sub
+
+    ' Empties a table of the tests: no orders, no sitting.
+    Private Sub ClearTable(ByVal psTblName As String)
+        For Each lsSQL In {"DELETE FROM ORDERI WHERE TblName = '#'", "DELETE FROM ORDERH WHERE TblName = '#'", "UPDATE TBLINFO SET SeqCount = 0, Status = '' WHERE TblName = '#'"}
+            goFC.Execute(lsSQL.Replace("#", psTblName))
+        Next
+    End Sub
+
+    ' Table service: a new order screen set up as the start does it (fmAP03.SetTableServie), opened
+    ' for a table by POSOrder as a table click on the floor map does; pvAction runs on the shown
+    ' screen and must close it (確認 or 離開).
+    Private Sub OrderTS(ByVal psTblName As String, ByVal piSeq As Integer, ByVal pvAction As Action(Of fmAP03))
+        Harness.Forms.fmAP03.Dispose()
+        gsTableService = "Y"
+        Dim lvForm = Harness.Forms.fmAP03
+        Try
+            lvForm.SetTableServie()
+            Harness.Answer(Function(f)
+                               If f IsNot lvForm OrElse Not f.Visible Then Return False
+                               f.BeginInvoke(Sub() pvAction(lvForm))
+                               Return True
+                           End Function)
+            lvForm.POSOrder("2", "1" & Right(psTblName, 1), psTblName, piSeq)
+        Finally
+            lvForm.Dispose()
+            gsTableService = "N"
+        End Try
+    End Sub
+
+    ' Job 8: menu type and item buttons, the next page of a type, and a typed item code add lines.
+    <Fact>
+    Public Sub MenuButtonAddsItem()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Harness.ClickButton(lvForm.pnlMenu, "點心")
+            lvForm.cmdNextPage.PerformClick()
+            Harness.ClickButton(lvForm.pnlMenu, "仙草凍")
+            TypeKeys(lvForm, "A002" & vbCr)
+            Assert.Equal("仙草凍|45|排骨飯|150", lvForm.fgTmp(2, 1) & "|" & Val(lvForm.fgTmp(2, 4)) & "|" & lvForm.fgTmp(3, 1) & "|" & Val(lvForm.fgTmp(3, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 8: an unknown typed code gets the code's own message and adds nothing.
+    <Fact>
+    Public Sub UnknownCodeIsRefused()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.Click(Of frmMsg)("確定")
+            TypeKeys(lvForm, "ZZ99" & vbCr)
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
+    <Fact>
+    Public Sub ConfirmSendsToKitchen()
+        Dim lsOld = GetSetting("AP7", "KP", "OK_Printer", "")
+        SaveSetting("AP7", "KP", "OK_Printer", "G2Kitchen")
+        ClearTable("G2A")
+        Try
+            OrderTS("G2A", 0, Sub(f)
+                                  Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            SaveSetting("AP7", "KP", "OK_Printer", lsOld)
+        End Try
+        Assert.Equal("牛肉麵|PA|180.00", Harness.Scalar("SELECT ItemName || '|' || KPort || '|' || Amt FROM ORDERI WHERE OrderPID = 'G2A-1'"))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERH WHERE OrderPID = 'G2A-1'")))
+        Dim lsSlip = IO.Directory.GetFiles(gPrintDir, "G2Kitchen_*").Select(Function(s) IO.File.ReadAllText(s)).Last()
+        Assert.Contains("G2A-1", lsSlip)
+        Assert.Contains("牛肉麵", lsSlip)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
