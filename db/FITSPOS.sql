@@ -521,7 +521,7 @@ INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
  ('UseItemDO',       'Y',         ''),
  ('UseItemUpDn',     'Y',         ''),
  ('UseChangeItem',   'N',         ''),
- ('UseDrawLine',     'N',         ''),
+ ('UseDrawLine',     'Y',         ''),
  ('UsePayExt',       'N',         ''),
  ('MenuItemRow',     '5',         ''),
  ('MenuTypeRow',     '2',         ''),
@@ -615,7 +615,7 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),
- (1,    3, '大碗',   ''),
+ (1,    3, '大碗',   '20'),
  (2,    1, '少冰',   ''),
  (2,    2, '去冰',   ''),
  (2,    3, '半糖',   ''),

@@ -84,6 +84,73 @@ Public Class OrderTests
         End Try
     End Sub
 
+    ' Job 9: 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
+    <Fact>
+    Public Sub ItemNotes()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "主餐")
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmItemNote OrElse Not f.Visible Then Return False
+                               For Each lvBox As CheckBox In CType(f, fmItemNote).pnlNote.Controls
+                                   lvBox.Checked = lvBox.Text.StartsWith("不要辣") OrElse lvBox.Text.StartsWith("大碗")
+                               Next
+                               CType(f, fmItemNote).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdItemNote.PerformClick()
+            Assert.Equal("不要辣.大碗|200|200", lvForm.fgTmp(1, 10) & "|" & Val(lvForm.fgTmp(1, 5)) & "|" & Val(lvForm.fgTmp(1, 4)))
+            Harness.ClickButton(lvForm.pnlMenuNote, "加辣")
+            Harness.ClickButton(lvForm.pnlMenuNote, "大碗")
+            Assert.Equal("不要辣.加辣|180", lvForm.fgTmp(1, 10) & "|" & Val(lvForm.fgTmp(1, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 10: +1, price tier, 數量 (frmNumKey), -1, line order, a line, and quantity 0 deletes.
+    <Fact>
+    Public Sub QuantityPriceAndOrder()
+        Dim lvForm = OpenQS()
+        Dim lvGrid = lvForm.fgTmp
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "飲料")
+            Harness.ClickButton(lvForm.pnlMenu, "紅茶")
+            lvForm.cmdQtyAdd.PerformClick()
+            lvForm.cmdPrice2.PerformClick()
+            Assert.Equal("中|2|80", lvGrid(1, 2) & "|" & Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                               CType(f, frmNumKey).txtInput.Text = "5"
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdQty.PerformClick()
+            lvForm.cmdQtyMinus.PerformClick()
+            Assert.Equal("4|160", Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
+            Harness.ClickButton(lvForm.pnlMenu, "綠茶")
+            lvForm.cmdItemUp.PerformClick()
+            Assert.Equal("綠茶|紅茶", lvGrid(1, 1) & "|" & lvGrid(2, 1))
+            lvForm.cmdItemDown.PerformClick()
+            lvForm.cmdLine.PerformClick()
+            Assert.Equal("紅茶|綠茶|------", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid(3, 1))
+            lvGrid.Row = 1
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                               CType(f, frmNumKey).txtInput.Text = "0"
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdQty.PerformClick()
+            Assert.Equal("綠茶|------|3", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
