@@ -577,7 +577,8 @@ INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (2, 2, 'B2', '', 8, 0),
  (2, 11, 'G2A', '', 4, 0),
  (2, 12, 'G2B', '', 4, 0),
- (2, 13, 'G2C', '', 4, 0);
+ (2, 13, 'G2C', '', 4, 0),
+ (2, 14, '外帶G2', '', 0, 0);
 
 -- Menu. Types < 900 are the menu buttons; a type named 支付... holds the pay items.
 -- MENUNOTE: notes of a menu type (TypeNo = the type); TypeNo 1001 rows are notes of one item

@@ -45,7 +45,7 @@ Public Class OrderTests
                                f.BeginInvoke(Sub() pvAction(lvForm))
                                Return True
                            End Function)
-            lvForm.POSOrder("2", "1" & Right(psTblName, 1), psTblName, piSeq)
+            lvForm.POSOrder("2", Harness.Scalar("SELECT TblNo FROM TBLINFO WHERE TblName = '" & psTblName & "'"), psTblName, piSeq)
         Finally
             lvForm.Dispose()
             gsTableService = "N"
@@ -149,6 +149,32 @@ Public Class OrderTests
         Finally
             lvForm.Dispose()
         End Try
+    End Sub
+
+    ' Job 11: 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier.
+    <Fact>
+    Public Sub TakeOut()
+        ClearTable("G2B")
+        ClearTable("外帶G2")
+        goFC.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('TakeOutPriceType', '2')")
+        Try
+            OrderTS("G2B", 0, Sub(f)
+                                  Harness.ClickButton(f.pnlMenu, "飲料")
+                                  Harness.ClickButton(f.pnlMenu, "紅茶")
+                                  f.cmdTakeOut.PerformClick()
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+            OrderTS("外帶G2", 0, Sub(f)
+                                   Harness.ClickButton(f.pnlMenu, "飲料")
+                                   Harness.ClickButton(f.pnlMenu, "紅茶")
+                                   f.cmdOK.PerformClick()
+                               End Sub)
+        Finally
+            goFC.Execute("DELETE FROM xxPARAM WHERE ParamID = 'TakeOutPriceType'")
+        End Try
+        Assert.Equal("外帶|外帶|50.00", Harness.Scalar("SELECT Remark || '|' || ServType || '|' || Amt FROM ORDERI WHERE TblName = 'G2B'"))
+        Assert.Equal("外帶|2|40.00", Harness.Scalar("SELECT ServType || '|' || PriceType || '|' || Amt FROM ORDERI WHERE TblName = '外帶G2'"))
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
