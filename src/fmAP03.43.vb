@@ -108,7 +108,7 @@ Partial Public Class fmAP03
                     ' once.
                     sPO_File = App.Path & "\HT" & RightFS(gvNoByDate, 6) & "_" & sHoldTbl & ".txt"
                     fgTmp.LoadGrid(sPO_File, FileFormatEnum.TextComma, FileFlags.None, System.Text.Encoding.Default)
-                    System.IO.File.Delete(sPO_File)
+                    System.IO.File.Delete(FSPath(sPO_File))
                     If msPickTblHoldLabelOff = "Y" Then chkPrintLabel.Checked = False
                 Else
                     If Not fmPickTblHold.ShowSave(sHoldTbl) Then

@@ -352,7 +352,7 @@ ShowMove:
             If bmBase.FileExists(vFilePath) = True Then
                 fgTmp.LoadGrid(vFilePath, C1.Win.C1FlexGrid.FileFormatEnum.TextComma, C1.Win.C1FlexGrid.FileFlags.None, System.Text.Encoding.Default)
                 ' The file is deleted after loading so a saved order is loaded only once.
-                File.Delete(vFilePath)
+                File.Delete(bmBase.FSPath(vFilePath))
                 CalcTotal()
             End If
         End If

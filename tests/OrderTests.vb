@@ -8,8 +8,9 @@ Public Class OrderTests
         Harness.Init()
     End Sub
 
-    ' The counter-service order screen, shown.
+    ' A new counter-service order screen (it reads the parameters), shown.
     Private Function OpenQS() As fmAP03
+        Harness.Forms.fmAP03.Dispose()
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
         Application.DoEvents()
@@ -175,6 +176,50 @@ Public Class OrderTests
         Assert.Equal("外帶|外帶|50.00", Harness.Scalar("SELECT Remark || '|' || ServType || '|' || Amt FROM ORDERI WHERE TblName = 'G2B'"))
         Assert.Equal("外帶|2|40.00", Harness.Scalar("SELECT ServType || '|' || PriceType || '|' || Amt FROM ORDERI WHERE TblName = '外帶G2'"))
         Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 13: 保留 holds the order under a name (a file) and prints the slip; on an empty order it
+    ' recalls a held one.
+    <Fact>
+    Public Sub HoldAndRecall()
+        Dim lsDir = AppDomain.CurrentDomain.BaseDirectory
+        Dim ldStart = Now
+        For Each lsFile In IO.Directory.GetFiles(lsDir, "HT*_G2H.txt")
+            IO.File.Delete(lsFile)
+        Next
+        Dim lsOld = GetSetting("AP7", "KP", "CPrinter", "")
+        SaveSetting("AP7", "KP", "CPrinter", "G2Pre")
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'Y' WHERE ParamID = 'TblHoldPrint'")
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
+                               CType(f, fmPickTblHold).txtName.Text = "G2H"
+                               CType(f, fmPickTblHold).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Harness.Click(Of frmMsg)("確定")
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            Assert.Single(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
+            Dim lsSlip = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart.AddSeconds(-1)).Select(Function(f) IO.File.ReadAllText(f))
+            Assert.Contains(lsSlip, Function(t) t.Contains("G2H") AndAlso t.Contains("牛肉麵"))
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
+                               CType(f, fmPickTblHold).lstHold.SelectedItem = "G2H"
+                               CType(f, fmPickTblHold).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Assert.Empty(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = 'N' WHERE ParamID = 'TblHoldPrint'")
+            SaveSetting("AP7", "KP", "CPrinter", lsOld)
+        End Try
     End Sub
 
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
