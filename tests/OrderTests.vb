@@ -222,6 +222,44 @@ Public Class OrderTests
         End Try
     End Sub
 
+    ' Job 13: with TblHold = P, 保留 saves the order as a pre-order (PO_H/PO_I, type HP); on an empty
+    ' order it recalls one of the day.
+    <Fact>
+    Public Sub HoldToPreOrder()
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'P' WHERE ParamID = 'TblHold'")
+        Dim lvForm = OpenQS()
+        Dim lsOrderNo As String = ""
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Click(Of frmDate)("OK")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
+                               CType(f, fmToPO).txtRemark.Text = "G2PO"
+                               CType(f, fmToPO).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            lsOrderNo = Harness.Scalar("SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO' AND OrderType = 'HP'")
+            Assert.Equal("牛肉麵|180.00", Harness.Scalar("SELECT ItemName || '|' || Amt FROM PO_I WHERE OrderNo = '" & lsOrderNo & "'"))
+            Harness.Click(Of frmDate)("OK")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickPO OrElse Not f.Visible Then Return False
+                               CType(f, fmPickPO).lvList.Items.Cast(Of ListViewItem).First(Function(i) i.Text = lsOrderNo).Selected = True
+                               CType(f, fmPickPO).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'TblHold'")
+            goFC.Execute("DELETE FROM PO_I WHERE OrderNo IN (SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO')")
+            goFC.Execute("DELETE FROM PO_H WHERE Remark = 'G2PO'")
+        End Try
+    End Sub
+
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
