@@ -520,7 +520,7 @@ INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
  ('UseMultiDiscount','Y',         ''),
  ('UseItemDO',       'Y',         ''),
  ('UseItemUpDn',     'Y',         ''),
- ('UseChangeItem',   'N',         ''),
+ ('UseChangeItem',   'Y',         ''),
  ('UseDrawLine',     'Y',         ''),
  ('UsePayExt',       'N',         ''),
  ('MenuItemRow',     '5',         ''),

@@ -6,6 +6,8 @@ Option Explicit On
 ''' buttons, which show ItemNo &lt; 900) whose Remark is the head's item name, in ItemNo order.
 ''' Under S1/SN/SD the parts are fixed spec lines of the set: ItemType S2 (SX parts stay SX) at
 ''' price 0. For MM the key itself is not ordered; its parts are added as ordinary lines at Price1.
+''' A part with a CtrlFlag, other than a later-choice placeholder (稍後...), is one of the choices
+''' fmPickS2 offers for that placeholder, so it is not added.
 ''' </summary>
 Public Class fmSetAuto
     Inherits System.Windows.Forms.Form
@@ -22,6 +24,7 @@ Public Class fmSetAuto
         loCmd.Parameters.AddWithValue("p1", psItemName)
         loRd = loCmd.ExecuteReader()
         Do While loRd.Read()
+            If loRd("CtrlFlag") & "" <> "" And Not (loRd("ItemName") & "").StartsWith(bmBase._T("稍後", "")) Then Continue Do
             If psItemType = "MM" Then
                 lsType = loRd("ItemType") & ""
                 ldPrice = bmBase.ValFS(loRd("Price1") & "")

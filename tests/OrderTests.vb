@@ -3,9 +3,20 @@ Imports Xunit
 ' Ordering on the order screen fmAP03: JOBS.md part B (jobs 8-13). Table-service tests run on the
 ' tables G2A-G2C of the seed.
 Public Class OrderTests
+    Implements IDisposable
+
+    ' The invoice printer of the registry (shared with other runs) is unset while a test runs.
+    Private ReadOnly msInvPrintType As String
 
     Public Sub New()
         Harness.Init()
+        Harness.Unexpected.Clear()
+        msInvPrintType = GetSetting("BK3", "IP", "InvPrintType", "")
+        SaveSetting("BK3", "IP", "InvPrintType", "")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SaveSetting("BK3", "IP", "InvPrintType", msInvPrintType)
     End Sub
 
     ' A new counter-service order screen (it reads the parameters), shown.
@@ -83,6 +94,64 @@ Public Class OrderTests
         Finally
             lvForm.Dispose()
         End Try
+    End Sub
+
+    ' Job 8: a set meal adds its parts; 換菜 swaps a part; 組合套餐 makes the lines after the set parts
+    ' of it; a double click on the lines opens the order list (fmOrderList3), whose 清除點單 empties them.
+    <Fact>
+    Public Sub SetMealSwapAndList()
+        Dim lvForm = OpenQS()
+        Dim lvGrid = lvForm.fgTmp
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵套餐")
+            lvGrid.Row = 2
+            lvForm.chkChangeItem.Checked = True
+            Harness.ClickButton(lvForm.pnlMenu, "點心")
+            Harness.ClickButton(lvForm.pnlMenu, "布丁")
+            Harness.ClickButton(lvForm.pnlMenu, "飲料")
+            Harness.ClickButton(lvForm.pnlMenu, "紅茶")
+            Harness.ClickButton(lvForm.pnlMenu, "主餐")
+            Harness.ClickButton(lvForm.pnlMenu, "組合套餐")
+            Dim lsLines = ""
+            For liRow = 1 To lvGrid.Rows - 1
+                lsLines &= lvGrid(liRow, 1) & ":" & lvGrid(liRow, 7) & ":" & Val(lvGrid(liRow, 4)) & " "
+            Next
+            Assert.Equal("牛肉麵套餐:S1:220 布丁:S2:0 稍後飲料:S2:0 紅茶:S2:0 ", lsLines)
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmOrderList3 OrElse Not f.Visible Then Return False
+                               f.BeginInvoke(Sub() CType(f, fmOrderList3).cmdClear.PerformClick())
+                               Return True
+                           End Function)
+            Harness.Click(Of frmSure)("是")
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lvGrid, {EventArgs.Empty})
+            Assert.Equal(1, lvGrid.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 8: a sent set's later choice (稍後...): a click on it picks the part (fmPickS2) and sends it.
+    <Fact>
+    Public Sub SetLaterChoice()
+        ClearTable("G2C")
+        OrderTS("G2C", 0, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "牛肉麵套餐")
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        OrderTS("G2C", 1, Sub(f)
+                              Harness.Answer(Function(d)
+                                                 If TypeOf d IsNot fmPickS2 OrElse Not d.Visible Then Return False
+                                                 Harness.ClickButton(d, "套餐紅茶")
+                                                 Return True
+                                             End Function)
+                              Harness.Click(Of fmItemNote)("確定")
+                              f.fgTmp.Row = 3
+                              GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.fgTmp, {EventArgs.Empty})
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        Assert.Equal("套餐紅茶|>>套餐紅茶", Harness.Scalar("SELECT string_agg(ItemName, '|' ORDER BY RNo) FROM ORDERI WHERE TblName = 'G2C' AND ItemCode = 'A903'"))
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 9: 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
