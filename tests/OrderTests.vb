@@ -351,4 +351,27 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 12: with a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
+    <Fact>
+    Public Sub ConfirmPrintsLabel()
+        Dim lsOld = GetSetting("AP7", "KP", "LabelPrinter", "")
+        SaveSetting("AP7", "KP", "LabelPrinter", "G2Label")
+        ClearTable("G2B")
+        Dim ldStart = Now.AddSeconds(-1)
+        Try
+            OrderTS("G2B", 0, Sub(f)
+                                  f.chkPrintLabel.Checked = True
+                                  Harness.ClickButton(f.pnlMenu, "飲料")
+                                  Harness.ClickButton(f.pnlMenu, "綠茶")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            SaveSetting("AP7", "KP", "LabelPrinter", lsOld)
+        End Try
+        Dim lsLabels = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart).Select(Function(f) IO.File.ReadAllText(f))
+        Assert.Contains(lsLabels, Function(t) t.Contains("綠茶") AndAlso t.Contains("G2B"))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE TblName = 'G2B'")))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
 End Class
