@@ -351,6 +351,44 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Types a value into the next number pad (frmNumKey).
+    Private Sub AnswerNumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Job 12: 延單 holds the order back by minutes (the order's StoreID "@n"); the 叫號器 function key
+    ' writes the pager number into the sent order's remark.
+    <Fact>
+    Public Sub KPDelayAndCallNo()
+        ClearTable("G2A")
+        Dim lsKPDelay = gsKPDelay
+        gsKPDelay = "Y"
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = '叫號器' WHERE ParamID = 'FuncA'")
+        Try
+            OrderTS("G2A", 0, Sub(f)
+                                  AnswerNumKey("15")
+                                  f.cmdKPDelay.PerformClick()
+                                  Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+            OrderTS("G2A", 1, Sub(f)
+                                  AnswerNumKey("7")
+                                  f.cmdFuncA.PerformClick()
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            gsKPDelay = lsKPDelay
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
+        End Try
+        Assert.Equal("@15|@15|7", Harness.Scalar("SELECT h.StoreID || '|' || i.StoreID || '|' || h.Remark FROM ORDERH h JOIN ORDERI i ON i.OrderPID = h.OrderPID WHERE h.OrderPID = 'G2A-1'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Job 12: with a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
     <Fact>
     Public Sub ConfirmPrintsLabel()
