@@ -1,20 +1,414 @@
 Imports Xunit
 
-' Ordering on the order screen fmAP03 (counter service): JOBS.md part B.
+' Ordering on the order screen fmAP03: JOBS.md part B (jobs 8-13). Table-service tests run on the
+' tables G2A-G2C of the seed.
 Public Class OrderTests
+    Implements IDisposable
+
+    ' The invoice printer of the registry (shared with other runs) is unset while a test runs.
+    Private ReadOnly msInvPrintType As String
 
     Public Sub New()
         Harness.Init()
+        Harness.Unexpected.Clear()
+        msInvPrintType = GetSetting("BK3", "IP", "InvPrintType", "")
+        SaveSetting("BK3", "IP", "InvPrintType", "")
     End Sub
 
-    ' Job 8: a menu button adds its item to the order lines.
-    <Fact>
-    Public Sub MenuButtonAddsItem()
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SaveSetting("BK3", "IP", "InvPrintType", msInvPrintType)
+    End Sub
+
+    ' A new counter-service order screen (it reads the parameters), shown.
+    Private Function OpenQS() As fmAP03
+        Harness.Forms.fmAP03.Dispose()
         Dim lvForm = Harness.Forms.fmAP03
         lvForm.Show()
         Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+        Return lvForm
+    End Function
+
+    ' Types a code on the order screen as the keyboard or a barcode scanner does (KeyPreview).
+    Private Sub TypeKeys(ByVal pvForm As Form, ByVal psKeys As String)
+        Dim lvOnKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each lc As Char In psKeys
+            lvOnKeyPress.Invoke(pvForm, {New KeyPressEventArgs(lc)})
+        Next
+    End Sub
+
+    ' Empties a table of the tests: no orders, no sitting.
+    Private Sub ClearTable(ByVal psTblName As String)
+        For Each lsSQL In {"DELETE FROM ORDERI WHERE TblName = '#'", "DELETE FROM ORDERH WHERE TblName = '#'", "UPDATE TBLINFO SET SeqCount = 0, Status = '' WHERE TblName = '#'"}
+            goFC.Execute(lsSQL.Replace("#", psTblName))
+        Next
+    End Sub
+
+    ' Table service: a new order screen set up as the start does it (fmAP03.SetTableServie), opened
+    ' for a table by POSOrder as a table click on the floor map does; pvAction runs on the shown
+    ' screen and must close it (確認 or 離開).
+    Private Sub OrderTS(ByVal psTblName As String, ByVal piSeq As Integer, ByVal pvAction As Action(Of fmAP03))
+        Harness.Forms.fmAP03.Dispose()
+        gsTableService = "Y"
+        Dim lvForm = Harness.Forms.fmAP03
+        Try
+            lvForm.SetTableServie()
+            Harness.Answer(Function(f)
+                               If f IsNot lvForm OrElse Not f.Visible Then Return False
+                               f.BeginInvoke(Sub() pvAction(lvForm))
+                               Return True
+                           End Function)
+            lvForm.POSOrder("2", Harness.Scalar("SELECT TblNo FROM TBLINFO WHERE TblName = '" & psTblName & "'"), psTblName, piSeq)
+        Finally
+            lvForm.Dispose()
+            gsTableService = "N"
+        End Try
+    End Sub
+
+    ' Job 8: menu type and item buttons, the next page of a type, and a typed item code add lines.
+    <Fact>
+    Public Sub MenuButtonAddsItem()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Harness.ClickButton(lvForm.pnlMenu, "點心")
+            lvForm.cmdNextPage.PerformClick()
+            Harness.ClickButton(lvForm.pnlMenu, "仙草凍")
+            TypeKeys(lvForm, "A002" & vbCr)
+            Assert.Equal("仙草凍|45|排骨飯|150", lvForm.fgTmp(2, 1) & "|" & Val(lvForm.fgTmp(2, 4)) & "|" & lvForm.fgTmp(3, 1) & "|" & Val(lvForm.fgTmp(3, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 8: an unknown typed code gets the code's own message and adds nothing.
+    <Fact>
+    Public Sub UnknownCodeIsRefused()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.Click(Of frmMsg)("確定")
+            TypeKeys(lvForm, "ZZ99" & vbCr)
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 8: a set meal adds its parts; 換菜 swaps a part; 組合套餐 makes the lines after the set parts
+    ' of it; a double click on the lines opens the order list (fmOrderList3), whose 清除點單 empties them.
+    <Fact>
+    Public Sub SetMealSwapAndList()
+        Dim lvForm = OpenQS()
+        Dim lvGrid = lvForm.fgTmp
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵套餐")
+            lvGrid.Row = 2
+            lvForm.chkChangeItem.Checked = True
+            Harness.ClickButton(lvForm.pnlMenu, "點心")
+            Harness.ClickButton(lvForm.pnlMenu, "布丁")
+            Harness.ClickButton(lvForm.pnlMenu, "飲料")
+            Harness.ClickButton(lvForm.pnlMenu, "紅茶")
+            Harness.ClickButton(lvForm.pnlMenu, "主餐")
+            Harness.ClickButton(lvForm.pnlMenu, "組合套餐")
+            Dim lsLines = ""
+            For liRow = 1 To lvGrid.Rows - 1
+                lsLines &= lvGrid(liRow, 1) & ":" & lvGrid(liRow, 7) & ":" & Val(lvGrid(liRow, 4)) & " "
+            Next
+            Assert.Equal("牛肉麵套餐:S1:220 布丁:S2:0 稍後飲料:S2:0 紅茶:S2:0 ", lsLines)
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmOrderList3 OrElse Not f.Visible Then Return False
+                               f.BeginInvoke(Sub() CType(f, fmOrderList3).cmdClear.PerformClick())
+                               Return True
+                           End Function)
+            Harness.Click(Of frmSure)("是")
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lvGrid, {EventArgs.Empty})
+            Assert.Equal(1, lvGrid.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 8: a sent set's later choice (稍後...): a click on it picks the part (fmPickS2) and sends it.
+    <Fact>
+    Public Sub SetLaterChoice()
+        ClearTable("G2C")
+        OrderTS("G2C", 0, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "牛肉麵套餐")
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        OrderTS("G2C", 1, Sub(f)
+                              Harness.Answer(Function(d)
+                                                 If TypeOf d IsNot fmPickS2 OrElse Not d.Visible Then Return False
+                                                 Harness.ClickButton(d, "套餐紅茶")
+                                                 Return True
+                                             End Function)
+                              Harness.Click(Of fmItemNote)("確定")
+                              f.fgTmp.Row = 3
+                              GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.fgTmp, {EventArgs.Empty})
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        Assert.Equal("套餐紅茶|>>套餐紅茶", Harness.Scalar("SELECT string_agg(ItemName, '|' ORDER BY RNo) FROM ORDERI WHERE TblName = 'G2C' AND ItemCode = 'A903'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 9: 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
+    <Fact>
+    Public Sub ItemNotes()
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "主餐")
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmItemNote OrElse Not f.Visible Then Return False
+                               For Each lvBox As CheckBox In CType(f, fmItemNote).pnlNote.Controls
+                                   lvBox.Checked = lvBox.Text.StartsWith("不要辣") OrElse lvBox.Text.StartsWith("大碗")
+                               Next
+                               CType(f, fmItemNote).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdItemNote.PerformClick()
+            Assert.Equal("不要辣.大碗|200|200", lvForm.fgTmp(1, 10) & "|" & Val(lvForm.fgTmp(1, 5)) & "|" & Val(lvForm.fgTmp(1, 4)))
+            Harness.ClickButton(lvForm.pnlMenuNote, "加辣")
+            Harness.ClickButton(lvForm.pnlMenuNote, "大碗")
+            Assert.Equal("不要辣.加辣|180", lvForm.fgTmp(1, 10) & "|" & Val(lvForm.fgTmp(1, 4)))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 10: +1, price tier, 數量 (frmNumKey), -1, line order, a line, and quantity 0 deletes.
+    <Fact>
+    Public Sub QuantityPriceAndOrder()
+        Dim lvForm = OpenQS()
+        Dim lvGrid = lvForm.fgTmp
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "飲料")
+            Harness.ClickButton(lvForm.pnlMenu, "紅茶")
+            lvForm.cmdQtyAdd.PerformClick()
+            lvForm.cmdPrice2.PerformClick()
+            Assert.Equal("中|2|80", lvGrid(1, 2) & "|" & Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                               CType(f, frmNumKey).txtInput.Text = "5"
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdQty.PerformClick()
+            lvForm.cmdQtyMinus.PerformClick()
+            Assert.Equal("4|160", Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
+            Harness.ClickButton(lvForm.pnlMenu, "綠茶")
+            lvForm.cmdItemUp.PerformClick()
+            Assert.Equal("綠茶|紅茶", lvGrid(1, 1) & "|" & lvGrid(2, 1))
+            lvForm.cmdItemDown.PerformClick()
+            lvForm.cmdLine.PerformClick()
+            Assert.Equal("紅茶|綠茶|------", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid(3, 1))
+            lvGrid.Row = 1
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                               CType(f, frmNumKey).txtInput.Text = "0"
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdQty.PerformClick()
+            Assert.Equal("綠茶|------|3", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid.Rows)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 11: 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier.
+    <Fact>
+    Public Sub TakeOut()
+        ClearTable("G2B")
+        ClearTable("外帶G2")
+        goFC.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('TakeOutPriceType', '2')")
+        Try
+            OrderTS("G2B", 0, Sub(f)
+                                  Harness.ClickButton(f.pnlMenu, "飲料")
+                                  Harness.ClickButton(f.pnlMenu, "紅茶")
+                                  f.cmdTakeOut.PerformClick()
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+            OrderTS("外帶G2", 0, Sub(f)
+                                   Harness.ClickButton(f.pnlMenu, "飲料")
+                                   Harness.ClickButton(f.pnlMenu, "紅茶")
+                                   f.cmdOK.PerformClick()
+                               End Sub)
+        Finally
+            goFC.Execute("DELETE FROM xxPARAM WHERE ParamID = 'TakeOutPriceType'")
+        End Try
+        Assert.Equal("外帶|外帶|50.00", Harness.Scalar("SELECT Remark || '|' || ServType || '|' || Amt FROM ORDERI WHERE TblName = 'G2B'"))
+        Assert.Equal("外帶|2|40.00", Harness.Scalar("SELECT ServType || '|' || PriceType || '|' || Amt FROM ORDERI WHERE TblName = '外帶G2'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 13: 保留 holds the order under a name (a file) and prints the slip; on an empty order it
+    ' recalls a held one.
+    <Fact>
+    Public Sub HoldAndRecall()
+        Dim lsDir = AppDomain.CurrentDomain.BaseDirectory
+        Dim ldStart = Now
+        For Each lsFile In IO.Directory.GetFiles(lsDir, "HT*_G2H.txt")
+            IO.File.Delete(lsFile)
+        Next
+        Dim lsOld = GetSetting("AP7", "KP", "CPrinter", "")
+        SaveSetting("AP7", "KP", "CPrinter", "G2Pre")
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'Y' WHERE ParamID = 'TblHoldPrint'")
+        Dim lvForm = OpenQS()
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
+                               CType(f, fmPickTblHold).txtName.Text = "G2H"
+                               CType(f, fmPickTblHold).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            Harness.Click(Of frmMsg)("確定")
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            Assert.Single(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
+            Dim lsSlip = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart.AddSeconds(-1)).Select(Function(f) IO.File.ReadAllText(f))
+            Assert.Contains(lsSlip, Function(t) t.Contains("G2H") AndAlso t.Contains("牛肉麵"))
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
+                               CType(f, fmPickTblHold).lstHold.SelectedItem = "G2H"
+                               CType(f, fmPickTblHold).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Assert.Empty(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = 'N' WHERE ParamID = 'TblHoldPrint'")
+            SaveSetting("AP7", "KP", "CPrinter", lsOld)
+        End Try
+    End Sub
+
+    ' Job 13: with TblHold = P, 保留 saves the order as a pre-order (PO_H/PO_I, type HP); on an empty
+    ' order it recalls one of the day.
+    <Fact>
+    Public Sub HoldToPreOrder()
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'P' WHERE ParamID = 'TblHold'")
+        Dim lvForm = OpenQS()
+        Dim lsOrderNo As String = ""
+        Try
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Harness.Click(Of frmDate)("OK")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
+                               CType(f, fmToPO).txtRemark.Text = "G2PO"
+                               CType(f, fmToPO).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal(1, lvForm.fgTmp.Rows)
+            lsOrderNo = Harness.Scalar("SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO' AND OrderType = 'HP'")
+            Assert.Equal("牛肉麵|180.00", Harness.Scalar("SELECT ItemName || '|' || Amt FROM PO_I WHERE OrderNo = '" & lsOrderNo & "'"))
+            Harness.Click(Of frmDate)("OK")
+            Harness.Answer(Function(f)
+                               If TypeOf f IsNot fmPickPO OrElse Not f.Visible Then Return False
+                               CType(f, fmPickPO).lvList.Items.Cast(Of ListViewItem).First(Function(i) i.Text = lsOrderNo).Selected = True
+                               CType(f, fmPickPO).cmdOK.PerformClick()
+                               Return True
+                           End Function)
+            lvForm.cmdHold.PerformClick()
+            Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'TblHold'")
+            goFC.Execute("DELETE FROM PO_I WHERE OrderNo IN (SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO')")
+            goFC.Execute("DELETE FROM PO_H WHERE Remark = 'G2PO'")
+        End Try
+    End Sub
+
+    ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
+    <Fact>
+    Public Sub ConfirmSendsToKitchen()
+        Dim lsOld = GetSetting("AP7", "KP", "OK_Printer", "")
+        SaveSetting("AP7", "KP", "OK_Printer", "G2Kitchen")
+        ClearTable("G2A")
+        Try
+            OrderTS("G2A", 0, Sub(f)
+                                  Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            SaveSetting("AP7", "KP", "OK_Printer", lsOld)
+        End Try
+        Assert.Equal("牛肉麵|PA|180.00", Harness.Scalar("SELECT ItemName || '|' || KPort || '|' || Amt FROM ORDERI WHERE OrderPID = 'G2A-1'"))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERH WHERE OrderPID = 'G2A-1'")))
+        Dim lsSlip = IO.Directory.GetFiles(gPrintDir, "G2Kitchen_*").Select(Function(s) IO.File.ReadAllText(s)).Last()
+        Assert.Contains("G2A-1", lsSlip)
+        Assert.Contains("牛肉麵", lsSlip)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Types a value into the next number pad (frmNumKey).
+    Private Sub AnswerNumKey(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
+                           CType(f, frmNumKey).txtInput.Text = psValue
+                           CType(f, frmNumKey).cmdOK.PerformClick()
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Job 12: 延單 holds the order back by minutes (the order's StoreID "@n"); the 叫號器 function key
+    ' writes the pager number into the sent order's remark.
+    <Fact>
+    Public Sub KPDelayAndCallNo()
+        ClearTable("G2A")
+        Dim lsKPDelay = gsKPDelay
+        gsKPDelay = "Y"
+        goFC.Execute("UPDATE xxPARAM SET ParamValue = '叫號器' WHERE ParamID = 'FuncA'")
+        Try
+            OrderTS("G2A", 0, Sub(f)
+                                  AnswerNumKey("15")
+                                  f.cmdKPDelay.PerformClick()
+                                  Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+            OrderTS("G2A", 1, Sub(f)
+                                  AnswerNumKey("7")
+                                  f.cmdFuncA.PerformClick()
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            gsKPDelay = lsKPDelay
+            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
+        End Try
+        Assert.Equal("@15|@15|7", Harness.Scalar("SELECT h.StoreID || '|' || i.StoreID || '|' || h.Remark FROM ORDERH h JOIN ORDERI i ON i.OrderPID = h.OrderPID WHERE h.OrderPID = 'G2A-1'"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 12: with a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
+    <Fact>
+    Public Sub ConfirmPrintsLabel()
+        Dim lsOld = GetSetting("AP7", "KP", "LabelPrinter", "")
+        SaveSetting("AP7", "KP", "LabelPrinter", "G2Label")
+        ClearTable("G2B")
+        Dim ldStart = Now.AddSeconds(-1)
+        Try
+            OrderTS("G2B", 0, Sub(f)
+                                  f.chkPrintLabel.Checked = True
+                                  Harness.ClickButton(f.pnlMenu, "飲料")
+                                  Harness.ClickButton(f.pnlMenu, "綠茶")
+                                  f.cmdOK.PerformClick()
+                              End Sub)
+        Finally
+            SaveSetting("AP7", "KP", "LabelPrinter", lsOld)
+        End Try
+        Dim lsLabels = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart).Select(Function(f) IO.File.ReadAllText(f))
+        Assert.Contains(lsLabels, Function(t) t.Contains("綠茶") AndAlso t.Contains("G2B"))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE TblName = 'G2B'")))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
