@@ -453,28 +453,11 @@ Public Module bmBase
     ''' (caption file) has no use, as no caption file exists.</summary>
     Public Sub initCaption(ByVal poCtl As Control, Optional ByVal pbUseCaptionFile As Boolean = False)
         If poCtl Is Nothing Then Exit Sub
-        If TypeOf poCtl Is Form Then HideEndsModal(poCtl)
         Dim lsText As String = _T(poCtl.Text)
         If lsText <> poCtl.Text Then poCtl.Text = lsText
         For Each loChild As Control In poCtl.Controls
             initCaption(loChild, pbUseCaptionFile)
         Next
-    End Sub
-
-    ''' <summary>
-    ''' Mono gives the forms a ShowDialog disabled back only when the dialog closes with a DialogResult;
-    ''' the code ends its dialogs with Hide, which on Windows closes them with Cancel. Hooked once per
-    ''' form (the dialogs' New, initCaption): a modal form that is hidden gets its result.
-    ''' </summary>
-    Public Sub HideEndsModal(ByVal poForm As Form)
-        RemoveHandler poForm.VisibleChanged, AddressOf ModalHidden
-        AddHandler poForm.VisibleChanged, AddressOf ModalHidden
-    End Sub
-
-    Private Sub ModalHidden(ByVal sender As Object, ByVal e As EventArgs)
-        Dim loForm As Form = CType(sender, Form)
-        If loForm.Visible OrElse Not loForm.Modal Then Exit Sub
-        If loForm.DialogResult = DialogResult.None Then loForm.DialogResult = DialogResult.Cancel Else loForm.DialogResult = loForm.DialogResult
     End Sub
 
     ''' <summary>Centres a form on the screen.</summary>

@@ -18,7 +18,6 @@ Public Class fmPayType
 
     Public Sub New()
         InitializeComponent()
-        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

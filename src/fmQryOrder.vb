@@ -23,7 +23,6 @@ Public Class fmQryOrder
 
     Public Sub New()
         InitializeComponent()
-        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

@@ -13,7 +13,6 @@ Public Class frmANumKey
 
     Public Sub New()
         InitializeComponent()
-        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

@@ -16,7 +16,6 @@ Public Class frmCombo
 
     Public Sub New()
         InitializeComponent()
-        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()

@@ -18,7 +18,6 @@ Public Class frmSelect
 
     Public Sub New()
         InitializeComponent()
-        bmBase.HideEndsModal(Me)
     End Sub
 
     Private Sub InitializeComponent()
