@@ -13,6 +13,18 @@ bash stubs/Standins/place.sh src/bin/Debug/net48/drives
 for d in drawer cd scale; do
     [ -e /tmp/ap03-${d}0 ] || socat pty,raw,echo=0,link=/tmp/ap03-${d}0 pty,raw,echo=0,link=/tmp/ap03-${d}1 &
 done
+# first start: the printers (AP7\KP in the VB registry, which Mono keeps under ~/.mono/registry);
+# each prints to a file named after it in the print folder
+lsKP="$HOME/.mono/registry/CurrentUser/software/vb and vba program settings/ap7/kp"
+if [ ! -e "$lsKP/values.xml" ]; then
+    mkdir -p "$lsKP"
+    { echo "<values>"
+      for p in OrderPrinter:ORDER BillPrinter:BILL OK_Printer:KITCHEN OB_Printer:BAR LabelPrinter:LABEL \
+               PackPrinter:PACK ToGoPrinter:TOGO CPrinter:CHECK; do
+          echo "<value name=\"${p%%:*}\" type=\"string\">${p##*:}</value>"
+      done
+      echo "</values>"; } > "$lsKP/values.xml"
+fi
 export MONO_IOMAP=all
 if [ -z "$DISPLAY" ]; then
     exec xvfb-run -a mono src/bin/Debug/net48/AP03.exe
