@@ -13,6 +13,7 @@ bash stubs/Standins/place.sh src/bin/Debug/net48/drives
 for d in drawer cd scale; do
     [ -e /tmp/ap03-${d}0 ] || socat pty,raw,echo=0,link=/tmp/ap03-${d}0 pty,raw,echo=0,link=/tmp/ap03-${d}1 &
 done
+mono src/bin/Debug/net48/drives/C/Scale/Scale.exe /tmp/ap03-scale1 &
 # first start: the printers (AP7\KP in the VB registry, which Mono keeps under ~/.mono/registry);
 # each prints to a file named after it in the print folder
 lsKP="$HOME/.mono/registry/CurrentUser/software/vb and vba program settings/ap7/kp"

@@ -680,6 +680,11 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (1, 903, 'A903', '套餐紅茶',   '',   'B', 0,   'D', '牛肉麵套餐'),
  (1, 904, 'A904', '套餐綠茶',   '',   'B', 0,   'D', '牛肉麵套餐');
 
+-- A weighed item of job 8: CtrlFlag WS reads the scale (fmAP03.getWeightScale); Price1 is the price
+-- of a kilogram, the unit is taken from the name's last two characters (公斤).
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, KPType, Price1, CtrlFlag) VALUES
+ (1, 7, 'A007', '滷味每公斤', 'A', 300, 'WS');
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),

@@ -64,6 +64,12 @@ Public Module bmPort
         Catch ex As IOException When Path.DirectorySeparatorChar = "/"c AndAlso ex.Message.Contains("ioctl")
             Try
                 Dim loPty As New FileStream(DeviceName(psPort), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+                ' A real port gets nothing of what came while it was closed; a pseudo-terminal keeps
+                ' it (a scale's old weights): what is waiting is read away, until 50 ms are quiet.
+                Dim loFd As New PollFd With {.fd = loPty.SafeFileHandle.DangerousGetHandle.ToInt32, .events = 1}, lb(4095) As Byte, liWait As Integer = 0
+                Do While poll(loFd, 1, liWait) > 0 AndAlso loPty.Read(lb, 0, lb.Length) > 0
+                    liWait = 50
+                Loop
                 SyncLock moPorts
                     miNextHandle += 1
                     moPtys(miNextHandle) = loPty

@@ -21,4 +21,5 @@ put "$ROOT/C/GoBK/GoOrder.exe"
 put "$ROOT/C/GoBK/ddpost.exe"
 put "$ROOT/C/EDC/EDC.exe"
 put "$ROOT/C/SVC/SVC.exe"
+put "$ROOT/C/Scale/Scale.exe"
 for n in BKICCard InvPost BKPrintInv APSendHQ BKPunch; do put "$APP/$n.exe"; done
