@@ -665,6 +665,19 @@ INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (3, 2, '補開發票', '', 0, 0),
  (3, 3, '補帳', '', 0, 0);
 
+-- Customer coupons and tickets (job 45), menu items cmdMenuItem_Click runs by name: HIQ票券抵扣 /
+-- HIQ票券沖正 (DRADAVEX coupons through CTK; the coupon item is the type 988 row whose Remark starts
+-- with the coupon's name and "/"), 總公司禮券核銷 / 取消票券 (DALDATO vouchers through APICTK).
+INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
+ (118, '票券', '', '', '', '');
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
+ (118, 1, 'TQ01', 'HIQ票券抵扣',   '', '', 0, 0, 0),
+ (118, 2, 'TQ02', 'HIQ票券沖正',   '', '', 0, 0, 0),
+ (118, 3, 'TQ03', '總公司禮券核銷', '', '', 0, 0, 0),
+ (118, 4, 'TQ04', '取消票券',       '', '', 0, 0, 0);
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Remark) VALUES
+ (988, 1, 'TQ81', 'HIQ折抵券100元', '', '', -100, 'HIQ折抵券100元/100');
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),

@@ -2161,7 +2161,7 @@ EH:
             WriteLog(vMsg)
             Exit Function
         End If
-        SR = New StreamReader(vPath, System.Text.Encoding.Default)
+        SR = New StreamReader(FSPath(vPath), System.Text.Encoding.Default)
         ' Only the first non-blank line of the reply is used. Any later lines are ignored.
         Do While Not SR.EndOfStream '讀出店家資料的最新一筆資訊
             sData = SR.ReadLine
@@ -2448,7 +2448,7 @@ EH:
         ' reply file itself open.
         FileCopy(vPathIn, vPathOut)
         sData = ""
-        SR = New StreamReader(vPathOut, System.Text.Encoding.Default)
+        SR = New StreamReader(FSPath(vPathOut), System.Text.Encoding.Default)
         Do While Not SR.EndOfStream '讀出店家資料的最新一筆資訊
             sData = SR.ReadLine
             If sData.Trim <> "" Then Exit Do

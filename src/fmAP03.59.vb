@@ -357,7 +357,7 @@ MyErrorHandler:
                 UDT_TK.TxnType = "QUERYTIK"
         End Select
 
-        UDT_TK.TKAPID = "YOUR_TKAPID"
+        UDT_TK.TKAPID = "VALTANO"
         UDT_TK.TKNo = vScanData
 
         UDT_TK.CALL_TIME_OUT = 2

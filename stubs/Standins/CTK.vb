@@ -27,6 +27,10 @@ Option Explicit On
 '                                QUERYTK answers the ticket's batch (its number) and REDEEMTK of
 '                                the batch "ItemCode@Hash@POSID@Price"; HIQT QUERYTK answers
 '                                "Name,Price,TKNo,TKNo,UseFlag" (a voucher of its own type, unused)
+'   COUPSGQY / COUPREDM (DRADAVEX2)  member TKNo, coupon LINE_CardNo (a ticket): COUPSGQY RMSG
+'                                "1,VIPNo,Coupon,Name|n|n" (n = 1 unused, 0 used); COUPREDM marks it
+'                                used (JKOS_PayInfo "cancel": takes the use back): RMSG
+'                                "1,VIPNo,Coupon,Ref,Quantity", Ref made from the coupon and LINE_PayInfo
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
 '                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
 '   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
@@ -154,6 +158,19 @@ Public Module bmCTK
                 Ticket(poReq, poAns, If(lsType = "USEGIFT" AndAlso Split(Req(poReq, "TKNo"), ",").Length > 2, Split(Req(poReq, "TKNo"), ",")(2), If(lsTK <> "", lsTK, lsR(0))), "used")
             Case "禮券銷售"
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "sold")
+
+            Case "COUPSGQY"
+                lsID = Req(poReq, "LINE_CardNo")
+                Dim loTK As Dictionary(Of String, String) = ReadState("CTK.tickets")
+                If Not loTK.ContainsKey(lsID) Then Refuse(poAns, "0001", "coupon not found " & lsID) : Exit Sub
+                lsM = (loTK(lsID) & ",,,").Split(","c)
+                ldPts = If(lsM(2) = "used", 0, 1)
+                poAns("RMSG") = "1," & lsTK & "," & lsID & "," & lsM(3) & "|" & ldPts & "|" & ldPts
+            Case "COUPREDM"
+                lsID = Req(poReq, "LINE_CardNo")
+                Ticket(poReq, poAns, lsID, If(Req(poReq, "JKOS_PayInfo") = "cancel", "back", "used"))
+                If poAns.ContainsKey("CTK_RCode") Then Exit Sub
+                poAns("RMSG") = "1," & lsTK & "," & lsID & ",RD" & HashOf(lsID & "|" & Req(poReq, "LINE_PayInfo")).ToString("x8") & "," & Req(poReq, "Quantity")
 
             Case "VIPQUERY", "QUERYVIP", "CUSTDATA", "USERDATA"
                 lsVIP = If(lsR(0) <> "", lsR(0), lsTK)

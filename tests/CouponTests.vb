@@ -1,0 +1,176 @@
+Imports System.IO
+Imports Xunit
+
+' Customer-specific coupons and tickets of the order screen's menu items (fmAP03.18.vb:58-233):
+' JOBS.md part F, job 45.
+Public Class CouponTests
+    Implements IDisposable
+
+    Private Const ITEMNOTE As Integer = 10
+    Private ReadOnly mvMsgs As New List(Of String)
+    Private ReadOnly msCustApp As String = gvCustApp
+    Private mbDone As Boolean = False
+
+    Public Sub New()
+        Harness.Init()
+        Harness.Forms.fmAP03 = Nothing
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mbDone = True
+        Dim ldEnd = Now.AddMilliseconds(300)
+        Do While Now < ldEnd
+            Application.DoEvents()
+        Loop
+        gvCustApp = msCustApp
+        Harness.Forms.fmAP03 = Nothing
+    End Sub
+
+    ' Queues: the next visible form of type T has its text recorded and this button clicked.
+    Private Sub Reply(Of T As Form)(ByVal psButton As String)
+        Harness.Answer(Function(f)
+                           If mbDone Then Return True
+                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
+                           mvMsgs.Add(Harness.AllText(f))
+                           Dim lvButton = Harness.FindButton(f, psButton)
+                           f.BeginInvoke(Sub() lvButton.PerformClick())
+                           Return True
+                       End Function)
+    End Sub
+
+    ' Queues: the next frmNumKey / frmANumKey gets psValue typed and OK.
+    Private Sub Type(ByVal psValue As String)
+        Harness.Answer(Function(f)
+                           If mbDone Then Return True
+                           If Not f.Visible Then Return False
+                           If TypeOf f Is frmNumKey Then
+                               CType(f, frmNumKey).txtInput.Text = psValue
+                               CType(f, frmNumKey).cmdOK.PerformClick()
+                           ElseIf TypeOf f Is frmANumKey Then
+                               CType(f, frmANumKey).txtInput.Text = psValue
+                               CType(f, frmANumKey).cmdOK.PerformClick()
+                           Else
+                               Return False
+                           End If
+                           Return True
+                       End Function)
+    End Sub
+
+    Private Function Order(ParamArray psItems() As String) As fmAP03
+        Dim lvForm = Harness.Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        For Each lsItem In psItems
+            Harness.ClickButton(lvForm.pnlMenu, lsItem)
+        Next
+        Return lvForm
+    End Function
+
+    Private Function LastRow(ByVal pvForm As fmAP03, ByVal piCol As Integer) As String
+        Return pvForm.fgTmp(pvForm.fgTmp.Rows - 1, piCol) & ""
+    End Function
+
+    ' The member app's QR code: its 12th quoted string is the member card, the 14th the coupon.
+    Private Function HiqQR(ByVal psCard As String, ByVal psCoupon As String) As String
+        Return "{""a"":""1"",""b"":""2"",""c"":""3"",""d"":""4"",""e"":""5"",""card"":""" & psCard & """,""coupon"":""" & psCoupon & """}"
+    End Function
+
+    ' HIQ (DRADAVEX): HIQ票券抵扣 scans the member's coupon, queries it (DRADAVEX2/COUPSGQY), takes
+    ' the quantity, redeems it (COUPREDM), logs VCARDLOG 票券核銷 and adds the coupon's type-988 item.
+    <Fact>
+    Public Sub HiqCouponRedeemed()
+        Dim lsCP As String = "HQ" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsCP & "=TQ81,100,sold,HIQ折抵券100元" & vbCrLf)
+        gvCustApp = "DRADAVEX"
+        Dim lvForm = Order("票券")
+        lvForm.lblVipNo.Text = "HV13"
+        Type(HiqQR("HV13", lsCP))
+        Reply(Of frmMsg)("確定")
+        Type("1")
+        Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
+        Assert.Contains("可抵扣數量:1", mvMsgs(0))
+        Assert.Equal("HIQ折抵券100元", LastRow(lvForm, 1))
+        Assert.StartsWith(lsCP & "~RD", LastRow(lvForm, ITEMNOTE))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '票券核銷' AND CardNo = '" & lsCP & "' AND Remark = 'HV13' AND TxnPoint = 1")))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE ItemName = 'HIQ折抵券100元' AND Remark LIKE '" & lsCP & "~RD%'")))
+        Assert.Contains(lsCP & "=TQ81,100,used", File.ReadAllText(FSPath("C:\CTK\CTK.tickets")))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' HIQ: a coupon already used has nothing left to redeem; asking for one gets the code's message
+    ' and adds nothing.
+    <Fact>
+    Public Sub HiqUsedCouponRefused()
+        Dim lsCP As String = "HQ" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsCP & "=TQ81,100,used,HIQ折抵券100元" & vbCrLf)
+        gvCustApp = "DRADAVEX"
+        Dim lvForm = Order("票券")
+        lvForm.lblVipNo.Text = "HV13"
+        Dim liRows = lvForm.fgTmp.Rows
+        Type(HiqQR("HV13", lsCP))
+        Reply(Of frmMsg)("確定")
+        Type("1")
+        Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
+        Assert.Contains("可抵扣數量:0", mvMsgs(0))
+        Assert.Contains("數量輸入超過可抵扣數量, 請重新操作", mvMsgs(1))
+        Assert.Equal(liRows, lvForm.fgTmp.Rows)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' DALDATO: 總公司禮券核銷 queries the scanned voucher through APICTK (QUERYTIK) and adds the
+    ' redemption line at minus its price.
+    <Fact>
+    Public Sub DaldatoVoucherRedeemed()
+        Dim lsTK As String = "L13" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\APICTK\APICTK.tickets"), lsTK & ",500,1,0" & vbCrLf)
+        gvCustApp = "DALDATO"
+        Dim lvForm = Order("票券")
+        Type(lsTK)
+        Harness.ClickButton(lvForm.pnlMenu, "總公司禮券核銷")
+        Assert.Equal("路易莎總公司禮券(核銷)", LastRow(lvForm, 1))
+        Assert.Equal("~" & lsTK, LastRow(lvForm, ITEMNOTE))
+        Assert.Equal(-500D, CDec(ValFS(LastRow(lvForm, 4))))
+        Assert.Contains("QUERYTIK0000" & lsTK & " => 0000 1," & lsTK & ",sold,500,true", File.ReadAllText(FSPath("C:\APICTK\APICTK.log")))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' DALDATO: a voucher already used gets the code's message and no line.
+    <Fact>
+    Public Sub DaldatoUsedVoucherRefused()
+        Dim lsTK As String = "L13" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\APICTK\APICTK.tickets"), lsTK & ",500,1,1" & vbCrLf)
+        gvCustApp = "DALDATO"
+        Dim lvForm = Order("票券")
+        Dim liRows = lvForm.fgTmp.Rows
+        Type(lsTK)
+        Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "總公司禮券核銷")
+        Assert.Contains("無法核銷, 請與發券單位聯繫", mvMsgs(0))
+        Assert.Equal(liRows, lvForm.fgTmp.Rows)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' TGV2: while the order holds a TGV2 (movie ticket) line whose online order is paid, a menu
+    ' click is refused with the code's message.
+    <Fact>
+    Public Sub Tgv2PaidOrderLocked()
+        goFC.Execute("DELETE FROM PO_H WHERE OrderNo = 'G13TGV2'")
+        goFC.Execute("INSERT INTO PO_H (OrderNo, OrderType, PayType) VALUES ('G13TGV2', 'TGV2', 'LINEPAY')")
+        Try
+            gvCustApp = "TGV2"
+            Dim lvForm = Order()
+            lvForm.fgTmp.Rows += 1
+            lvForm.fgTmp(lvForm.fgTmp.Rows - 1, 1) = "TGV2電影票"
+            lvForm.fgTmp(lvForm.fgTmp.Rows - 1, ITEMNOTE) = "TGVG13TGV2"
+            Reply(Of frmMsg)("確定")
+            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+            Assert.Contains("該筆交易為線上點餐已付款,無法調整點單內容", mvMsgs(0))
+            Assert.Equal("TGV2電影票", LastRow(lvForm, 1))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            goFC.Execute("DELETE FROM PO_H WHERE OrderNo = 'G13TGV2'")
+        End Try
+    End Sub
+
+End Class
