@@ -129,6 +129,48 @@ Public Class RefundTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' 12CM會員沖正 of an accrual with a reference (the reply of the checkout's ADDPOINT) voids that
+    ' accrual (VOIDTXN): the member loses its points again and the row is marked.
+    <Fact>
+    Public Sub Reverse12CMPointsWithReference()
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), "G11VIP2=G11,10" & vbCrLf)
+        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = "12CM", .TxnType = "ADDPOINT", .CTK_Request = "G11VIP2,300,交易結帳,G11麵@300@1"}
+        Assert.True(bmCTK.ProcCTK(lvCTK))
+        Assert.Contains("G11VIP2=G11,13", CTKState("CTK.members"))
+        SetLog("TxnType = '12CM累點', CardNo = 'G11VIP2', Remark = '12CM:" & Split(lvCTK.RMSG, ",")(1) & "'")
+        Dim lsOld = SetParam("TKAPID", "12CM")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmMsg)("取消交易成功", "確定")
+            lvForm.cmdVoid12CM.PerformClick()
+            Assert.Contains("G11VIP2=G11,10", CTKState("CTK.members"))
+            Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        Finally
+            SetParam("TKAPID", lsOld)
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' 12CM會員沖正 of a redeemed 12CM ticket (REFUNDTK with the row's remark) takes its use back.
+    <Fact>
+    Public Sub Refund12CMTicket()
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), "G11CM1=A01,100,sold,12CM券" & vbCrLf)
+        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = "12CM", .TxnType = "REDEEMTK", .CTK_Request = "G11CM1"}
+        Assert.True(bmCTK.ProcCTK(lvCTK))
+        SetLog("TxnType = '12CM票券', CardNo = 'G11VIP2', Remark = 'G11VIP2," & gPOSID & "," & Split(lvCTK.RMSG, "@")(1) & ",100'")
+        Dim lsOld = SetParam("TKAPID", "12CM")
+        Try
+            Dim lvForm = Open()
+            Reply(Of frmMsg)("取消交易成功", "確定")
+            lvForm.cmdVoid12CM.PerformClick()
+            Assert.Contains("G11CM1=A01,100,sold", CTKState("CTK.tickets"))
+            Assert.Equal("12CM票券_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        Finally
+            SetParam("TKAPID", lsOld)
+        End Try
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' 票券沖正 takes back the use of a redeemed LINE voucher (LNTK) and marks the row; a second
     ' reversal is refused.
     <Fact>

@@ -13,7 +13,10 @@ Option Explicit On
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
 '                                CTK_Request): RMSG "TxnID,-Amount"
 '   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
-'                                added to the member: RMSG "Added,Total"
+'                                added to the member: RMSG "Added,Total"; 12CM ADDPOINT request
+'                                "Mobile,Amount,Desc,Items": RMSG "Added,Ref", the accrual kept in
+'                                CTK.payments ("Ref=12CM,Points,VIPNo") so that a VOIDTXN of Ref
+'                                takes the points back
 '   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining,Amount"
 '                                (one point pays 1)
 '   GETTOKEN (TAOD)              member (CTK_Request): RMSG "Token,SecretKey" made from its number
@@ -21,7 +24,8 @@ Option Explicit On
 '   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / TKINFO / USEGIFT / QUERYTK / 禮券銷售 / 禮券核銷
 '                                a ticket (TKNo or the first field of CTK_Request): RMSG
 '                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
-'                                it used, REFUNDTK takes the use back, 禮券銷售 marks it sold;
+'                                it used, REFUNDTK takes the use back (12CM: the remark
+'                                "VIPNo,POSID,Hash,Amount", the ticket whose hash it is), 禮券銷售 marks it sold;
 '                                LNTK TKNo "OPDate,TxnNo,Code,Qty,RefTxnNo": the ticket is Code, and
 '                                a RefTxnNo (the redemption's TxnNo) takes its use back; 12CM
 '                                QUERYTK answers the ticket's batch (its number) and REDEEMTK of
@@ -97,15 +101,21 @@ Public Module bmCTK
                 poAns("RMSG") = lsID & "," & ldAmt.ToString("0")
 
             Case "GETPOINT", "ADDPOINT", "MIXTRANS"
-                lsVIP = If(lsR.Length > 1, lsR(1), lsTK)
+                lsVIP = If(lsAPID = "12CM", lsR(0), If(lsR.Length > 1, lsR(1), lsTK))
                 If lsVIP = "" Then Refuse(poAns, "0001", "no member") : Exit Sub
-                If lsR.Length > 2 Then ldAmt = NumOf(lsR(2))
+                If lsR.Length > 2 OrElse lsAPID = "12CM" Then ldAmt = NumOf(lsR(If(lsAPID = "12CM", 1, 2)))
                 ldPts = If(lsType = "MIXTRANS", 0, Math.Floor(ldAmt / 100))
                 lsM = Member(loVIP, lsVIP, True)
                 lsM(1) = (NumOf(lsM(1)) + ldPts).ToString("0")
                 loVIP(lsVIP) = String.Join(",", lsM)
                 SaveState("CTK.members", loVIP)
                 poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
+                If lsAPID = "12CM" Then
+                    lsID = "CM" & Now.ToString("yyMMddHHmmss") & (HashOf(lsVIP & "|" & Now.Ticks) Mod 10000UI).ToString("0000")
+                    loPay(lsID) = lsAPID & "," & ldPts.ToString("0") & "," & lsVIP
+                    SaveState("CTK.payments", loPay)
+                    poAns("RMSG") = ldPts.ToString("0") & "," & lsID
+                End If
 
             Case "CASHDIST", "REDEEM", "DEDUCTPT"
                 If lsType = "REDEEM" AndAlso lsAPID <> "OCBS" Then
@@ -153,6 +163,9 @@ Public Module bmCTK
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsR(0)) : Exit Sub
                 poAns("RMSG") = "TK" & HashOf(lsR(0)).ToString("x8") & ",SK" & HashOf("SK" & lsR(0)).ToString("x8")
             Case "REFUNDTK"
+                If lsAPID = "12CM" AndAlso lsR.Length > 2 Then
+                    lsTK = ReadState("CTK.tickets").Keys.FirstOrDefault(Function(k) HashOf(k).ToString("x8") = lsR(2))
+                End If
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "back")
             Case "USEGIFT", "禮券核銷"
                 Ticket(poReq, poAns, If(lsType = "USEGIFT" AndAlso Split(Req(poReq, "TKNo"), ",").Length > 2, Split(Req(poReq, "TKNo"), ",")(2), If(lsTK <> "", lsTK, lsR(0))), "used")
@@ -192,6 +205,14 @@ Public Module bmCTK
                     If Not loPay.ContainsKey(lsID) Then Refuse(poAns, "0001", "payment not found " & lsID) : Exit Sub
                     poAns("CTK_TxnID") = lsID
                     poAns("RMSG") = lsID & ",-" & Split(loPay(lsID), ",")(1)
+                    lsM = Split(loPay(lsID), ",")
+                    If lsM(0) = "12CM" AndAlso lsM.Length > 2 Then
+                        ldPts = NumOf(lsM(1)) : lsVIP = lsM(2)
+                        lsM = Member(loVIP, lsVIP, True)
+                        lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
+                        loVIP(lsVIP) = String.Join(",", lsM)
+                        SaveState("CTK.members", loVIP)
+                    End If
                     loPay.Remove(lsID)
                     SaveState("CTK.payments", loPay)
                 Else
