@@ -97,6 +97,56 @@ Public Class CouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' HIQ票券沖正 in table service (the order screen opened from the floor map): the coupon redeemed
+    ' and saved on the table's order is reversed (COUPREDM cancel), is free again and its VCARDLOG
+    ' row is marked; the order line is zeroed.
+    <Fact>
+    Public Sub HiqCouponReversedAtTable()
+        Dim lsCP As String = "HQ" & (Now.Ticks Mod 100000000L)
+        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsCP & "=TQ81,100,sold,HIQ折抵券100元" & vbCrLf)
+        goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 97, 'G16', 1)")
+        gvCustApp = "DRADAVEX"
+        Dim lsOld = gsTableService
+        Dim lvForm = Harness.Forms.fmAP03
+        Dim lsNote As String = "", lsQty As String = ""
+        Try
+            gsTableService = "Y"
+            Harness.Answer(Function(f)
+                               If f IsNot lvForm OrElse Not f.Visible Then Return False
+                               lvForm.BeginInvoke(Sub()
+                                                      Harness.ClickButton(lvForm.pnlMenu, "票券")
+                                                      lvForm.lblVipNo.Text = "HV16"
+                                                      Type(HiqQR("HV16", lsCP))
+                                                      Reply(Of frmMsg)("確定")
+                                                      Type("1")
+                                                      Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
+                                                      lvForm.fgTmp.Row = lvForm.fgTmp.Rows - 1
+                                                      Reply(Of frmSure)("是")
+                                                      Reply(Of frmMsg)("確定")
+                                                      Harness.ClickButton(lvForm.pnlMenu, "HIQ票券沖正")
+                                                      lsNote = LastRow(lvForm, ITEMNOTE)
+                                                      lsQty = LastRow(lvForm, 3)
+                                                      lvForm.cmdExit.PerformClick()
+                                                  End Sub)
+                               Return True
+                           End Function)
+            lvForm.POSOrder("1", "97", "G16", 1)
+            Assert.Equal("操作取消", lsNote)
+            Assert.Equal("0", lsQty)
+            Assert.Contains(lsCP & "=TQ81,100,sold", File.ReadAllText(FSPath("C:\CTK\CTK.tickets")))
+            Assert.Equal("已沖正", Harness.Scalar("SELECT POSID FROM VCARDLOG WHERE TxnType = '票券核銷' AND CardNo = '" & lsCP & "'"))
+            Assert.Equal(0, CInt(Harness.Scalar("SELECT SUM(Qty) FROM ORDERI WHERE TblName = 'G16' AND ItemName = 'HIQ折抵券100元'")))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            gsTableService = lsOld
+            lvForm.Dispose()
+            Harness.Forms.fmTblInfo.Dispose()
+            goFC.Execute("delete from ORDERI where TblName = 'G16'")
+            goFC.Execute("delete from ORDERH where TblName = 'G16'")
+            goFC.Execute("delete from TBLINFO where TblName = 'G16'")
+        End Try
+    End Sub
+
     ' HIQ: a coupon already used has nothing left to redeem; asking for one gets the code's message
     ' and adds nothing.
     <Fact>
