@@ -2,47 +2,15 @@ Imports Xunit
 
 ' The bill's charges on the order screen fmAP03: JOBS.md part B, jobs 18 (rest) to 21.
 Public Class ChargeTests
+    Implements IDisposable
 
     Public Sub New()
         Harness.Init()
     End Sub
 
-    Private Sub NumKey(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmNumKey).txtInput.Text = psValue
-                           CType(f, frmNumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
     End Sub
-
-    Private Sub Pick(ByVal piRow As Integer)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
-                           CType(f, frmCombo).fgCode.Row = piRow
-                           CType(f, frmCombo).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    Private Sub DoubleClick(ByVal pvControl As Control)
-        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvControl, {EventArgs.Empty})
-    End Sub
-
-    Private Sub SetParam(ByVal psID As String, ByVal psValue As String)
-        bmADODB.ParamExecute(Nothing, "UPDATE xxPARAM SET ParamValue = ? WHERE ParamID = ?", psValue, psID)
-    End Sub
-
-    ' A fresh order screen (it reads its parameters when made) with 牛肉麵 180 and 排骨飯 150.
-    Private Function OpenOrder() As fmAP03
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
-        Return lvForm
-    End Function
 
     ' A fresh order screen on table psTable, opened as the floor map opens it (POSOrder, modal; hidden
     ' at once and shown again modeless here).
@@ -63,14 +31,14 @@ Public Class ChargeTests
     ' Job 18: 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
     <Fact>
     Public Sub TotalDiscountLine()
-        Dim lvForm = OpenOrder()
+        Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
         lvForm.cmdTotalDO.Visible = True        ' hidden in the designer; nothing else shows it
-        Pick(2)
+        Harness.Pick(2)
         lvForm.cmdTotalDO.PerformClick()
         Assert.Equal("TD90", lvForm.fgTmp(3, 1) & "")
         Assert.Equal(-33D, CDec(lvForm.fgTmp(3, 4)))
         Assert.Equal("297", lvForm.lblOrderAmt.Text)
-        Pick(2)
+        Harness.Pick(2)
         Harness.Click(Of frmMsg)("確定")
         lvForm.cmdTotalDO.PerformClick()
         Assert.Contains("已作過總額折價", Harness.Forms.frmMsg.lblMsg.Text)
@@ -81,10 +49,9 @@ Public Class ChargeTests
     ' Job 18: a double click on the discount (InputDiscountFree = Y) takes a typed amount off.
     <Fact>
     Public Sub TypedDiscount()
-        Dim lvForm = OpenOrder()
-        lvForm.cmdShowCheck.PerformClick()
-        NumKey("30")
-        DoubleClick(lvForm.lblDiscount)
+        Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
+        Harness.Key("30")
+        Harness.Raise(lvForm.lblDiscount, "OnDoubleClick")
         Assert.Equal("30", lvForm.lblDiscount.Text)
         Assert.Equal("300", lvForm.lblCheckAmt.Text)
         Assert.Equal("折讓", lvForm.cmdDiscount.Tag)
@@ -96,44 +63,35 @@ Public Class ChargeTests
     ' with 不計算促銷 ticked it does not.
     <Fact>
     Public Sub PromotionOnAndOff()
-        SetParam("CalcPromo", "Y")
-        Try
-            Dim lvForm = OpenOrder()
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-            Harness.Click(Of frmMsg)("確定")
-            lvForm.cmdShowCheck.PerformClick()
-            Assert.Contains("促銷折價: -36", Harness.Forms.frmMsg.lblMsg.Text)
-            Assert.Equal("474", lvForm.lblCheckAmt.Text)
-            lvForm = OpenOrder()
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-            lvForm.ChkNoPromo.Checked = True
-            lvForm.cmdShowCheck.PerformClick()
-            Assert.Equal("510", lvForm.lblCheckAmt.Text)
-            Assert.Empty(Harness.Unexpected)
-            lvForm.Dispose()
-        Finally
-            SetParam("CalcPromo", "N")
-        End Try
+        Harness.Param("CalcPromo", "Y")
+        Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.Contains("促銷折價: -36", Harness.Forms.frmMsg.lblMsg.Text)
+        Assert.Equal("474", lvForm.lblCheckAmt.Text)
+        lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.ChkNoPromo.Checked = True
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.Equal("510", lvForm.lblCheckAmt.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
     End Sub
 
     ' Job 19: with CalcService = Y, 結帳 charges 10% service (ServiceRate); 服務費 types another.
     <Fact>
     Public Sub ServiceCharge()
-        SetParam("CalcService", "Y")
-        Try
-            Dim lvForm = OpenOrder()
-            lvForm.cmdShowCheck.PerformClick()
-            Assert.Equal("33", lvForm.lblService.Text)
-            Assert.Equal("363", lvForm.lblCheckAmt.Text)
-            NumKey("50")
-            lvForm.cmdService.PerformClick()
-            Assert.Equal("50", lvForm.lblService.Text)
-            Assert.Equal("380", lvForm.lblCheckAmt.Text)
-            Assert.Empty(Harness.Unexpected)
-            lvForm.Dispose()
-        Finally
-            SetParam("CalcService", "N")
-        End Try
+        Harness.Param("CalcService", "Y")
+        Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
+        Assert.Equal("33", lvForm.lblService.Text)
+        Assert.Equal("363", lvForm.lblCheckAmt.Text)
+        Harness.Key("50")
+        lvForm.cmdService.PerformClick()
+        Assert.Equal("50", lvForm.lblService.Text)
+        Assert.Equal("380", lvForm.lblCheckAmt.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
     End Sub
 
     ' Job 19: a table with a minimum charge (TBLINFO RoomPrice 500) asks at 結帳 to add the
@@ -195,16 +153,16 @@ Public Class ChargeTests
         lvForm.tabPage.SelectedIndex = 0                ' as ShowForm opens it
         lvForm.cmdExtention.PerformClick()
         Assert.Contains("沒有找到相關函式庫", lvForm.lblMsg.Text)
-        NumKey("0922333444") : lvForm.cmdTel.PerformClick()
-        Pick(2) : lvForm.cmdAddr1.PerformClick()        ' row 1 is 新增..
-        Pick(2) : lvForm.cmdAddr20.PerformClick()
-        NumKey("12") : lvForm.cmdAddr24.PerformClick()
-        NumKey("3") : lvForm.cmdAddr25.PerformClick()
+        Harness.Key("0922333444") : lvForm.cmdTel.PerformClick()
+        Harness.Pick(2) : lvForm.cmdAddr1.PerformClick()        ' row 1 is 新增..
+        Harness.Pick(2) : lvForm.cmdAddr20.PerformClick()
+        Harness.Key("12") : lvForm.cmdAddr24.PerformClick()
+        Harness.Key("3") : lvForm.cmdAddr25.PerformClick()
         Assert.Equal("台北市中山路12號3樓", lvForm.txtBillAddr2.Text)
-        NumKey("123456") : Harness.Click(Of frmMsg)("確定")
+        Harness.Key("123456") : Harness.Click(Of frmMsg)("確定")
         lvForm.cmdSendTime.PerformClick()
         Assert.Contains("資料太長", Harness.Forms.frmMsg.lblMsg.Text)
-        NumKey("1830") : lvForm.cmdSendTime.PerformClick()
+        Harness.Key("1830") : lvForm.cmdSendTime.PerformClick()
         Assert.Equal("1830", lvForm.txtSendTime.Text)
         lvForm.cmdOK.PerformClick()
         Assert.Equal("台北市中山路12號3樓", Harness.Scalar("SELECT BillAddr2 FROM CUST WHERE CustNo = '0922333444'"))
@@ -218,7 +176,7 @@ Public Class ChargeTests
     Public Sub ScreenCustomerDisplay()
         gvCDType = "SCREEN"
         Try
-            Dim lvForm = OpenOrder()
+            Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
             Assert.True(Harness.Forms.fmCustDisp.Visible And Harness.Forms.fmCustDisp2L.Visible)
             Assert.Equal("02. 排骨飯 -> 150.00元 x 1  = 150.00", Harness.Forms.fmCustDisp.lblLine2.Text)
             Assert.Equal("合計: 330", Harness.Forms.fmCustDisp.lblLine3.Text)
@@ -245,9 +203,8 @@ Public Class ChargeTests
             Assert.True(PortOpen("/tmp/g9cd1", lhPeer, 9600, 0, 300, 8))
             gvCDType = "PD7220"
             gvCDPort = "/tmp/g9cd0"
-            Dim lvForm = OpenOrder()
-            lvForm.cmdShowCheck.PerformClick()
-            NumKey("400")
+            Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
+            Harness.Key("400")
             Harness.Click(Of frmMsg)("確定")
             lvForm.cmdCheck.PerformClick()
             PortRead(lhPeer, lsOut, 1000)

@@ -18,57 +18,15 @@ Public Class CheckAdjustTests
         Next
     End Sub
 
-    ' Types psValue into the next frmNumKey and clicks OK.
-    Private Sub NumKey(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmNumKey).txtInput.Text = psValue
-                           CType(f, frmNumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    ' Picks row piRow of the next frmCombo list.
-    Private Sub Pick(ByVal piRow As Integer)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
-                           CType(f, frmCombo).fgCode.Row = piRow
-                           CType(f, frmCombo).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    ' Types psValue into the next frmANumKey and clicks OK.
-    Private Sub ANumKey(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmANumKey).txtInput.Text = psValue
-                           CType(f, frmANumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    Private Sub DoubleClick(ByVal pvControl As Control)
-        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvControl, {EventArgs.Empty})
-    End Sub
-
-    Private Function OpenForm() As fmAP03
-        Harness.Forms.fmAP03.Dispose()      ' a fresh order screen, whatever an earlier test left
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Return lvForm
-    End Function
-
     ' Job 14: 退單 returns part of a sent line with a reason from xxCODE RETURNCODE.
     <Fact>
     Public Sub ItemReturnLowersSentLine()
         SentOrder("G3B-1", "牛肉麵", 3, 180)
-        Dim lvForm = OpenForm()
+        Dim lvForm = Harness.OrderScreen()
         lvForm.DispOrderI("G3B-1")
         lvForm.fgTmp.Row = 1
-        NumKey("1")
-        Pick(2)
+        Harness.Key("1")
+        Harness.Pick(2)
         lvForm.cmdItemReturn.Visible = True     ' as POSOrder shows it for a sent order
         lvForm.cmdItemReturn.PerformClick()
         Assert.Equal(2D, lvForm.fgTmp(1, 3))
@@ -82,10 +40,10 @@ Public Class CheckAdjustTests
     <Fact>
     Public Sub FreeMakesSentLineFree()
         SentOrder("G3B-2", "紅茶", 1, 50)
-        Dim lvForm = OpenForm()
+        Dim lvForm = Harness.OrderScreen()
         lvForm.DispOrderI("G3B-2")
         lvForm.fgTmp.Row = 1
-        Pick(2)
+        Harness.Pick(2)
         lvForm.cmdFree.PerformClick()
         Assert.Equal("0.00|F|試吃", Harness.Scalar("SELECT Amt || '|' || DelMark || '|' || Remark FROM ORDERI WHERE OrderPID = 'G3B-2'"))
         Assert.Equal("0", lvForm.lblOrderAmt.Text)
@@ -97,16 +55,14 @@ Public Class CheckAdjustTests
     ' already discounted refuses 單項折扣 with the code's message.
     <Fact>
     Public Sub LineDiscounts()
-        Dim lvForm = OpenForm()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
-        Pick(2)                                         ' Discount codes by code desc: 95%, 90%, 80%
+        Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
+        Harness.Pick(2)                                         ' Discount codes by code desc: 95%, 90%, 80%
         lvForm.cmdMultiDiscount.PerformClick()
         Assert.Equal(162D, CDec(lvForm.fgTmp(1, 4)))
         Assert.Equal(135D, CDec(lvForm.fgTmp(2, 4)))
         Harness.ClickButton(lvForm.pnlMenu, "炒青菜")
         lvForm.fgTmp.Row = 3
-        Pick(3)
+        Harness.Pick(3)
         lvForm.cmdItemDO.PerformClick()
         Assert.Equal(-16D, CDec(lvForm.fgTmp(4, 4)))
         Assert.Equal("361", lvForm.lblOrderAmt.Text)
@@ -122,15 +78,14 @@ Public Class CheckAdjustTests
     ' on the member number clears it.
     <Fact>
     Public Sub MemberLookupAndClear()
-        Dim lvForm = OpenForm()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        ANumKey("M0001")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Harness.Key("M0001")
         Harness.Click(Of frmMsg)("確定")
         lvForm.cmdVipNo.PerformClick()
         Assert.Contains("王小明", Harness.Forms.frmMsg.lblMsg.Text)
         Assert.Equal("M0001", lvForm.lblVipNo.Text)
         Assert.Equal("18", lvForm.lblDiscount.Text)
-        DoubleClick(lvForm.lblVipNo)
+        Harness.Raise(lvForm.lblVipNo, "OnDoubleClick")
         Assert.Equal("", lvForm.lblVipNo.Text)
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
@@ -143,7 +98,7 @@ Public Class CheckAdjustTests
         Dim lvForm = Harness.Forms.fmTblInfo
         lvForm.Show()
         Application.DoEvents()
-        ANumKey("0912")
+        Harness.Key("0912")
         Harness.Click(Of frmSelect)("OK")
         Harness.Click(Of frmMsg)("確定")
         lvForm.cmdVIPNo.PerformClick()
@@ -156,10 +111,7 @@ Public Class CheckAdjustTests
     ' DiscTrim reason, and a double click on the amount due cuts it down to tens.
     <Fact>
     Public Sub BillDiscountAndAmountDue()
-        Dim lvForm = OpenForm()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Harness.ClickButton(lvForm.pnlMenu, "排骨飯")
-        lvForm.cmdShowCheck.PerformClick()
+        Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
         Harness.Answer(Function(f)
                            If TypeOf f IsNot fmDiscountType OrElse Not f.Visible Then Return False
                            CType(f, fmDiscountType).lstCode.SelectedIndex = 1       ' 90%
@@ -169,13 +121,13 @@ Public Class CheckAdjustTests
         lvForm.cmdDiscount.PerformClick()
         Assert.Equal("33", lvForm.lblDiscount.Text)
         Assert.Equal("297", lvForm.lblCheckAmt.Text)
-        NumKey("295")
-        Pick(1)
+        Harness.Key("295")
+        Harness.Pick(1)
         lvForm.cmdCheckAmt.PerformClick()
         Assert.Equal("35", lvForm.lblDiscount.Text)
         Assert.Equal("9折.取整折讓", lvForm.cmdDiscount.Tag)
         Harness.Click(Of frmSure)("是")
-        DoubleClick(lvForm.lblCheckAmt)
+        Harness.Raise(lvForm.lblCheckAmt, "OnDoubleClick")
         Assert.Equal("290", lvForm.lblCheckAmt.Text)
         Assert.Equal("40", lvForm.lblDiscount.Text)
         Assert.Empty(Harness.Unexpected)

@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports Xunit
 
 ' Test helpers: opens the program's settings and database once, and answers the program's modal
 ' dialogs from a timer that ticks inside their message loop.
@@ -12,9 +13,17 @@ Friend Module Harness
     ''' <summary>The texts of the modal dialogs that no queued answer took: closed after 3 s.</summary>
     Public ReadOnly Unexpected As New List(Of String)
 
+    ''' <summary>The texts of the dialogs that Reply answered, in order.</summary>
+    Public ReadOnly Texts As New List(Of String)
+
+    Private mdStart As Date
+    Private ReadOnly mvUndo As New List(Of Action)
+
     Public Sub Init()
         mvAnswers.Clear()
         Unexpected.Clear()
+        Texts.Clear()
+        mdStart = Now.AddSeconds(-1)
         If mbReady Then Return
         bmMain.LoadSettings()
         gUserID = "ADMIN"
@@ -96,6 +105,145 @@ Friend Module Harness
                     lvForm.Hide()
                 End If
             End If
+        Next
+    End Sub
+
+    ''' <summary>Queues: the next form T, once enabled, has its text kept in Texts, pvFill run on it and
+    ''' the button clicked after this tick (the click may open the next dialog); psText: only a form
+    ''' whose text holds it.</summary>
+    Public Sub Reply(Of T As Form)(ByVal psButton As String, Optional ByVal psText As String = "", Optional ByVal pvFill As Action(Of T) = Nothing)
+        Answer(Function(f)
+                   If TypeOf f IsNot T OrElse Not f.Visible OrElse Not f.Enabled OrElse Not AllText(f).Contains(psText) Then Return False
+                   Dim lvButton = FindButton(f, psButton)
+                   If lvButton Is Nothing OrElse Not lvButton.Enabled Then Return False
+                   Dim lvPage As Control = lvButton
+                   Do Until lvPage Is Nothing
+                       If TypeOf lvPage Is TabPage Then CType(lvPage.Parent, TabControl).SelectedTab = lvPage
+                       lvPage = lvPage.Parent
+                   Loop
+                   Texts.Add(AllText(f))
+                   If pvFill IsNot Nothing Then pvFill(CType(f, T))
+                   f.BeginInvoke(New Action(AddressOf lvButton.PerformClick))
+                   Return True
+               End Function)
+    End Sub
+
+    ''' <summary>Queues: psValue typed into the next keypad (frmNumKey or frmANumKey) and OK.</summary>
+    Public Sub Key(ByVal psValue As String)
+        Answer(Function(f)
+                   If Not f.Visible OrElse Not f.Enabled Then Return False
+                   If TypeOf f Is frmNumKey Then
+                       CType(f, frmNumKey).txtInput.Text = psValue
+                       CType(f, frmNumKey).cmdOK.PerformClick()
+                   ElseIf TypeOf f Is frmANumKey Then
+                       CType(f, frmANumKey).txtInput.Text = psValue
+                       CType(f, frmANumKey).cmdOK.PerformClick()
+                   Else
+                       Return False
+                   End If
+                   Return True
+               End Function)
+    End Sub
+
+    ''' <summary>Queues: row piRow of the next frmCombo list picked and OK.</summary>
+    Public Sub Pick(ByVal piRow As Integer)
+        Answer(Function(f)
+                   If TypeOf f IsNot frmCombo OrElse Not f.Visible Then Return False
+                   CType(f, frmCombo).fgCode.Row = piRow
+                   CType(f, frmCombo).cmdOK.PerformClick()
+                   Return True
+               End Function)
+    End Sub
+
+    ''' <summary>Raises a control's or a timer's own event (psOnEvent: "OnClick", "OnDoubleClick", "OnTick").</summary>
+    Public Sub Raise(ByVal pvTarget As Object, ByVal psOnEvent As String)
+        pvTarget.GetType().GetMethod(psOnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pvTarget, {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Types keys on a form as the keyboard or a barcode scanner does (KeyPreview).</summary>
+    Public Sub TypeKeys(ByVal pvForm As Form, ByVal psKeys As String)
+        Dim lvOnKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each lc As Char In psKeys
+            lvOnKeyPress.Invoke(pvForm, {New KeyPressEventArgs(lc)})
+        Next
+    End Sub
+
+    ''' <summary>Sets a registry value for this test; Restore puts the old one back.</summary>
+    Public Sub Setting(ByVal psApp As String, ByVal psSection As String, ByVal psKey As String, ByVal psValue As String)
+        Dim lsOld As String = GetSetting(psApp, psSection, psKey, Chr(0))
+        mvUndo.Insert(0, Sub() If lsOld = Chr(0) Then DeleteSetting(psApp, psSection, psKey) Else SaveSetting(psApp, psSection, psKey, lsOld))
+        SaveSetting(psApp, psSection, psKey, psValue)
+    End Sub
+
+    ''' <summary>Sets an xxPARAM value for this test; Restore puts the old one back.</summary>
+    Public Sub Param(ByVal psID As String, ByVal psValue As String)
+        Dim lvOld = Scalar("SELECT ParamValue FROM xxPARAM WHERE ParamID = '" & psID & "'")
+        mvUndo.Insert(0, Sub() If lvOld Is Nothing Then goFC.Execute("DELETE FROM xxPARAM WHERE ParamID = '" & psID & "'") Else goFC.Execute("UPDATE xxPARAM SET ParamValue = '" & lvOld & "' WHERE ParamID = '" & psID & "'"))
+        goFC.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('" & psID & "', '" & psValue & "') ON CONFLICT (ParamID) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+    End Sub
+
+    ''' <summary>Runs psSQL when the test is done (Restore).</summary>
+    Public Sub Undo(ByVal psSQL As String)
+        mvUndo.Add(Sub() goFC.Execute(psSQL))
+    End Sub
+
+    ''' <summary>For the Dispose of a test class: lets the clicks still posted run, then puts back what
+    ''' Setting, Param and Undo changed.</summary>
+    Public Sub Restore()
+        Dim ldEnd = Now.AddMilliseconds(300)
+        Do While Now < ldEnd
+            Application.DoEvents()
+        Loop
+        For Each lvUndo In mvUndo
+            lvUndo()
+        Next
+        mvUndo.Clear()
+    End Sub
+
+    ''' <summary>A fresh order screen (it reads the settings when made), shown, with these menu items clicked.</summary>
+    Public Function OrderScreen(ParamArray psItems() As String) As fmAP03
+        Forms.fmAP03.Dispose()
+        Dim lvForm = Forms.fmAP03
+        lvForm.Show()
+        Application.DoEvents()
+        For Each lsItem In psItems
+            ClickButton(lvForm.pnlMenu, lsItem)
+        Next
+        Return lvForm
+    End Function
+
+    ''' <summary>A fresh order screen with these items, on its checkout panel (結帳).</summary>
+    Public Function Checkout(ParamArray psItems() As String) As fmAP03
+        Dim lvForm = OrderScreen(psItems)
+        lvForm.cmdShowCheck.PerformClick()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ''' <summary>Columns of the newest OCHECK row, joined with "|".</summary>
+    Public Function LastCheck(ByVal psCols As String) As String
+        Return Scalar("SELECT concat_ws('|', " & psCols & ") FROM OCHECK ORDER BY RNo DESC LIMIT 1") & ""
+    End Function
+
+    ''' <summary>The text of the newest file of the print folder written in this test whose name matches
+    ''' psPattern and whose text holds psText, waiting up to 5 s for a program started apart ("" if none).</summary>
+    Public Function Printed(ByVal psPattern As String, Optional ByVal psText As String = "") As String
+        Dim lvWatch = Stopwatch.StartNew()
+        Do
+            For Each lsFile In IO.Directory.GetFiles(gPrintDir, psPattern).Where(Function(s) IO.File.GetLastWriteTime(s) >= mdStart).OrderByDescending(Function(s) IO.File.GetLastWriteTime(s))
+                Dim lsText = IO.File.ReadAllText(lsFile)
+                If lsText.Contains(psText) Then Return lsText
+            Next
+            Threading.Thread.Sleep(100)
+        Loop While lvWatch.ElapsedMilliseconds < 5000
+        Return ""
+    End Function
+
+    ''' <summary>Deletes the print folder's files whose name matches psPattern.</summary>
+    Public Sub ClearPrinted(ByVal psPattern As String)
+        For Each lsFile In IO.Directory.GetFiles(gPrintDir, psPattern)
+            IO.File.Delete(lsFile)
         Next
     End Sub
 
