@@ -12,7 +12,7 @@ Public Class DeviceTests
     End Sub
 
     ' Opens the order screen with the drawer settings, answers the password with psPwd (and a
-    ' message, kept in msMsg), clicks the drawer button and returns what came out of the port.
+    ' message), clicks the drawer button and returns what came out of the port.
     Private Function KickDrawer(ByVal psPwd As String, Optional ByVal pbMsg As Boolean = False) As String
         Dim lhPeer As IntPtr, lsBuf As String = "", lsUserPwd As String = gUserPwd
         SaveSetting("AP7", "WS", "DrawerType", "1")
@@ -24,8 +24,8 @@ Public Class DeviceTests
         Try
             gvCashDrawerPassword = "USER"
             gUserPwd = Harness.Scalar("select Pwd from xxUSER where UserID='ADMIN'") & ""
-            Keys(psPwd)
-            If pbMsg Then Ok()
+            Harness.Key(psPwd)
+            If pbMsg Then Harness.Reply(Of frmMsg)("確定")
             lvForm.Show()
             Ready(lvForm)
             lvForm.cmdCashDrawer.PerformClick()
@@ -39,15 +39,6 @@ Public Class DeviceTests
         Return lsBuf
     End Function
 
-    Private msMsg As String = ""
-
-    ' Answers a dialog: keeps its text in msMsg and clicks the button.
-    Private Function Click(ByVal pvForm As Form, ByVal psText As String) As Boolean
-        msMsg = Harness.AllText(pvForm)
-        Harness.FindButton(pvForm, psText).PerformClick()
-        Return True
-    End Function
-
     ' Job 42: the drawer button asks the user's password and sends the drawer pulse to the port.
     <Fact>
     Public Sub CashDrawerKicks()
@@ -59,34 +50,8 @@ Public Class DeviceTests
     <Fact>
     Public Sub CashDrawerWrongPassword()
         Assert.Equal("", KickDrawer("9999", True))
-        Assert.Contains("密碼檢查錯誤", msMsg)
+        Assert.Contains("密碼檢查錯誤", Harness.Texts.Last)
         Assert.Empty(Harness.Unexpected)
-    End Sub
-
-    ' Clicks the button from the message loop, not inside the answering timer (its work opens
-    ' more dialogs), on its tab page, once the form is enabled.
-    Private Sub OnForm(Of T As Form)(ByVal psButton As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot T OrElse Not f.Visible OrElse Not f.Enabled Then Return False
-                           Dim lvButton As Button = Harness.FindButton(f, psButton)
-                           Dim lvPage As Control = lvButton
-                           Do Until lvPage Is Nothing
-                               If TypeOf lvPage Is TabPage Then CType(lvPage.Parent, TabControl).SelectedTab = lvPage
-                               lvPage = lvPage.Parent
-                           Loop
-                           f.BeginInvoke(New Action(AddressOf lvButton.PerformClick))
-                           Return True
-                       End Function)
-    End Sub
-
-    ' Types psValue into the next keypad (frmNumKey or frmANumKey) and presses OK.
-    Private Sub Keys(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If Not f.Visible Then Return False
-                           If TypeOf f Is frmNumKey Then CType(f, frmNumKey).txtInput.Text = psValue : Return Click(f, "OK")
-                           If TypeOf f Is frmANumKey Then CType(f, frmANumKey).txtInput.Text = psValue : Return Click(f, "OK")
-                           Return False
-                       End Function)
     End Sub
 
     ' Waits (at most 2 s) until the form is enabled again after the dialogs it showed.
@@ -95,11 +60,6 @@ Public Class DeviceTests
         Do
             Application.DoEvents()
         Loop Until pvForm.Enabled OrElse Now > ldEnd
-    End Sub
-
-    ' Answers the next message box (its text kept in msMsg).
-    Private Sub Ok()
-        Harness.Answer(Function(f) f.Visible AndAlso TypeOf f Is frmMsg AndAlso Click(f, "確定"))
     End Sub
 
     ' Clicks the function menu item psItem (type 功能) of the order screen; returns when what it
@@ -143,7 +103,7 @@ Public Class DeviceTests
     <Fact>
     Public Sub UCardSignOn()
         SaveSetting("BK35", "UDongle", "SignOn", "")
-        OnForm(Of fmUCardPay3)("連線 SignOn") : Ok() : OnForm(Of fmUCardPay3)("離開")
+        Harness.Reply(Of fmUCardPay3)("連線 SignOn") : Harness.Reply(Of frmMsg)("確定") : Harness.Reply(Of fmUCardPay3)("離開")
         UCardMaint()
         Assert.Equal(Format(Now, "yyyy/MM/dd"), GetSetting("BK35", "UDongle", "SignOn", ""))
     End Sub
@@ -151,7 +111,7 @@ Public Class DeviceTests
     ' 查詢票卡記錄 shows the card on the reader.
     <Fact>
     Public Sub UCardQueryCard()
-        OnForm(Of fmUCardPay3)("查詢票卡記錄") : OnForm(Of fmUCardPay3)("離開")
+        Harness.Reply(Of fmUCardPay3)("查詢票卡記錄") : Harness.Reply(Of fmUCardPay3)("離開")
         UCardMaint()
         Assert.Equal("1000000000000001", Harness.Forms.fmUCardPay3.txtCardNo.Text)
     End Sub
@@ -160,24 +120,20 @@ Public Class DeviceTests
     <Fact>
     Public Sub UCardRefund()
         Dim liCount = CInt(Harness.Scalar("select count(*) from UCARDLOG2 where TxnType = '退款'"))
-        OnForm(Of fmUCardPay3)("退款") : Keys("100") : Harness.Click(Of frmSure)("是") : Ok() : Ok() : Ok()
+        Harness.Reply(Of fmUCardPay3)("退款") : Harness.Key("100") : Harness.Click(Of frmSure)("是") : Harness.Reply(Of frmMsg)("確定") : Harness.Reply(Of frmMsg)("確定") : Harness.Reply(Of frmMsg)("確定")
         UCardMaint()
-        Assert.Contains("退款完成", msMsg)
+        Assert.Contains("退款完成", Harness.Texts.Last)
         Assert.Equal(liCount + 1, CInt(Harness.Scalar("select count(*) from UCARDLOG2 where TxnType = '退款'")))
     End Sub
 
     ' The settings (port, host, TCP port) go into the reader's parameter file.
     <Fact>
     Public Sub UCardSettingsFile()
-        OnForm(Of fmUCardPay3)("卡機連接埠")
-        Harness.Answer(Function(f)
-                           If Not f.Visible OrElse TypeOf f IsNot frmCombo Then Return False
-                           CType(f, frmCombo).fgCode.Row = 5
-                           Return Click(f, "OK")
-                       End Function)
-        OnForm(Of fmUCardPay3)("IP位址") : Keys("127.0.0.1")
-        OnForm(Of fmUCardPay3)("TCP連接埠") : Keys("7000")
-        OnForm(Of fmUCardPay3)("產生CMAS卡機參數檔") : Ok() : OnForm(Of fmUCardPay3)("離開")
+        Harness.Reply(Of fmUCardPay3)("卡機連接埠")
+        Harness.Pick(5)
+        Harness.Reply(Of fmUCardPay3)("IP位址") : Harness.Key("127.0.0.1")
+        Harness.Reply(Of fmUCardPay3)("TCP連接埠") : Harness.Key("7000")
+        Harness.Reply(Of fmUCardPay3)("產生CMAS卡機參數檔") : Harness.Reply(Of frmMsg)("確定") : Harness.Reply(Of fmUCardPay3)("離開")
         UCardMaint()
         Dim lsFile = IO.File.ReadAllText(FSPath("D:\UDongle2\ICERINI.xml"))
         Assert.Contains("<ComPort>3</ComPort>", lsFile)
@@ -207,7 +163,8 @@ Public Class DeviceTests
         Harness.Answer(Function(f)
                            If Not f.Visible OrElse TypeOf f IsNot fmKPQuery Then Return False
                            lsText = CType(f, fmKPQuery).txtErr.Text
-                           Return Click(f, "離開")
+                           CType(f, fmKPQuery).cmdExit.PerformClick()
+                           Return True
                        End Function)
         Try
             FloorTool("UseKPortSrv", "出單查詢")
@@ -229,11 +186,7 @@ Public Class DeviceTests
     ' database of the settings: the affiliated company picked is its VAT number.
     <Fact>
     Public Sub SwitchCompanyPick()
-        Harness.Answer(Function(f)
-                           If Not f.Visible OrElse TypeOf f IsNot frmCombo Then Return False
-                           CType(f, frmCombo).fgCode.Row = 1
-                           Return Click(f, "OK")
-                       End Function)
+        Harness.Pick(1)
         Assert.Equal("12345675", DRADAVEX_getCompanyID("E"))
         Assert.Empty(Harness.Unexpected)
     End Sub

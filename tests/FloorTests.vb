@@ -1,18 +1,16 @@
 Imports System.Drawing
-Imports System.Reflection
 Imports Xunit
 
 ' Session and floor: JOBS.md section 2 part A, jobs 1-7 (exit, log-in, menu, timers, tables, split).
 Public Class FloorTests
+    Implements IDisposable
 
     Public Sub New()
         Harness.Init()
     End Sub
 
-    ' Raises a control's or a timer's own event (a label's Click, a timer's Tick).
-    Private Shared Sub Raise(ByVal pvTarget As Object, ByVal psOnEvent As String)
-        pvTarget.GetType().GetMethod(psOnEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pvTarget, New Object() {EventArgs.Empty})
-        Application.DoEvents()
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
     End Sub
 
     ' Types a user and password into the log-in dialog and confirms.
@@ -29,9 +27,7 @@ Public Class FloorTests
     ' Job 1: log out on the order screen logs in again (fmAPLogin) and shows the new user.
     <Fact>
     Public Sub LogOutLogsInAgain()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.OrderScreen()
         lvForm.lblUserID.Text = ""
         AnswerLogin("ADMIN", "1234")
         lvForm.cmdLogOut.PerformClick()
@@ -43,14 +39,12 @@ Public Class FloorTests
     ' Job 1: with StartPOS = Y the program label opens the menu (fmAPMenu); 點單作業 returns.
     <Fact>
     Public Sub ProgramLabelOpensMenu()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.OrderScreen()
         Dim lsOld = gsStartPOS
         gsStartPOS = "Y"
         Try
             Harness.Click(Of fmAPMenu)("點單作業")
-            Raise(lvForm.lblProgID, "OnClick")
+            Harness.Raise(lvForm.lblProgID, "OnClick")
             Assert.True(lvForm.Visible)
             Assert.Empty(Harness.Unexpected)
         Finally
@@ -61,19 +55,11 @@ Public Class FloorTests
     ' Job 1: ADMIN clicks the user label and reads the day's log.
     <Fact>
     Public Sub UserLabelShowsLog()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.OrderScreen()
         WriteLog("FloorTests log line")
-        Dim lsText = ""
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmMsg OrElse Not f.Visible Then Return False
-                           lsText = Harness.AllText(f)
-                           CType(f, frmMsg).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-        Raise(lvForm.lblUserID, "OnClick")
-        Assert.Contains("FloorTests log line", lsText)
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Raise(lvForm.lblUserID, "OnClick")
+        Assert.Contains("FloorTests log line", Harness.Texts.Last)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -90,23 +76,6 @@ Public Class FloorTests
         Harness.ClickButton(pvMap.tabPage, psTable)
         Return lsTable
     End Function
-
-    ' Types into the next number/text pad (frmNumKey, frmANumKey) and confirms.
-    Private Shared Sub AnswerInput(ByVal psText As String)
-        Harness.Answer(Function(f)
-                           If Not f.Visible OrElse Not f.Enabled Then Return False
-                           If TypeOf f Is frmNumKey Then
-                               CType(f, frmNumKey).txtInput.Text = psText
-                               CType(f, frmNumKey).cmdOK.PerformClick()
-                           ElseIf TypeOf f Is frmANumKey Then
-                               CType(f, frmANumKey).txtInput.Text = psText
-                               CType(f, frmANumKey).cmdOK.PerformClick()
-                           Else
-                               Return False
-                           End If
-                           Return True
-                       End Function)
-    End Sub
 
     ' The floor map of table service (the home screen), shown; the order screen hidden.
     Private Shared Function ShowMap() As fmTblInfo
@@ -144,9 +113,7 @@ Public Class FloorTests
     ' becomes the order's table. 客數 takes the guest count.
     <Fact>
     Public Sub CounterPicksTableAndGuests()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.OrderScreen()
         Dim lbShown = False
         Dim lvShown As EventHandler = Sub() lbShown = True
         AddHandler Harness.Forms.fmTblInfo.Shown, lvShown
@@ -158,7 +125,7 @@ Public Class FloorTests
         lvForm.cmdTbl.PerformClick()
         RemoveHandler Harness.Forms.fmTblInfo.Shown, lvShown
         Assert.Equal("A2", lvForm.cmdTbl.Text)
-        AnswerInput("4")
+        Harness.Key("4")
         lvForm.cmdCustTotal.PerformClick()
         Assert.Equal("4人", lvForm.cmdCustTotal.Text)
         Assert.True(lvForm.Enabled)
@@ -172,7 +139,7 @@ Public Class FloorTests
         Try
             lvMap.tabPage.SelectedIndex = 1     '二樓
             lvMap.chkTblRemark.Checked = True
-            AnswerInput("王先生 7點")
+            Harness.Key("王先生 7點")
             Harness.ClickButton(lvMap.tabPage, "B1")
             Assert.Equal(-1, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'B1'")))
             lvMap.cmdRefresh.PerformClick()
@@ -304,7 +271,7 @@ Public Class FloorTests
                                  pvForm.cmdSplitCheck.PerformClick()
                              End Sub,
                       Sub()
-                          AnswerInput("2")
+                          Harness.Key("2")
                           Harness.Click(Of fmSlipInvoice)("確定拆帳")
                           Harness.Click(Of frmMsg)("確定")
                       End Sub)
@@ -320,27 +287,15 @@ Public Class FloorTests
     ' Job 7: a FuncA button captioned 拆單 splits one unit of the picked line into a line of its own.
     <Fact>
     Public Sub FuncSplitItemTakesOneUnit()
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = '拆單' WHERE ParamID = 'FuncA'")
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        Try
-            lvForm.Show()
-            Application.DoEvents()
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-            lvForm.fgTmp.Row = 1
-            lvForm.cmdQtyAdd.PerformClick()
-            lvForm.fgTmp.Row = 1
-            lvForm.cmdFuncA.PerformClick()
-            Assert.Equal("牛肉麵 1 牛肉麵 1", lvForm.fgTmp(1, 1) & " " & lvForm.fgTmp(1, 3) & " " & lvForm.fgTmp(2, 1) & " " & lvForm.fgTmp(2, 3))
-            Assert.Empty(Harness.Unexpected)
-        Finally
-            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
-            lvForm.Dispose()
-        End Try
-    End Sub
-
-    Private Shared Sub SetParam(ByVal psID As String, ByVal psValue As String)
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = '" & psValue & "' WHERE ParamID = '" & psID & "'")
+        Harness.Param("FuncA", "拆單")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        lvForm.fgTmp.Row = 1
+        lvForm.cmdQtyAdd.PerformClick()
+        lvForm.fgTmp.Row = 1
+        lvForm.cmdFuncA.PerformClick()
+        Assert.Equal("牛肉麵 1 牛肉麵 1", lvForm.fgTmp(1, 1) & " " & lvForm.fgTmp(1, 3) & " " & lvForm.fgTmp(2, 1) & " " & lvForm.fgTmp(2, 3))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
     End Sub
 
     ' Job 2: the order screen's timer takes a new business date from xxPARAM, shows 訂單 for an
@@ -351,20 +306,17 @@ Public Class FloorTests
         Dim lsNewDate = Format(CDate(gOPDate).AddDays(1), "yyyy/MM/dd")
         Dim lsMsgFile = FSPath(App.Path & "\..\DAT\RunMsg.txt")
         Dim lsNotice = "今日公休提早打烊, 請於八點前結帳, 謝謝大家的配合"
-        SetParam("ShowMPOStatus", "Y")
-        SetParam("TblHold", "P")
+        Harness.Param("ShowMPOStatus", "Y")
+        Harness.Param("TblHold", "P")
         Dim lsShip = lsNewDate     'the form the timer's queries compare ShipDate with (QuotDate)
         goFC.Execute("INSERT INTO PO_H (OrderNo, OrderType, Status, ShipDate) VALUES ('G1PO1', 'ND', '新訂單', '" & lsShip & "'), ('G1HP1', 'HP', '', '" & lsShip & "')")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(lsMsgFile))
         IO.File.WriteAllText(lsMsgFile, lsNotice)
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
+        Dim lvForm = Harness.OrderScreen()
         Try
-            lvForm.Show()
-            Application.DoEvents()
-            SetParam("OPDate", lsNewDate)
+            Harness.Param("OPDate", lsNewDate)
             For liTick As Integer = 1 To 11
-                Raise(lvForm.Timer1, "OnTick")
+                Harness.Raise(lvForm.Timer1, "OnTick")
             Next
             Assert.Equal(lsNewDate, lvForm.lblDate.Text)
             Assert.True(lvForm.cmdPOQuery.Visible)
@@ -372,9 +324,6 @@ Public Class FloorTests
             Assert.Contains("請於八點前結帳", lvForm.lblMsg.Text)      'the notice scrolls through the 50 wide message line
             Assert.Empty(Harness.Unexpected)
         Finally
-            SetParam("OPDate", lsOPDate)
-            SetParam("ShowMPOStatus", "N")
-            SetParam("TblHold", "")
             gOPDate = lsOPDate : gvNoByDate = lsNoByDate
             goFC.Execute("DELETE FROM PO_H WHERE OrderNo IN ('G1PO1', 'G1HP1')")
             IO.File.Delete(lsMsgFile)
@@ -391,18 +340,12 @@ Public Class FloorTests
         Dim lvMap = ShowMap()
         Try
             For liTick As Integer = 1 To 20
-                Raise(lvMap.Timer1, "OnTick")
+                Harness.Raise(lvMap.Timer1, "OnTick")
             Next
             Assert.Equal(Color.Red, lvMap.lblTitle.BackColor)
-            Dim lsText = ""
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot frmMsg OrElse Not f.Visible Then Return False
-                               lsText = Harness.AllText(f)
-                               CType(f, frmMsg).cmdOK.PerformClick()
-                               Return True
-                           End Function)
-            Raise(lvMap.lblTitle, "OnClick")
-            Assert.Contains("列印失敗", lsText)
+            Harness.Reply(Of frmMsg)("確定")
+            Harness.Raise(lvMap.lblTitle, "OnClick")
+            Assert.Contains("列印失敗", Harness.Texts.Last)
             Assert.Empty(Harness.Unexpected)
         Finally
             IO.File.Delete(lsFile)
@@ -415,6 +358,7 @@ Public Class FloorTests
     <Fact>
     Public Sub AutoDailyCloseStampsTheDay()
         Dim lsOPDate = gOPDate
+        Harness.Param("OPDate", lsOPDate)      ' the close moves it on
         Dim lsDDFile = FSPath(App.Path & "\..\DAT\DD" & Format(CDate(gOPDate), "yyyyMMdd") & "_" & gStoreID & ".TXT")
         SeedSittings()
         Dim lvForm = Harness.Forms.fmAP03
@@ -426,7 +370,6 @@ Public Class FloorTests
             Assert.True(IO.File.Exists(lsDDFile))
             Assert.Empty(Harness.Unexpected)
         Finally
-            SetParam("OPDate", lsOPDate)
             DropSittings()
             IO.File.Delete(lsDDFile)
             lvForm.Dispose()

@@ -247,6 +247,62 @@ Friend Module Harness
         Next
     End Sub
 
+    ''' <summary>The after-sale screen opened as the order screen's 查詢 does (New fmOPQuery, ShowForm): the
+    ''' modal ShowForm is left through 離開 and the same form shown again to click on.</summary>
+    Public Function QueryScreen() As fmOPQuery
+        Dim lsFlag As String = ""
+        Dim lvForm = New fmOPQuery
+        Click(Of fmOPQuery)("離開")
+        lvForm.ShowForm(lsFlag)
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ''' <summary>Selects the row holding psText in column piCol of the grid.</summary>
+    Public Sub SelectRow(ByVal pvGrid As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic, ByVal psText As String, ByVal piCol As Integer)
+        Dim liRow As Integer = pvGrid.FindRow(psText, 1, piCol)
+        Assert.True(liRow > 0, "no row " & psText)
+        pvGrid.Row = liRow
+    End Sub
+
+    ''' <summary>A new key for this run (ticket, member, bar code), so that runs do not meet.</summary>
+    Public Function NewKey(ByVal psPrefix As String) As String
+        Return psPrefix & (Now.Ticks Mod 100000000L)
+    End Function
+
+    ''' <summary>A state file of the CTK stand-in (CTK.log, CTK.payments, CTK.tickets, CTK.members); "" if none.</summary>
+    Public Function CTKState(ByVal psFile As String) As String
+        Dim lsFile = FSPath("C:\CTK\" & psFile)
+        Return If(IO.File.Exists(lsFile), IO.File.ReadAllText(lsFile), "")
+    End Function
+
+    ''' <summary>A ticket in the issuer's list of the CTK stand-in: psData "ItemCode,Price,Status,Name".</summary>
+    Public Sub CTKTicket(ByVal psTK As String, ByVal psData As String)
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), psTK & "=" & psData & vbCrLf)
+    End Sub
+
+    ''' <summary>A member of the CTK stand-in with its points.</summary>
+    Public Sub CTKMember(ByVal psVIP As String, ByVal psName As String, ByVal piPoints As Integer)
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), psVIP & "=" & psName & "," & piPoints & vbCrLf)
+    End Sub
+
+    ''' <summary>A payment of 300 for check psCheckNo that the CTK stand-in approved; its transaction ID.</summary>
+    Public Function CTKPaid(ByVal psAPID As String, ByVal psCheckNo As String) As String
+        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = psAPID, .TxnType = "PAYMENT", .TxnAmt = 300, .CheckNo = psCheckNo}
+        Assert.True(bmCTK.ProcCTK(lvCTK))
+        Return lvCTK.CTK_TxnID
+    End Function
+
+    ''' <summary>The member database FITSCRM with a fresh member psCustNo (no DWNPAY rows); the caller closes it.</summary>
+    Public Function CRMMember(ByVal psCustNo As String, ByVal psName As String) As FitsConnection
+        Dim lvCRM As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=FITSCRM;SERVER=" & goFC.Param("VIPHost") & ";PORT=5432;UID=fits;")
+        lvCRM.Execute("DELETE FROM DWNPAY WHERE CustNo = '" & psCustNo & "'")
+        lvCRM.Execute("DELETE FROM CUST WHERE CustNo = '" & psCustNo & "'")
+        lvCRM.Execute("INSERT INTO CUST (CustNo, CustName) VALUES ('" & psCustNo & "', '" & psName & "')")
+        Return lvCRM
+    End Function
+
     ''' <summary>One value from the main database.</summary>
     Public Function Scalar(ByVal psSQL As String) As Object
         Dim lvRS = goFC.Execute(psSQL)

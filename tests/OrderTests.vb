@@ -5,35 +5,13 @@ Imports Xunit
 Public Class OrderTests
     Implements IDisposable
 
-    ' The invoice printer of the registry (shared with other runs) is unset while a test runs.
-    Private ReadOnly msInvPrintType As String
-
     Public Sub New()
         Harness.Init()
-        Harness.Unexpected.Clear()
-        msInvPrintType = GetSetting("BK3", "IP", "InvPrintType", "")
-        SaveSetting("BK3", "IP", "InvPrintType", "")
+        Harness.Setting("BK3", "IP", "InvPrintType", "")  ' the invoice printer is unset while a test runs
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        SaveSetting("BK3", "IP", "InvPrintType", msInvPrintType)
-    End Sub
-
-    ' A new counter-service order screen (it reads the parameters), shown.
-    Private Function OpenQS() As fmAP03
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Return lvForm
-    End Function
-
-    ' Types a code on the order screen as the keyboard or a barcode scanner does (KeyPreview).
-    Private Sub TypeKeys(ByVal pvForm As Form, ByVal psKeys As String)
-        Dim lvOnKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        For Each lc As Char In psKeys
-            lvOnKeyPress.Invoke(pvForm, {New KeyPressEventArgs(lc)})
-        Next
+        Harness.Restore()
     End Sub
 
     ' Empties a table of the tests: no orders, no sitting.
@@ -67,14 +45,13 @@ Public Class OrderTests
     ' Job 8: menu type and item buttons, the next page of a type, and a typed item code add lines.
     <Fact>
     Public Sub MenuButtonAddsItem()
-        Dim lvForm = OpenQS()
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
             Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
             Harness.ClickButton(lvForm.pnlMenu, "點心")
             lvForm.cmdNextPage.PerformClick()
             Harness.ClickButton(lvForm.pnlMenu, "仙草凍")
-            TypeKeys(lvForm, "A002" & vbCr)
+            Harness.TypeKeys(lvForm, "A002" & vbCr)
             Assert.Equal("仙草凍|45|排骨飯|150", lvForm.fgTmp(2, 1) & "|" & Val(lvForm.fgTmp(2, 4)) & "|" & lvForm.fgTmp(3, 1) & "|" & Val(lvForm.fgTmp(3, 4)))
             Assert.Empty(Harness.Unexpected)
         Finally
@@ -85,10 +62,10 @@ Public Class OrderTests
     ' Job 8: an unknown typed code gets the code's own message and adds nothing.
     <Fact>
     Public Sub UnknownCodeIsRefused()
-        Dim lvForm = OpenQS()
+        Dim lvForm = Harness.OrderScreen()
         Try
             Harness.Click(Of frmMsg)("確定")
-            TypeKeys(lvForm, "ZZ99" & vbCr)
+            Harness.TypeKeys(lvForm, "ZZ99" & vbCr)
             Assert.Equal(1, lvForm.fgTmp.Rows)
             Assert.Empty(Harness.Unexpected)
         Finally
@@ -100,10 +77,9 @@ Public Class OrderTests
     ' of it; a double click on the lines opens the order list (fmOrderList3), whose 清除點單 empties them.
     <Fact>
     Public Sub SetMealSwapAndList()
-        Dim lvForm = OpenQS()
+        Dim lvForm = Harness.OrderScreen("牛肉麵套餐")
         Dim lvGrid = lvForm.fgTmp
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵套餐")
             lvGrid.Row = 2
             lvForm.chkChangeItem.Checked = True
             Harness.ClickButton(lvForm.pnlMenu, "點心")
@@ -123,7 +99,7 @@ Public Class OrderTests
                                Return True
                            End Function)
             Harness.Click(Of frmSure)("是")
-            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lvGrid, {EventArgs.Empty})
+            Harness.Raise(lvGrid, "OnDoubleClick")
             Assert.Equal(1, lvGrid.Rows)
             Assert.Empty(Harness.Unexpected)
         Finally
@@ -147,7 +123,7 @@ Public Class OrderTests
                                              End Function)
                               Harness.Click(Of fmItemNote)("確定")
                               f.fgTmp.Row = 3
-                              GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.fgTmp, {EventArgs.Empty})
+                              Harness.Raise(f.fgTmp, "OnClick")
                               f.cmdOK.PerformClick()
                           End Sub)
         Assert.Equal("套餐紅茶|>>套餐紅茶", Harness.Scalar("SELECT string_agg(ItemName, '|' ORDER BY RNo) FROM ORDERI WHERE TblName = 'G2C' AND ItemCode = 'A903'"))
@@ -157,10 +133,8 @@ Public Class OrderTests
     ' Job 9: 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
     <Fact>
     Public Sub ItemNotes()
-        Dim lvForm = OpenQS()
+        Dim lvForm = Harness.OrderScreen("主餐", "牛肉麵")
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "主餐")
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
             Harness.Answer(Function(f)
                                If TypeOf f IsNot fmItemNote OrElse Not f.Visible Then Return False
                                For Each lvBox As CheckBox In CType(f, fmItemNote).pnlNote.Controls
@@ -183,20 +157,13 @@ Public Class OrderTests
     ' Job 10: +1, price tier, 數量 (frmNumKey), -1, line order, a line, and quantity 0 deletes.
     <Fact>
     Public Sub QuantityPriceAndOrder()
-        Dim lvForm = OpenQS()
+        Dim lvForm = Harness.OrderScreen("飲料", "紅茶")
         Dim lvGrid = lvForm.fgTmp
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "飲料")
-            Harness.ClickButton(lvForm.pnlMenu, "紅茶")
             lvForm.cmdQtyAdd.PerformClick()
             lvForm.cmdPrice2.PerformClick()
             Assert.Equal("中|2|80", lvGrid(1, 2) & "|" & Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                               CType(f, frmNumKey).txtInput.Text = "5"
-                               CType(f, frmNumKey).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Key("5")
             lvForm.cmdQty.PerformClick()
             lvForm.cmdQtyMinus.PerformClick()
             Assert.Equal("4|160", Val(lvGrid(1, 3)) & "|" & Val(lvGrid(1, 4)))
@@ -207,12 +174,7 @@ Public Class OrderTests
             lvForm.cmdLine.PerformClick()
             Assert.Equal("紅茶|綠茶|------", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid(3, 1))
             lvGrid.Row = 1
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                               CType(f, frmNumKey).txtInput.Text = "0"
-                               CType(f, frmNumKey).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Key("0")
             lvForm.cmdQty.PerformClick()
             Assert.Equal("綠茶|------|3", lvGrid(1, 1) & "|" & lvGrid(2, 1) & "|" & lvGrid.Rows)
             Assert.Empty(Harness.Unexpected)
@@ -226,22 +188,18 @@ Public Class OrderTests
     Public Sub TakeOut()
         ClearTable("G2B")
         ClearTable("外帶G2")
-        goFC.Execute("INSERT INTO xxPARAM (ParamID, ParamValue) VALUES ('TakeOutPriceType', '2')")
-        Try
-            OrderTS("G2B", 0, Sub(f)
-                                  Harness.ClickButton(f.pnlMenu, "飲料")
-                                  Harness.ClickButton(f.pnlMenu, "紅茶")
-                                  f.cmdTakeOut.PerformClick()
-                                  f.cmdOK.PerformClick()
-                              End Sub)
-            OrderTS("外帶G2", 0, Sub(f)
-                                   Harness.ClickButton(f.pnlMenu, "飲料")
-                                   Harness.ClickButton(f.pnlMenu, "紅茶")
-                                   f.cmdOK.PerformClick()
-                               End Sub)
-        Finally
-            goFC.Execute("DELETE FROM xxPARAM WHERE ParamID = 'TakeOutPriceType'")
-        End Try
+        Harness.Param("TakeOutPriceType", "2")
+        OrderTS("G2B", 0, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "飲料")
+                              Harness.ClickButton(f.pnlMenu, "紅茶")
+                              f.cmdTakeOut.PerformClick()
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        OrderTS("外帶G2", 0, Sub(f)
+                               Harness.ClickButton(f.pnlMenu, "飲料")
+                               Harness.ClickButton(f.pnlMenu, "紅茶")
+                               f.cmdOK.PerformClick()
+                           End Sub)
         Assert.Equal("外帶|外帶|50.00", Harness.Scalar("SELECT Remark || '|' || ServType || '|' || Amt FROM ORDERI WHERE TblName = 'G2B'"))
         Assert.Equal("外帶|2|40.00", Harness.Scalar("SELECT ServType || '|' || PriceType || '|' || Amt FROM ORDERI WHERE TblName = '外帶G2'"))
         Assert.Empty(Harness.Unexpected)
@@ -252,16 +210,13 @@ Public Class OrderTests
     <Fact>
     Public Sub HoldAndRecall()
         Dim lsDir = AppDomain.CurrentDomain.BaseDirectory
-        Dim ldStart = Now
         For Each lsFile In IO.Directory.GetFiles(lsDir, "HT*_G2H.txt")
             IO.File.Delete(lsFile)
         Next
-        Dim lsOld = GetSetting("AP7", "KP", "CPrinter", "")
-        SaveSetting("AP7", "KP", "CPrinter", "G2Pre")
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'Y' WHERE ParamID = 'TblHoldPrint'")
-        Dim lvForm = OpenQS()
+        Harness.Setting("AP7", "KP", "CPrinter", "G2Pre")
+        Harness.Param("TblHoldPrint", "Y")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
             Harness.Answer(Function(f)
                                If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
                                CType(f, fmPickTblHold).txtName.Text = "G2H"
@@ -272,8 +227,7 @@ Public Class OrderTests
             lvForm.cmdHold.PerformClick()
             Assert.Equal(1, lvForm.fgTmp.Rows)
             Assert.Single(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
-            Dim lsSlip = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart.AddSeconds(-1)).Select(Function(f) IO.File.ReadAllText(f))
-            Assert.Contains(lsSlip, Function(t) t.Contains("G2H") AndAlso t.Contains("牛肉麵"))
+            Assert.Contains("牛肉麵", Harness.Printed("*", "G2H"))
             Harness.Answer(Function(f)
                                If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
                                CType(f, fmPickTblHold).lstHold.SelectedItem = "G2H"
@@ -286,8 +240,6 @@ Public Class OrderTests
             Assert.Empty(Harness.Unexpected)
         Finally
             lvForm.Dispose()
-            goFC.Execute("UPDATE xxPARAM SET ParamValue = 'N' WHERE ParamID = 'TblHoldPrint'")
-            SaveSetting("AP7", "KP", "CPrinter", lsOld)
         End Try
     End Sub
 
@@ -295,11 +247,10 @@ Public Class OrderTests
     ' order it recalls one of the day.
     <Fact>
     Public Sub HoldToPreOrder()
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = 'P' WHERE ParamID = 'TblHold'")
-        Dim lvForm = OpenQS()
+        Harness.Param("TblHold", "P")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
         Dim lsOrderNo As String = ""
         Try
-            Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
             Harness.Click(Of frmDate)("OK")
             Harness.Answer(Function(f)
                                If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
@@ -323,7 +274,6 @@ Public Class OrderTests
             Assert.Empty(Harness.Unexpected)
         Finally
             lvForm.Dispose()
-            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'TblHold'")
             goFC.Execute("DELETE FROM PO_I WHERE OrderNo IN (SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO')")
             goFC.Execute("DELETE FROM PO_H WHERE Remark = 'G2PO'")
         End Try
@@ -332,33 +282,18 @@ Public Class OrderTests
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
-        Dim lsOld = GetSetting("AP7", "KP", "OK_Printer", "")
-        SaveSetting("AP7", "KP", "OK_Printer", "G2Kitchen")
+        Harness.Setting("AP7", "KP", "OK_Printer", "G2Kitchen")
         ClearTable("G2A")
-        Try
-            OrderTS("G2A", 0, Sub(f)
-                                  Harness.ClickButton(f.pnlMenu, "牛肉麵")
-                                  f.cmdOK.PerformClick()
-                              End Sub)
-        Finally
-            SaveSetting("AP7", "KP", "OK_Printer", lsOld)
-        End Try
+        OrderTS("G2A", 0, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                              f.cmdOK.PerformClick()
+                          End Sub)
         Assert.Equal("牛肉麵|PA|180.00", Harness.Scalar("SELECT ItemName || '|' || KPort || '|' || Amt FROM ORDERI WHERE OrderPID = 'G2A-1'"))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERH WHERE OrderPID = 'G2A-1'")))
-        Dim lsSlip = IO.Directory.GetFiles(gPrintDir, "G2Kitchen_*").Select(Function(s) IO.File.ReadAllText(s)).Last()
+        Dim lsSlip = Harness.Printed("G2Kitchen_*")
         Assert.Contains("G2A-1", lsSlip)
         Assert.Contains("牛肉麵", lsSlip)
         Assert.Empty(Harness.Unexpected)
-    End Sub
-
-    ' Types a value into the next number pad (frmNumKey).
-    Private Sub AnswerNumKey(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmNumKey).txtInput.Text = psValue
-                           CType(f, frmNumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
     End Sub
 
     ' Job 12: 延單 holds the order back by minutes (the order's StoreID "@n"); the 叫號器 function key
@@ -368,22 +303,21 @@ Public Class OrderTests
         ClearTable("G2A")
         Dim lsKPDelay = gsKPDelay
         gsKPDelay = "Y"
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = '叫號器' WHERE ParamID = 'FuncA'")
+        Harness.Param("FuncA", "叫號器")
         Try
             OrderTS("G2A", 0, Sub(f)
-                                  AnswerNumKey("15")
+                                  Harness.Key("15")
                                   f.cmdKPDelay.PerformClick()
                                   Harness.ClickButton(f.pnlMenu, "牛肉麵")
                                   f.cmdOK.PerformClick()
                               End Sub)
             OrderTS("G2A", 1, Sub(f)
-                                  AnswerNumKey("7")
+                                  Harness.Key("7")
                                   f.cmdFuncA.PerformClick()
                                   f.cmdOK.PerformClick()
                               End Sub)
         Finally
             gsKPDelay = lsKPDelay
-            goFC.Execute("UPDATE xxPARAM SET ParamValue = '' WHERE ParamID = 'FuncA'")
         End Try
         Assert.Equal("@15|@15|7", Harness.Scalar("SELECT h.StoreID || '|' || i.StoreID || '|' || h.Remark FROM ORDERH h JOIN ORDERI i ON i.OrderPID = h.OrderPID WHERE h.OrderPID = 'G2A-1'"))
         Assert.Empty(Harness.Unexpected)
@@ -392,22 +326,15 @@ Public Class OrderTests
     ' Job 12: with a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
     <Fact>
     Public Sub ConfirmPrintsLabel()
-        Dim lsOld = GetSetting("AP7", "KP", "LabelPrinter", "")
-        SaveSetting("AP7", "KP", "LabelPrinter", "G2Label")
+        Harness.Setting("AP7", "KP", "LabelPrinter", "G2Label")
         ClearTable("G2B")
-        Dim ldStart = Now.AddSeconds(-1)
-        Try
-            OrderTS("G2B", 0, Sub(f)
-                                  f.chkPrintLabel.Checked = True
-                                  Harness.ClickButton(f.pnlMenu, "飲料")
-                                  Harness.ClickButton(f.pnlMenu, "綠茶")
-                                  f.cmdOK.PerformClick()
-                              End Sub)
-        Finally
-            SaveSetting("AP7", "KP", "LabelPrinter", lsOld)
-        End Try
-        Dim lsLabels = IO.Directory.GetFiles(gPrintDir).Where(Function(f) IO.File.GetLastWriteTime(f) >= ldStart).Select(Function(f) IO.File.ReadAllText(f))
-        Assert.Contains(lsLabels, Function(t) t.Contains("綠茶") AndAlso t.Contains("G2B"))
+        OrderTS("G2B", 0, Sub(f)
+                              f.chkPrintLabel.Checked = True
+                              Harness.ClickButton(f.pnlMenu, "飲料")
+                              Harness.ClickButton(f.pnlMenu, "綠茶")
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        Assert.Contains("綠茶", Harness.Printed("*", "G2B"))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE TblName = 'G2B'")))
         Assert.Empty(Harness.Unexpected)
     End Sub

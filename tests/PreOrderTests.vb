@@ -52,15 +52,6 @@ Public Class PreOrderTests
                        End Function)
     End Sub
 
-    ' Answers the next frmMsg that shows psText with 確定.
-    Private Sub OnMsg(ByVal psText As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmMsg OrElse Not f.Visible OrElse CType(f, frmMsg).lblMsg.Text <> psText Then Return False
-                           CType(f, frmMsg).cmdOK.PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
     ' Answers fmPOFinish: selects the order's row and clicks 完成訂單 (posted), then leaves it.
     Private Sub OnPOFinish(ByVal psOrderNo As String, ByVal psMsg As String)
         Harness.Answer(Function(f)
@@ -70,28 +61,8 @@ Public Class PreOrderTests
                            lvForm.BeginInvoke(Sub() Harness.ClickButton(lvForm, "完成訂單"))
                            Return True
                        End Function)
-        OnMsg(psMsg)
+        Harness.Reply(Of frmMsg)("確定", psMsg)
         Harness.Click(Of fmPOFinish)("離開")
-    End Sub
-
-    ' A fresh order screen with the menu items of type 訂單 on show.
-    Private Function OrderScreen() As fmAP03
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "訂單")
-        Return lvForm
-    End Function
-
-    ' Answers the search prompt (frmANumKey) with psText.
-    Private Sub OnInput(ByVal psText As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmANumKey OrElse Not f.Visible Then Return False
-                           CType(f, frmANumKey).txtInput.Text = psText
-                           CType(f, frmANumKey).cmdOK.PerformClick()
-                           Return True
-                       End Function)
     End Sub
 
     ' Picks the order psOrderNo in the list of orders (frmSelect).
@@ -109,7 +80,7 @@ Public Class PreOrderTests
 
     ' Searches psOrderNo, picks it and confirms it (frmSure).
     Private Sub OnSearchPickConfirm(ByVal psOrderNo As String)
-        OnInput(psOrderNo)
+        Harness.Key(psOrderNo)
         OnPick(psOrderNo)
         Harness.Click(Of frmSure)("是")
     End Sub
@@ -123,10 +94,7 @@ Public Class PreOrderTests
     <Fact>
     Public Sub OnlineOrderAcceptedAndBroughtIn()
         AddPO("G6PO1", "TGV2", "")
-        Dim lvForm = Harness.Forms.fmAP03
-        If lvForm.fgTmp.Rows > 1 Then lvForm.Dispose() : lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.OrderScreen()
         OnPOControl("G6PO1", "接受訂單")
         OnPOControl("G6PO1", "帶入點單", Function(f) Not f.cmdAccept.Visible)
         lvForm.cmdPOQuery.Visible = True    ' the timer shows it while today's orders are open
@@ -227,7 +195,7 @@ Public Class PreOrderTests
     Public Sub PickUpOrderBringsDepositAndItems()
         AddPO("G6PO7", "P", "")
         goFC.Execute("update PO_H set PayedAmt = 50 where OrderNo = 'G6PO7'")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         OnSearchPickConfirm("G6PO7")
         Harness.ClickButton(lvForm.pnlMenu, "訂單提貨")
         Assert.Equal("訂單提貨", lvForm.fgTmp(1, 1) & "")
@@ -243,7 +211,7 @@ Public Class PreOrderTests
     Public Sub PaidOrderPickedUpWithoutSale()
         AddPO("G6PO8", "P", "")
         goFC.Execute("update PO_H set PayedAmt = 150 where OrderNo = 'G6PO8'")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         OnSearchPickConfirm("G6PO8")
         Harness.ClickButton(lvForm.pnlMenu, "客訂單提領")
         Assert.Equal("已取貨", Status("G6PO8"))
@@ -255,10 +223,10 @@ Public Class PreOrderTests
     <Fact>
     Public Sub UnpaidOrderNotPickedUp()
         AddPO("G6PO9", "P", "")
-        Dim lvForm = OrderScreen()
-        OnInput("G6PO9")
+        Dim lvForm = Harness.OrderScreen("訂單")
+        Harness.Key("G6PO9")
         OnPick("G6PO9")
-        OnMsg("本單尚未付清, 無法取貨")
+        Harness.Reply(Of frmMsg)("確定", "本單尚未付清, 無法取貨")
         Harness.ClickButton(lvForm.pnlMenu, "客訂單提領")
         Assert.Equal("", Status("G6PO9"))
         Assert.Empty(Harness.Unexpected)
@@ -269,7 +237,7 @@ Public Class PreOrderTests
     ' date and customer entered.
     <Fact>
     Public Sub OrderTurnedIntoCustomerOrder()
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         Harness.ClickButton(lvForm.pnlMenu, "主餐")
         Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
         Harness.ClickButton(lvForm.pnlMenu, "訂單")
@@ -295,7 +263,7 @@ Public Class PreOrderTests
     <Fact>
     Public Sub DepositBecomesPrePayOrder()
         Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         Try
             Harness.Answer(Function(f)
                                If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
@@ -322,7 +290,7 @@ Public Class PreOrderTests
     Public Sub PrePayOrderTakenOff()
         AddPO("G6POA", "PP", "")
         goFC.Execute("update PO_H set PayedAmt = 100 where OrderNo = 'G6POA'")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         OnSearchPickConfirm("G6POA")
         Harness.ClickButton(lvForm.pnlMenu, "訂金單")
         Assert.Equal("訂金單", lvForm.fgTmp(1, 1) & "")
@@ -338,7 +306,7 @@ Public Class PreOrderTests
         SaveSetting("AP601", "LASTPO", "ORDERNO", "")
         AddPO("G6POB", "P", "")
         goFC.Execute("update PO_H set PayedAmt = 60, OrderDate = current_date where OrderNo = 'G6POB'")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         Try
             OnPick("G6POB")
             Harness.ClickButton(lvForm.pnlMenu, "訂單訂金")
@@ -357,8 +325,8 @@ Public Class PreOrderTests
     Public Sub PreOrderFoundByPhone()
         AddPO("G6POC", "MP", "")
         goFC.Execute("update PO_H set Tel1 = '0987654321' where OrderNo = 'G6POC'")
-        Dim lvForm = OrderScreen()
-        OnInput("%0987654321%")    ' %...% searches name, remark and phone
+        Dim lvForm = Harness.OrderScreen("訂單")
+        Harness.Key("%0987654321%")    ' %...% searches name, remark and phone
         Harness.Answer(Function(f)
                            If TypeOf f IsNot fmSelect_MPO OrElse Not f.Visible Then Return False
                            CType(f, fmSelect_MPO).cmdOK.PerformClick()
@@ -378,18 +346,13 @@ Public Class PreOrderTests
     <Fact>
     Public Sub IxlatoDepositSold()
         AddPO("G6POD", "P", "")
-        Dim lvForm = OrderScreen()
+        Dim lvForm = Harness.OrderScreen("訂單")
         Dim lsApp = gvCustApp
         gvCustApp = "IXLATO"
         Try
-            OnInput("G6POD")
+            Harness.Key("G6POD")
             OnPick("G6POD")
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot frmNumKey OrElse Not f.Visible Then Return False
-                               CType(f, frmNumKey).txtInput.Text = "100"
-                               CType(f, frmNumKey).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Key("100")
             Harness.ClickButton(lvForm.pnlMenu, "訂單訂金")
             Assert.Equal(100D, CDec(lvForm.fgTmp(1, 4)))
             Assert.Equal("PO:G6POD", lvForm.fgTmp(1, 10) & "")
