@@ -13,6 +13,7 @@ Public Class CardPayTests
 
     ' Each test ends with the order screen closed, so the next one starts on a new one.
     Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
         Harness.Forms.fmAP03.Dispose()
         If msCardState IsNot Nothing Then File.WriteAllText(FSPath("D:\UDongle2\ICERAPI.state"), msCardState)
     End Sub
@@ -26,54 +27,16 @@ Public Class CardPayTests
         File.WriteAllText(lsFile, msCardState & "CardNo=1000000000000G10" & vbCrLf & "Balance=" & piBalance & vbCrLf)
     End Sub
 
-    ''' <summary>Opens the order screen with one 牛肉麵 (180) and goes to the checkout panel.</summary>
-    Private Function OpenCheck() As fmAP03
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        lvForm.cmdShowCheck.PerformClick()
-        Application.DoEvents()
-        Return lvForm
-    End Function
-
-    ''' <summary>Queues typing psText into the next input dialog of type T and pressing OK.</summary>
-    Private Sub TypeIn(Of T As Form)(ByVal psText As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
-                           f.Controls.OfType(Of TextBox)().First().Text = psText
-                           Dim lvOK = Harness.FindButton(f, "OK")
-                           f.BeginInvoke(New Action(AddressOf lvOK.PerformClick))
-                           Return True
-                       End Function)
-    End Sub
-
-    Private ReadOnly mvMsgs As New List(Of String)
-
-    ''' <summary>Queues: the next frmMsg gets its text recorded in mvMsgs and 確定 clicked.</summary>
-    Private Sub ReplyMsg()
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot frmMsg OrElse Not f.Visible Then Return False
-                           mvMsgs.Add(Harness.AllText(f))
-                           Harness.FindButton(f, "確定").PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    Private Function LastCheck(ByVal psCol As String) As Object
-        Return Harness.Scalar("SELECT " & psCol & " FROM OCHECK ORDER BY RNo DESC LIMIT 1")
-    End Function
-
     ' Job 27: with an EDC terminal (AP7\IP\EDC_Type), paying by 信用卡 charges the card on the
     ' terminal (fmEDC.ProcEDC_EXT), logs it in VCARDLOG and saves the check with PayAmt1.
     <Fact>
     Public Sub CreditCardThroughEDC()
         SaveSetting("AP7", "IP", "EDC_Type", "聯信電票")
         Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM VCARDLOG"))
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         SaveSetting("AP7", "IP", "EDC_Type", "")
         PayWith(lvForm, lvForm.cmdPayAmt1)
-        Assert.Equal(180D, CDec(LastCheck("PayAmt1")))
+        Assert.Equal(180D, CDec(Harness.LastCheck("PayAmt1")))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = 'CREDIT' AND TxnAmt = 180 AND RNo > " & liRNo)))
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -82,45 +45,41 @@ Public Class CardPayTests
     ''' bar-code prompt of the payment when given.</summary>
     Private Sub PayWith(ByVal pvForm As fmAP03, ByVal pvButton As Button, Optional ByVal psBarCode As String = Nothing)
         pvButton.PerformClick()
-        If psBarCode IsNot Nothing Then TypeIn(Of frmANumKey)(psBarCode)
+        If psBarCode IsNot Nothing Then Harness.Key(psBarCode)
         pvForm.cmdCheck.PerformClick()
         Application.DoEvents()
     End Sub
 
-    Private Function CTKLog() As String
-        Return File.ReadAllText(FSPath("C:\CTK\CTK.log"))
-    End Function
-
     ' Job 27: 街口支付 (JKO) charges the scanned code through CTK (JKOS/PAYMENT, store code JKOSID).
     <Fact>
     Public Sub JKOPayThroughCTK()
-        Dim lsBar As String = "JK" & (Now.Ticks Mod 100000000L)
-        Dim lvForm = OpenCheck()
+        Dim lsBar As String = Harness.NewKey("JK")
+        Dim lvForm = Harness.Checkout("牛肉麵")
         PayWith(lvForm, lvForm.cmdPayAmt3, lsBar)
-        Assert.Matches("JKOS/PAYMENT TKNo=" & lsBar & " Request=JK001,.*,180," & lsBar & ",.* => 0000", CTKLog())
-        Assert.Equal(180D, CDec(LastCheck("PayAmt3")))
+        Assert.Matches("JKOS/PAYMENT TKNo=" & lsBar & " Request=JK001,.*,180," & lsBar & ",.* => 0000", Harness.CTKState("CTK.log"))
+        Assert.Equal(180D, CDec(Harness.LastCheck("PayAmt3")))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 27: 悠遊付 (UPayType Y) charges the scanned code through CTK (UPAY/ORDERPAY).
     <Fact>
     Public Sub UPayThroughCTK()
-        Dim lsBar As String = "UP" & (Now.Ticks Mod 100000000L)
-        Dim lvForm = OpenCheck()
+        Dim lsBar As String = Harness.NewKey("UP")
+        Dim lvForm = Harness.Checkout("牛肉麵")
         PayWith(lvForm, lvForm.cmdPayAmt7, lsBar)
-        Assert.Contains("UPAY/ORDERPAY", CTKLog())
-        Assert.Equal("7", LastCheck("PayType"))
+        Assert.Contains("UPAY/ORDERPAY", Harness.CTKState("CTK.log"))
+        Assert.Equal("7", Harness.LastCheck("PayType"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 27: IPASS MONEY charges the scanned code through CTK (PASS/PAYMENT, store IPASS_StoreID).
     <Fact>
     Public Sub IPassThroughCTK()
-        Dim lsBar As String = "IP" & (Now.Ticks Mod 100000000L)
-        Dim lvForm = OpenCheck()
+        Dim lsBar As String = Harness.NewKey("IP")
+        Dim lvForm = Harness.Checkout("牛肉麵")
         PayWith(lvForm, lvForm.cmdPayAmt8, lsBar)
-        Assert.Matches("PASS/PAYMENT TKNo=" & lsBar & " Request=" & lsBar & ",180,.*IP001,.* => 0000", CTKLog())
-        Assert.Equal("8", LastCheck("PayType"))
+        Assert.Matches("PASS/PAYMENT TKNo=" & lsBar & " Request=" & lsBar & ",180,.*IP001,.* => 0000", Harness.CTKState("CTK.log"))
+        Assert.Equal("8", Harness.LastCheck("PayType"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -129,9 +88,9 @@ Public Class CardPayTests
     <Fact>
     Public Sub EasyCardDeduct()
         SetCard(500)
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         PayWith(lvForm, lvForm.cmdPayAmt6)
-        Assert.Equal("6", LastCheck("PayType"))
+        Assert.Equal("6", Harness.LastCheck("PayType"))
         Assert.Equal(320D, CDec(Harness.Scalar("SELECT BalanceAmt FROM UCARDLOG2 WHERE CardID = '1000000000000G10' ORDER BY RNo DESC LIMIT 1")))
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -142,10 +101,10 @@ Public Class CardPayTests
     Public Sub EasyCardBalanceTooLow()
         SetCard(100)
         Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM OCHECK"))
-        Dim lvForm = OpenCheck()
-        ReplyMsg()
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        Harness.Reply(Of frmMsg)("確定")
         PayWith(lvForm, lvForm.cmdPayAmt6)
-        Assert.Contains("餘額不足", mvMsgs.Single())
+        Assert.Contains("餘額不足", Harness.Texts.Single())
         Assert.Equal(liRNo, CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM OCHECK")))
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -156,27 +115,6 @@ Public Class CardPayTests
         Return pvForm.fgTmp(liRow, 1) & "|" & ValFS(pvForm.fgTmp(liRow, 4) & "") & "|" & pvForm.fgTmp(liRow, 10)
     End Function
 
-    ''' <summary>A new key for this run (ticket, member), so that runs do not meet.</summary>
-    Private Function NewKey(ByVal psPrefix As String) As String
-        Return psPrefix & (Now.Ticks Mod 100000000L)
-    End Function
-
-    ''' <summary>A ticket in the issuer's list of the CTK stand-in: "ItemCode,Price,Status,Name".</summary>
-    Private Sub CTKTicket(ByVal psTK As String, ByVal psData As String)
-        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), psTK & "=" & psData & vbCrLf)
-    End Sub
-
-    ''' <summary>A member of the CTK stand-in with its points.</summary>
-    Private Sub CTKMember(ByVal psVIP As String, ByVal piPoints As Integer)
-        File.AppendAllText(FSPath("C:\CTK\CTK.members"), psVIP & "=會員G10," & piPoints & vbCrLf)
-    End Sub
-
-    ''' <summary>Sets xxPARAM TKAPID (read when the order screen is made) for one test.</summary>
-    Private Sub TKAPID(ByVal psValue As String)
-        goFC.Execute("UPDATE xxPARAM SET ParamValue = '" & psValue & "' WHERE ParamID = 'TKAPID'")
-        Harness.Forms.fmAP03.Dispose()
-    End Sub
-
     ' Job 26: 全部招待 comps every sent line of the bill with the picked reason (OrderI Amt 0, F).
     <Fact>
     Public Sub AllFree()
@@ -184,8 +122,7 @@ Public Class CardPayTests
         goFC.Execute("DELETE FROM ORDERH WHERE OrderPID = 'G10A-1'")
         goFC.Execute("INSERT INTO ORDERH (OrderPID, TblName, TblSeq, OrderDate) VALUES ('G10A-1', 'G10A', 1, current_date)")
         goFC.Execute("INSERT INTO ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderDate, OrderTime, DelMark) VALUES ('G10A-1', 'G10A', 1, 1, '牛肉麵', 1, 180, 180, current_date, '12:00', '')")
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
+        Dim lvForm = Harness.OrderScreen()
         lvForm.DispOrderI("G10A-1")
         lvForm.cmdShowCheck.PerformClick()
         Harness.Click(Of frmCombo)("OK")
@@ -202,17 +139,17 @@ Public Class CardPayTests
         goFC.Execute("DELETE FROM CUST WHERE CustNo = 'G10VIP'")
         goFC.Execute("DELETE FROM VIPPOINTI WHERE VIPNo = 'G10VIP'")
         goFC.Execute("INSERT INTO CUST (CustNo, CustName, TPoint) VALUES ('G10VIP', '會員G10', 50)")
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         lvForm.lblVipNo.Text = "G10VIP"
-        TypeIn(Of frmNumKey)("2")
+        Harness.Key("2")
         Harness.Click(Of frmSure)("是")
         Harness.ClickButton(lvForm.pnlPayItem, "會員點數")
         Assert.Equal("會員點數|-20|G10VIP", LastRow(lvForm))
         Assert.Equal("30|-20", Harness.Scalar("SELECT c.TPoint::int || '|' || p.Point::int FROM CUST c, VIPPOINTI p WHERE c.CustNo = 'G10VIP' AND p.VIPNo = c.CustNo"))
-        TypeIn(Of frmNumKey)("6")
-        ReplyMsg()
+        Harness.Key("6")
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "會員點數")
-        Assert.Contains("點數不足, 無法抵扣60點", mvMsgs.Single())
+        Assert.Contains("點數不足, 無法抵扣60點", Harness.Texts.Single())
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -220,27 +157,20 @@ Public Class CardPayTests
     ' DWNPAY, VCARDLOG 會員加值); on the checkout panel the code refuses it with its message.
     <Fact>
     Public Sub MemberTopUp()
-        Dim lvCRM As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=FITSCRM;SERVER=" & goFC.Param("VIPHost") & ";PORT=5432;UID=fits;")
-        lvCRM.Execute("DELETE FROM DWNPAY WHERE CustNo = 'G10VIP'")
-        lvCRM.Execute("DELETE FROM CUST WHERE CustNo = 'G10VIP'")
-        lvCRM.Execute("INSERT INTO CUST (CustNo, CustName) VALUES ('G10VIP', '會員G10')")
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
+        Dim lvCRM = Harness.CRMMember("G10VIP", "會員G10")
+        Dim lvForm = Harness.OrderScreen()
         lvForm.lblVipNo.Text = "G10VIP"
-        ReplyMsg()
-        Dim lvKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        For Each lcKey As Char In "P014" & vbCr
-            lvKeyPress.Invoke(lvForm, {New KeyPressEventArgs(lcKey)})
-        Next
-        Assert.Equal("會員加購完成:G10VIP", mvMsgs(0).Trim)
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.TypeKeys(lvForm, "P014" & vbCr)
+        Assert.Equal("會員加購完成:G10VIP", Harness.Texts(0).Trim)
         Assert.Equal("會員加值|500|G10VIP", LastRow(lvForm))
         Assert.Equal(500D, CDec(lvCRM.Execute("SELECT SUM(Amt) FROM DWNPAY WHERE CustNo = 'G10VIP'")(0)))
         Assert.Equal("500", Harness.Scalar("SELECT TxnAmt::int::text FROM VCARDLOG WHERE TxnType = '會員加值' AND CardNo = 'G10VIP' ORDER BY RNo DESC LIMIT 1"))
         lvCRM.Close()
         lvForm.cmdShowCheck.PerformClick()
-        ReplyMsg()
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "會員加值")
-        Assert.Equal("加值操作請在點單畫面", mvMsgs(1).Trim)
+        Assert.Equal("加值操作請在點單畫面", Harness.Texts(1).Trim)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -248,56 +178,48 @@ Public Class CardPayTests
     ' amount; without a member the code asks for the member lookup first.
     <Fact>
     Public Sub OCBSPoints()
-        TKAPID("OCBS")
-        Try
-            Dim lsVIP As String = NewKey("OC")
-            CTKMember(lsVIP, 100)
-            Dim lvForm = OpenCheck()
-            ReplyMsg()
-            Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
-            Assert.Equal("請先作VIP查詢", mvMsgs(0).Trim)
-            lvForm.lblVipNo.Text = lsVIP
-            TypeIn(Of frmNumKey)("30")
-            ReplyMsg()
-            Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
-            Assert.Contains("剩餘點數:70", mvMsgs(1))
-            Assert.Equal("OCBS點數折抵|-30|", LastRow(lvForm))
-            Assert.Empty(Harness.Unexpected)
-        Finally
-            TKAPID("")
-        End Try
+        Harness.Param("TKAPID", "OCBS")
+Dim lsVIP As String = Harness.NewKey("OC")
+        Harness.CTKMember(lsVIP, "會員G10", 100)
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
+        Assert.Equal("請先作VIP查詢", Harness.Texts(0).Trim)
+        lvForm.lblVipNo.Text = lsVIP
+        Harness.Key("30")
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlPayItem, "OCBS點數折抵")
+        Assert.Contains("剩餘點數:70", Harness.Texts(1))
+        Assert.Equal("OCBS點數折抵|-30|", LastRow(lvForm))
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 26: with TKAPID TAOD, 優惠券抵用 gets the member's token and redeems the coupon on CTK
     ' (USEGIFT); the coupon's product becomes the line.
     <Fact>
     Public Sub TAODCoupon()
-        TKAPID("TAOD")
-        Try
-            Dim lsVIP As String = NewKey("TA"), lsTK As String = NewKey("TC")
-            CTKMember(lsVIP, 0)
-            CTKTicket(lsTK, "P003,100,sold,TAOD券")
-            Dim lvForm = OpenCheck()
-            lvForm.lblVipNo.Text = lsVIP
-            TypeIn(Of frmANumKey)(lsTK)
-            Harness.ClickButton(lvForm.pnlPayItem, "優惠券抵用")
-            Assert.Equal("票券|-100|", LastRow(lvForm))
-            Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '優惠券抵用' AND Remark = 'TAOD:" & lsTK & "'")))
-            Assert.Empty(Harness.Unexpected)
-        Finally
-            TKAPID("")
-        End Try
+        Harness.Param("TKAPID", "TAOD")
+Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC")
+        Harness.CTKMember(lsVIP, "會員G10", 0)
+        Harness.CTKTicket(lsTK, "P003,100,sold,TAOD券")
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        lvForm.lblVipNo.Text = lsVIP
+        Harness.Key(lsTK)
+        Harness.ClickButton(lvForm.pnlPayItem, "優惠券抵用")
+        Assert.Equal("票券|-100|", LastRow(lvForm))
+        Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '優惠券抵用' AND Remark = 'TAOD:" & lsTK & "'")))
+        Assert.Empty(Harness.Unexpected)
     End Sub
 
     ' Job 26: 12CM票券 looks the coupon up and redeems its batch on CTK; its product and count
     ' become the line.
     <Fact>
     Public Sub TwelveCMCoupon()
-        Dim lsVIP As String = NewKey("CM"), lsTK As String = NewKey("12")
-        CTKTicket(lsTK, "P003,1,sold,12CM券")
-        Dim lvForm = OpenCheck()
+        Dim lsVIP As String = Harness.NewKey("CM"), lsTK As String = Harness.NewKey("12")
+        Harness.CTKTicket(lsTK, "P003,1,sold,12CM券")
+        Dim lvForm = Harness.Checkout("牛肉麵")
         lvForm.lblVipNo.Text = lsVIP
-        TypeIn(Of frmANumKey)(lsTK)
+        Harness.Key(lsTK)
         Harness.ClickButton(lvForm.pnlPayItem, "12CM票券")
         Assert.Equal("票券|-100|" & lsTK, LastRow(lvForm))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT TxnPoint FROM VCARDLOG WHERE TxnType = '12CM票券' AND CardNo = '" & lsVIP & "'")))
@@ -308,17 +230,17 @@ Public Class CardPayTests
     ' the service's refusal.
     <Fact>
     Public Sub LineCoupon()
-        Dim lsTK As String = NewKey("LN")
-        CTKTicket(lsTK, "P003,100,sold,Line券")
-        Dim lvForm = OpenCheck()
-        TypeIn(Of frmANumKey)(lsTK)
+        Dim lsTK As String = Harness.NewKey("LN")
+        Harness.CTKTicket(lsTK, "P003,100,sold,Line券")
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        Harness.Key(lsTK)
         Harness.ClickButton(lvForm.pnlPayItem, "Line購好券")
         Assert.Equal("票券|-100|" & lsTK, LastRow(lvForm))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = 'Line購券核銷' AND CardNo = '" & lsTK & "'")))
-        TypeIn(Of frmANumKey)(lsTK)
-        ReplyMsg()
+        Harness.Key(lsTK)
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "Line購好券")
-        Assert.Equal("ticket " & lsTK & " is used", mvMsgs.Single().Trim)
+        Assert.Equal("ticket " & lsTK & " is used", Harness.Texts.Single().Trim)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -326,15 +248,15 @@ Public Class CardPayTests
     ' negative line; the same voucher scanned again gets 本票券重複入帳.
     <Fact>
     Public Sub HIQVoucher()
-        Dim lsTK As String = NewKey("HQ")
-        CTKTicket(lsTK, "P003,100,sold,Hi-Q健康禮券")
-        Dim lvForm = OpenCheck()
-        TypeIn(Of frmANumKey)(lsTK)
-        TypeIn(Of frmANumKey)(lsTK)
-        ReplyMsg()
+        Dim lsTK As String = Harness.NewKey("HQ")
+        Harness.CTKTicket(lsTK, "P003,100,sold,Hi-Q健康禮券")
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        Harness.Key(lsTK)
+        Harness.Key(lsTK)
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "墨攻禮券抵扣")
         Assert.Equal("Hi-Q健康抵扣|-100|" & lsTK & "/" & lsTK, LastRow(lvForm))
-        Assert.Equal("本票券重複入帳", mvMsgs.Single().Trim)
+        Assert.Equal("本票券重複入帳", Harness.Texts.Single().Trim)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -354,9 +276,9 @@ Public Class CardPayTests
     ' count); a TU item then uses them, and a used ticket is refused with the code's message.
     <Fact>
     Public Sub TicketSaleAndUse()
-        Dim lsPre As String = NewKey("G")
+        Dim lsPre As String = Harness.NewKey("G")
         Dim lvBHQ As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=BHQ;SERVER=" & goFC.Param("TKHost") & ";PORT=5432;UID=IDSA;")
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         TicketRange(lsPre & "00001", lsPre & "00002")
         Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券")
         Assert.Equal("Hi-Q健康禮券|1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
@@ -366,10 +288,10 @@ Public Class CardPayTests
         Assert.Equal("Hi-Q健康禮券使用|-1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
         Assert.Equal(2, CInt(lvBHQ.Execute("SELECT COUNT(*) FROM TK_I WHERE TKNo LIKE '" & lsPre & "%' AND UStoreID <> ''")(0)))
         TicketRange(lsPre & "00001", lsPre & "00001")
-        ReplyMsg()
+        Harness.Reply(Of frmMsg)("確定")
         Harness.Click(Of fmTK2)("離開")
         Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券使用")
-        Assert.Equal("票號不可使用,請檢查", mvMsgs.Single().Trim)
+        Assert.Equal("票號不可使用,請檢查", Harness.Texts.Single().Trim)
         lvBHQ.Execute("DELETE FROM TK_I WHERE TKNo LIKE '" & lsPre & "%'")
         lvBHQ.Close()
         Assert.Empty(Harness.Unexpected)

@@ -112,12 +112,7 @@ Public Class CheckAdjustTests
     <Fact>
     Public Sub BillDiscountAndAmountDue()
         Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmDiscountType OrElse Not f.Visible Then Return False
-                           CType(f, fmDiscountType).lstCode.SelectedIndex = 1       ' 90%
-                           CType(f, fmDiscountType).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        Harness.Reply(Of fmDiscountType)("確定", pvFill:=Sub(f) f.lstCode.SelectedIndex = 1)     ' 90%
         lvForm.cmdDiscount.PerformClick()
         Assert.Equal("33", lvForm.lblDiscount.Text)
         Assert.Equal("297", lvForm.lblCheckAmt.Text)

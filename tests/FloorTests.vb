@@ -15,13 +15,10 @@ Public Class FloorTests
 
     ' Types a user and password into the log-in dialog and confirms.
     Private Shared Sub AnswerLogin(ByVal psUser As String, ByVal psPwd As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmAPLogin OrElse Not f.Visible Then Return False
-                           CType(f, fmAPLogin).txtUserID.Text = psUser
-                           CType(f, fmAPLogin).txtPwd.Text = psPwd
-                           CType(f, fmAPLogin).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        Harness.Reply(Of fmAPLogin)("確定", pvFill:=Sub(f)
+                                                    f.txtUserID.Text = psUser
+                                                    f.txtPwd.Text = psPwd
+                                                End Sub)
     End Sub
 
     ' Job 1: log out on the order screen logs in again (fmAPLogin) and shows the new user.
@@ -216,12 +213,7 @@ Public Class FloorTests
                                  pvForm.cmdJoinCheck.PerformClick()
                              End Sub,
                       Sub()
-                          Harness.Answer(Function(f)
-                                             If TypeOf f IsNot fmSelectTBL OrElse Not f.Visible Then Return False
-                                             CType(f, fmSelectTBL).lvList.FindItemWithText("F2-1").Selected = True
-                                             CType(f, fmSelectTBL).cmdOK.PerformClick()
-                                             Return True
-                                         End Function)
+                          Harness.Reply(Of fmSelectTBL)("確定", pvFill:=Sub(f) f.lvList.FindItemWithText("F2-1").Selected = True)
                           Harness.Click(Of frmMsg)("確定")
                       End Sub)
             Assert.Equal(310D, CDec(Harness.Scalar("SELECT OrderAmt FROM ORDERH WHERE OrderPID = 'F2-1'")))

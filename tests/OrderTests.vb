@@ -135,14 +135,11 @@ Public Class OrderTests
     Public Sub ItemNotes()
         Dim lvForm = Harness.OrderScreen("主餐", "牛肉麵")
         Try
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmItemNote OrElse Not f.Visible Then Return False
-                               For Each lvBox As CheckBox In CType(f, fmItemNote).pnlNote.Controls
-                                   lvBox.Checked = lvBox.Text.StartsWith("不要辣") OrElse lvBox.Text.StartsWith("大碗")
-                               Next
-                               CType(f, fmItemNote).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmItemNote)("確定", pvFill:=Sub(f)
+                                                           For Each lvBox As CheckBox In f.pnlNote.Controls
+                                                               lvBox.Checked = lvBox.Text.StartsWith("不要辣") OrElse lvBox.Text.StartsWith("大碗")
+                                                           Next
+                                                       End Sub)
             lvForm.cmdItemNote.PerformClick()
             Assert.Equal("不要辣.大碗|200|200", lvForm.fgTmp(1, 10) & "|" & Val(lvForm.fgTmp(1, 5)) & "|" & Val(lvForm.fgTmp(1, 4)))
             Harness.ClickButton(lvForm.pnlMenuNote, "加辣")
@@ -217,23 +214,13 @@ Public Class OrderTests
         Harness.Param("TblHoldPrint", "Y")
         Dim lvForm = Harness.OrderScreen("牛肉麵")
         Try
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
-                               CType(f, fmPickTblHold).txtName.Text = "G2H"
-                               CType(f, fmPickTblHold).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmPickTblHold)("確定", pvFill:=Sub(f) f.txtName.Text = "G2H")
             Harness.Click(Of frmMsg)("確定")
             lvForm.cmdHold.PerformClick()
             Assert.Equal(1, lvForm.fgTmp.Rows)
             Assert.Single(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
             Assert.Contains("牛肉麵", Harness.Printed("*", "G2H"))
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmPickTblHold OrElse Not f.Visible Then Return False
-                               CType(f, fmPickTblHold).lstHold.SelectedItem = "G2H"
-                               CType(f, fmPickTblHold).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmPickTblHold)("確定", pvFill:=Sub(f) f.lstHold.SelectedItem = "G2H")
             lvForm.cmdHold.PerformClick()
             Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
             Assert.Empty(IO.Directory.GetFiles(lsDir, "HT*_G2H.txt"))
@@ -252,23 +239,13 @@ Public Class OrderTests
         Dim lsOrderNo As String = ""
         Try
             Harness.Click(Of frmDate)("OK")
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
-                               CType(f, fmToPO).txtRemark.Text = "G2PO"
-                               CType(f, fmToPO).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmToPO)("確認", pvFill:=Sub(f) f.txtRemark.Text = "G2PO")
             lvForm.cmdHold.PerformClick()
             Assert.Equal(1, lvForm.fgTmp.Rows)
             lsOrderNo = Harness.Scalar("SELECT OrderNo FROM PO_H WHERE Remark = 'G2PO' AND OrderType = 'HP'")
             Assert.Equal("牛肉麵|180.00", Harness.Scalar("SELECT ItemName || '|' || Amt FROM PO_I WHERE OrderNo = '" & lsOrderNo & "'"))
             Harness.Click(Of frmDate)("OK")
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmPickPO OrElse Not f.Visible Then Return False
-                               CType(f, fmPickPO).lvList.Items.Cast(Of ListViewItem).First(Function(i) i.Text = lsOrderNo).Selected = True
-                               CType(f, fmPickPO).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmPickPO)("確定", pvFill:=Sub(f) f.lvList.Items.Cast(Of ListViewItem).First(Function(i) i.Text = lsOrderNo).Selected = True)
             lvForm.cmdHold.PerformClick()
             Assert.Equal("牛肉麵", lvForm.fgTmp(1, 1) & "")
             Assert.Empty(Harness.Unexpected)

@@ -20,40 +20,6 @@ Public Class PayItemTests
 
     Private Shared mbPOControl As Boolean = False
 
-    ''' <summary>Opens the order screen with one 牛肉麵 (180) and goes to the checkout panel.</summary>
-    Private Function OpenCheck() As fmAP03
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        lvForm.cmdShowCheck.PerformClick()
-        Application.DoEvents()
-        Return lvForm
-    End Function
-
-    ''' <summary>Queues typing psText into the next input dialog of type T and pressing OK.</summary>
-    Private Sub TypeIn(Of T As Form)(ByVal psText As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
-                           f.Controls.OfType(Of TextBox)().First().Text = psText
-                           Dim lvOK = Harness.FindButton(f, "OK")
-                           f.BeginInvoke(New Action(AddressOf lvOK.PerformClick))
-                           Return True
-                       End Function)
-    End Sub
-
-    ''' <summary>Queues a click on a button of the next form T that opens a dialog itself: the click
-    ''' runs after the answer is taken, so the dialog it opens gets the next answer.</summary>
-    Private Sub ClickLater(Of T As Form)(ByVal psButtonText As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
-                           Dim lvButton = Harness.FindButton(f, psButtonText)
-                           If lvButton Is Nothing OrElse Not lvButton.CanSelect Then Return False
-                           f.BeginInvoke(New Action(AddressOf lvButton.PerformClick))
-                           Return True
-                       End Function)
-    End Sub
-
     Private Function LastRow(ByVal pvForm As fmAP03, ByVal piCol As Integer) As String
         Return pvForm.fgTmp(pvForm.fgTmp.Rows - 1, piCol) & ""
     End Function
@@ -62,10 +28,10 @@ Public Class PayItemTests
     ' adds the ticket line and logs it in VCARDLOG.
     <Fact>
     Public Sub TicketItemRedeemsThroughCTK()
-        Dim lsTK As String = "G5" & (Now.Ticks Mod 100000000L)
-        File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsTK & "=P003,100,sold,禮券" & vbCrLf)
-        Dim lvForm = OpenCheck()
-        TypeIn(Of frmANumKey)(lsTK)
+        Dim lsTK As String = Harness.NewKey("G5")
+        Harness.CTKTicket(lsTK, "P003,100,sold,禮券")
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        Harness.Key(lsTK)
         Harness.ClickButton(lvForm.pnlPayItem, "票券")
         Assert.Equal("票券", LastRow(lvForm, 1))
         Assert.Equal(lsTK, LastRow(lvForm, ITEMNOTE))
@@ -79,14 +45,14 @@ Public Class PayItemTests
     ' the check is saved with the amount in PayAmt2.
     <Fact>
     Public Sub LinePayChargedThroughCTK()
-        Dim lsBar As String = "LP" & (Now.Ticks Mod 100000000L)
-        Dim lvForm = OpenCheck()
+        Dim lsBar As String = Harness.NewKey("LP")
+        Dim lvForm = Harness.Checkout("牛肉麵")
         lvForm.cmdPayAmt2.PerformClick()
-        TypeIn(Of frmANumKey)(lsBar)
+        Harness.Key(lsBar)
         lvForm.cmdCheck.PerformClick()
         Application.DoEvents()
-        Assert.Contains("LPAY/PAYMENT TKNo=" & lsBar, File.ReadAllText(FSPath("C:\CTK\CTK.log")))
-        Assert.Equal(180D, CDec(Harness.Scalar("SELECT PayAmt2 FROM OCHECK ORDER BY RNo DESC LIMIT 1")))
+        Assert.Contains("LPAY/PAYMENT TKNo=" & lsBar, Harness.CTKState("CTK.log"))
+        Assert.Equal(180D, CDec(Harness.LastCheck("PayAmt2")))
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
@@ -95,16 +61,13 @@ Public Class PayItemTests
     ' balance; the amount typed is written to DWNPAY and added as a negative line.
     <Fact>
     Public Sub MemberDeductionFromCRM()
-        Dim lvCRM As New FitsConnection("DRIVER={PostgreSQL Unicode};DATABASE=FITSCRM;SERVER=" & goFC.Param("VIPHost") & ";PORT=5432;UID=fits;")
-        lvCRM.Execute("DELETE FROM DWNPAY WHERE CustNo = 'G5VIP'")
-        lvCRM.Execute("DELETE FROM CUST WHERE CustNo = 'G5VIP'")
-        lvCRM.Execute("INSERT INTO CUST (CustNo, CustName) VALUES ('G5VIP', '會員G5')")
+        Dim lvCRM = Harness.CRMMember("G5VIP", "會員G5")
         lvCRM.Execute("INSERT INTO DWNPAY (CustNo, PayType, Amt, Remark) VALUES ('G5VIP', '儲值', 500, '儲值')")
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         lvForm.lblVipNo.Text = "G5VIP"
-        ClickLater(Of fmDeductVIP)("會員扣點-開發票")
-        TypeIn(Of frmNumKey)("150")
-        ClickLater(Of fmDeductVIP)("確定抵扣")
+        Harness.Reply(Of fmDeductVIP)("會員扣點-開發票")
+        Harness.Key("150")
+        Harness.Reply(Of fmDeductVIP)("確定抵扣")
         Harness.Click(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlPayItem, "會員抵扣")
         Assert.Equal(-150D, CDec(ValFS(LastRow(lvForm, 4))))
@@ -119,11 +82,10 @@ Public Class PayItemTests
     <Fact>
     Public Sub ICCardDeduction()
         File.WriteAllText(Path.Combine(App.Path, "BKICCard.state"), "CardNo=IC000000G5" & vbCrLf & "Balance=100" & vbCrLf)
-        Harness.Forms.fmAP03.Dispose()
         gsBatchKey = "G5"
         Try
-            Dim lvForm = OpenCheck()
-            TypeIn(Of frmNumKey)("80")
+            Dim lvForm = Harness.Checkout("牛肉麵")
+            Harness.Key("80")
             Harness.Click(Of frmMsg)("確定")
             lvForm.cmdExtPay.PerformClick()
             Assert.Equal(-100D, CDec(Harness.Scalar("SELECT Amt FROM ORDERI WHERE ItemName = 'IC抵扣' ORDER BY RNo DESC LIMIT 1")))
@@ -140,14 +102,14 @@ Public Class PayItemTests
     <Fact>
     Public Sub StoredValueDeduction()
         File.WriteAllText(FSPath("C:\SVC\SVC.cards"), "SV000G5=1000,0" & vbCrLf)
-        File.AppendAllText(FSPath("C:\CTK\CTK.members"), "SV000G5=會員SV,0" & vbCrLf)
+        Harness.CTKMember("SV000G5", "會員SV", 0)
         Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM VCARDLOG"))
-        Dim lvForm = OpenCheck()
+        Dim lvForm = Harness.Checkout("牛肉麵")
         AP03.bmSVC.gvSVCTYPE = "Y"
         bmVIP.SVC_DIR = "C:\SVC"
         Try
             Process.Start("mono", """" & FSPath("C:\SVC\SVC.exe") & """ 20")
-            TypeIn(Of frmNumKey)("100")
+            Harness.Key("100")
             Harness.ClickButton(lvForm.pnlPayItem, "儲值抵扣")
             Assert.Equal(-100D, CDec(ValFS(LastRow(lvForm, 4))))
             Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '81' AND CardNo = 'SV000G5' AND TxnPoint = 900 AND RNo > " & liRNo)))

@@ -237,18 +237,12 @@ Public Class PreOrderTests
     ' date and customer entered.
     <Fact>
     Public Sub OrderTurnedIntoCustomerOrder()
-        Dim lvForm = Harness.OrderScreen("訂單")
-        Harness.ClickButton(lvForm.pnlMenu, "主餐")
-        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-        Harness.ClickButton(lvForm.pnlMenu, "訂單")
+        Dim lvForm = Harness.OrderScreen("訂單", "主餐", "牛肉麵", "訂單")
         Harness.Click(Of frmDate)("OK")
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
-                           CType(f, fmToPO).txtCustName.Text = "G6客"
-                           CType(f, fmToPO).txtTEL1.Text = "0912345678"
-                           CType(f, fmToPO).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        Harness.Reply(Of fmToPO)("確認", pvFill:=Sub(f)
+                                                   f.txtCustName.Text = "G6客"
+                                                   f.txtTEL1.Text = "0912345678"
+                                               End Sub)
         Harness.ClickButton(lvForm.pnlMenu, "轉訂單")
         Dim lsOrderNo = Harness.Scalar("select OrderNo from PO_H where CustName = 'G6客'") & ""
         Assert.NotEqual("", lsOrderNo)
@@ -265,13 +259,10 @@ Public Class PreOrderTests
         Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
         Dim lvForm = Harness.OrderScreen("訂單")
         Try
-            Harness.Answer(Function(f)
-                               If TypeOf f IsNot fmToPO OrElse Not f.Visible Then Return False
-                               CType(f, fmToPO).txtCustName.Text = "G6客"
-                               CType(f, fmToPO).txtPayedAmt.Text = "100"
-                               CType(f, fmToPO).cmdOK.PerformClick()
-                               Return True
-                           End Function)
+            Harness.Reply(Of fmToPO)("確認", pvFill:=Sub(f)
+                                                       f.txtCustName.Text = "G6客"
+                                                       f.txtPayedAmt.Text = "100"
+                                                   End Sub)
             Harness.ClickButton(lvForm.pnlMenu, "預付訂金")
             Dim lsOrderNo = Harness.Scalar("select OrderNo from PO_H where CustName = 'G6客' and OrderType = 'PP'") & ""
             Assert.StartsWith("PP", lsOrderNo)
@@ -327,11 +318,7 @@ Public Class PreOrderTests
         goFC.Execute("update PO_H set Tel1 = '0987654321' where OrderNo = 'G6POC'")
         Dim lvForm = Harness.OrderScreen("訂單")
         Harness.Key("%0987654321%")    ' %...% searches name, remark and phone
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmSelect_MPO OrElse Not f.Visible Then Return False
-                           CType(f, fmSelect_MPO).cmdOK.PerformClick()
-                           Return True
-                       End Function)
+        Harness.Reply(Of fmSelect_MPO)("確認")
         Harness.Click(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlMenu, "預點單")
         Assert.Equal("已取貨", Status("G6POC"))

@@ -12,98 +12,54 @@ Public Class RefundTests
     Public Sub New()
         Harness.Init()
         RemoveRows()
-        Exec("insert into VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnPoint, TxnDate, POSID, UserID, Remark)" &
+        goFC.Execute("insert into VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnPoint, TxnDate, POSID, UserID, Remark)" &
              " values ('" & CHK & "', 'PAYMENT', 'G11CARD', 300, 3, " & goFC.QuotDate(gOPDate) & ", '" & gPOSID & "', 'ADMIN', '')")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
         If mvForm IsNot Nothing Then mvForm.Dispose()
         RemoveRows()
     End Sub
 
     Private Sub RemoveRows()
-        Exec("delete from VCARDLOG where RefCheckNo like 'G11%'")
-        Exec("delete from ORDERH where OrderPID like 'G11%'")
-        Exec("delete from ORDERI where OrderPID like 'G11%'")
-        Exec("delete from TBLINFO where TblName = 'G11'")
+        goFC.Execute("delete from VCARDLOG where RefCheckNo like 'G11%'")
+        goFC.Execute("delete from ORDERH where OrderPID like 'G11%'")
+        goFC.Execute("delete from ORDERI where OrderPID like 'G11%'")
+        goFC.Execute("delete from TBLINFO where TblName = 'G11'")
     End Sub
 
-    Private Shared Sub Exec(ByVal psSQL As String)
-        goFC.Execute(psSQL)
-    End Sub
-
-    ' Opens the screen as the order screen's 查詢 does, leaves the modal ShowForm through 離開 and
-    ' shows the same form again on the card log tab with the test's row picked.
+    ' The after-sale screen on the card log tab with the test's row picked.
     Private Function Open() As fmOPQuery
-        Dim lsFlag As String = ""
-        mvForm = New fmOPQuery
-        Harness.Click(Of fmOPQuery)("離開")
-        mvForm.ShowForm(lsFlag)
-        mvForm.Show()
-        Application.DoEvents()
+        mvForm = Harness.QueryScreen()
         mvForm.tabPage.SelectedIndex = 5
         PickRow()
         Return mvForm
     End Function
 
     Private Sub PickRow()
-        Dim liRow As Integer = mvForm.fgVCardLog.FindRow(CHK, 1, 1)
-        Assert.True(liRow > 0, "no row " & CHK)
-        mvForm.fgVCardLog.Row = liRow
+        Harness.SelectRow(mvForm.fgVCardLog, CHK, 1)
     End Sub
 
     Private Shared Sub SetLog(ByVal psSet As String)
-        Exec("update VCARDLOG set " & psSet & " where RefCheckNo = '" & CHK & "'")
+        goFC.Execute("update VCARDLOG set " & psSet & " where RefCheckNo = '" & CHK & "'")
     End Sub
-
-    ' Answers the next dialog of type T whose text holds psText with the button psButton.
-    Private Shared Sub Reply(Of T As Form)(ByVal psText As String, ByVal psButton As String)
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot T OrElse Not f.Visible OrElse Not Harness.AllText(f).Contains(psText) Then Return False
-                           Harness.FindButton(f, psButton).PerformClick()
-                           Return True
-                       End Function)
-    End Sub
-
-    ' A payment the CTK stand-in approved; its transaction ID.
-    Private Shared Function Paid(ByVal psAPID As String) As String
-        Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = psAPID, .TxnType = "PAYMENT", .TxnAmt = 300, .CheckNo = CHK}
-        Assert.True(bmCTK.ProcCTK(lvCTK))
-        Return lvCTK.CTK_TxnID
-    End Function
-
-    ' A state file of the CTK stand-in (CTK.payments, CTK.tickets, CTK.members).
-    Private Shared Function CTKState(ByVal psFile As String) As String
-        Dim lsFile = FSPath("C:\CTK\" & psFile)
-        Return If(IO.File.Exists(lsFile), IO.File.ReadAllText(lsFile), "")
-    End Function
-
-    ' Sets a parameter for the test and gives back the value it had.
-    Private Shared Function SetParam(ByVal psID As String, ByVal psValue As String) As String
-        SetParam = goFC.Param(psID, "")
-        Exec("delete from xxPARAM where ParamID = '" & psID & "'")
-        Exec("insert into xxPARAM (ParamID, ParamValue) values ('" & psID & "', '" & psValue & "')")
-    End Function
 
     ' 街口退款 refunds the JKO payment through CTK; without the store code (JKOSID) it is refused.
     <Fact>
     Public Sub RefundJKOS()
-        Dim lsTxnID = Paid("JKOS")
+        Dim lsTxnID = Harness.CTKPaid("JKOS", CHK)
         SetLog("CardNo = '" & lsTxnID & "', Remark = 'JKOS-G11'")
-        Dim lsOld = SetParam("JKOSID", "")
-        Try
-            Dim lvForm = Open()
-            Reply(Of frmSure)("確定要發動沖銷?", "是")
-            Reply(Of frmMsg)("未設定街口支付店代號", "確定")
-            lvForm.cmdVoidJKOS.PerformClick()
-            Assert.Contains(lsTxnID, CTKState("CTK.payments"))
-            SetParam("JKOSID", "G11JK")
-            Reply(Of frmSure)("確定要發動沖銷?", "是")
-            lvForm.cmdVoidJKOS.PerformClick()
-            Assert.DoesNotContain(lsTxnID, CTKState("CTK.payments"))
-        Finally
-            SetParam("JKOSID", lsOld)
-        End Try
+        Harness.Param("JKOSID", "")
+        Dim lvForm = Open()
+        Harness.Reply(Of frmSure)("是", "確定要發動沖銷?")
+        Harness.Reply(Of frmMsg)("確定", "未設定街口支付店代號")
+        lvForm.cmdVoidJKOS.PerformClick()
+        Assert.Contains(lsTxnID, Harness.CTKState("CTK.payments"))
+        Harness.Param("JKOSID", "G11JK")
+        Harness.Reply(Of frmSure)("是", "確定要發動沖銷?")
+        lvForm.cmdVoidJKOS.PerformClick()
+        Assert.DoesNotContain(lsTxnID, Harness.CTKState("CTK.payments"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -111,21 +67,17 @@ Public Class RefundTests
     ' and marks the row; a second reversal is refused.
     <Fact>
     Public Sub Reverse12CMPoints()
-        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), "G11VIP=G11,10" & vbCrLf)
+        Harness.CTKMember("G11VIP", "G11", 10)
         SetLog("TxnType = '12CM累點', CardNo = 'G11VIP', Remark = '12CM'")
-        Dim lsOld = SetParam("TKAPID", "12CM")
-        Try
-            Dim lvForm = Open()
-            Reply(Of frmMsg)("取消交易成功", "確定")
-            lvForm.cmdVoid12CM.PerformClick()
-            Assert.Contains("G11VIP=G11,7", CTKState("CTK.members"))
-            Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
-            PickRow()
-            Reply(Of frmMsg)("該筆交易已沖正", "確定")
-            lvForm.cmdVoid12CM.PerformClick()
-        Finally
-            SetParam("TKAPID", lsOld)
-        End Try
+        Harness.Param("TKAPID", "12CM")
+        Dim lvForm = Open()
+        Harness.Reply(Of frmMsg)("確定", "取消交易成功")
+        lvForm.cmdVoid12CM.PerformClick()
+        Assert.Contains("G11VIP=G11,7", Harness.CTKState("CTK.members"))
+        Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        PickRow()
+        Harness.Reply(Of frmMsg)("確定", "該筆交易已沖正")
+        lvForm.cmdVoid12CM.PerformClick()
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -133,15 +85,15 @@ Public Class RefundTests
     ' reversal is refused.
     <Fact>
     Public Sub ReverseLineVoucher()
-        IO.File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), "G11LN1=A01,100,used,Line券" & vbCrLf)
+        Harness.CTKTicket("G11LN1", "A01,100,used,Line券")
         SetLog("TxnType = 'Line購券核銷', CardNo = 'G11LN1', Remark = 'LNTK:G11LN1,1,250101120000G11LN1'")
         Dim lvForm = Open()
-        Reply(Of frmMsg)("取消核銷成功", "確定")
+        Harness.Reply(Of frmMsg)("確定", "取消核銷成功")
         lvForm.cmdVoidTK.PerformClick()
-        Assert.Contains("G11LN1=A01,100,sold", CTKState("CTK.tickets"))
+        Assert.Contains("G11LN1=A01,100,sold", Harness.CTKState("CTK.tickets"))
         Assert.Equal("已沖正", Harness.Scalar("select POSID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
         PickRow()
-        Reply(Of frmMsg)("該筆資料已沖正", "確定")
+        Harness.Reply(Of frmMsg)("確定", "該筆資料已沖正")
         lvForm.cmdVoidTK.PerformClick()
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -149,20 +101,20 @@ Public Class RefundTests
     ' IPASS退款 refunds the iPASS payment through CTK and marks the row; a second refund is refused.
     <Fact>
     Public Sub RefundIPASS()
-        Dim lsTxnID = Paid("PASS")
+        Dim lsTxnID = Harness.CTKPaid("PASS", CHK)
         SetLog("Remark = 'PASS:" & lsTxnID & "'")
-        Exec("insert into xxCODE (CodeType, Code, Dscp) values ('PayType', 'G11', 'IPASSMONEY')")
+        goFC.Execute("insert into xxCODE (CodeType, Code, Dscp) values ('PayType', 'G11', 'IPASSMONEY')")
         Try
             Dim lvForm = Open()
-            Reply(Of frmSure)("確定要發動沖銷?", "是")
+            Harness.Reply(Of frmSure)("是", "確定要發動沖銷?")
             lvForm.cmdVoidIPASS.PerformClick()
-            Assert.DoesNotContain(lsTxnID, CTKState("CTK.payments"))
+            Assert.DoesNotContain(lsTxnID, Harness.CTKState("CTK.payments"))
             Assert.Equal("已沖正", Harness.Scalar("select UserID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
             PickRow()
-            Reply(Of frmMsg)("該筆資料已沖正", "確定")
+            Harness.Reply(Of frmMsg)("確定", "該筆資料已沖正")
             lvForm.cmdVoidIPASS.PerformClick()
         Finally
-            Exec("delete from xxCODE where CodeType = 'PayType' and Code = 'G11'")
+            goFC.Execute("delete from xxCODE where CodeType = 'PayType' and Code = 'G11'")
         End Try
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -172,9 +124,9 @@ Public Class RefundTests
     <Fact>
     Public Sub TableQueryShowsTheOrder()
         Dim lsOld = gsTableService
-        Exec("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 98, 'G11', 1)")
-        Exec("insert into ORDERH (OrderPID, TblName, TblSeq, AreaNo, TblNo, CustTotal, OrderAmt, CheckNo, BillTime) values ('G11-1', 'G11', 1, 1, 98, 1, 150, '', '')")
-        Exec("insert into ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderTime, OrderUserID)" &
+        goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 98, 'G11', 1)")
+        goFC.Execute("insert into ORDERH (OrderPID, TblName, TblSeq, AreaNo, TblNo, CustTotal, OrderAmt, CheckNo, BillTime) values ('G11-1', 'G11', 1, 1, 98, 1, 150, '', '')")
+        goFC.Execute("insert into ORDERI (OrderPID, TblName, TblSeq, TypeNo, ItemName, Qty, Price, Amt, OrderTime, OrderUserID)" &
              " values ('G11-1', 'G11', 1, 1, 'G11麵', 1, 150, 150, '11:50', 'ADMIN')")
         Dim lvOrder = Harness.Forms.fmAP03
         Dim lsLines As String = "", lbEnabled As Boolean = False, ldClosed As Date = Nothing
