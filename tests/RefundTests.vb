@@ -90,16 +90,12 @@ Public Class RefundTests
         Assert.True(bmCTK.ProcCTK(lvCTK))
         Assert.Contains("G11VIP2=G11,13", CTKState("CTK.members"))
         SetLog("TxnType = '12CM累點', CardNo = 'G11VIP2', Remark = '12CM:" & Split(lvCTK.RMSG, ",")(1) & "'")
-        Dim lsOld = SetParam("TKAPID", "12CM")
-        Try
-            Dim lvForm = Open()
-            Reply(Of frmMsg)("取消交易成功", "確定")
-            lvForm.cmdVoid12CM.PerformClick()
-            Assert.Contains("G11VIP2=G11,10", CTKState("CTK.members"))
-            Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
-        Finally
-            SetParam("TKAPID", lsOld)
-        End Try
+        Harness.Param("TKAPID", "12CM")
+        Dim lvForm = Open()
+        Harness.Reply(Of frmMsg)("確定", "取消交易成功")
+        lvForm.cmdVoid12CM.PerformClick()
+        Assert.Contains("G11VIP2=G11,10", CTKState("CTK.members"))
+        Assert.Equal("12CM累點_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -110,16 +106,12 @@ Public Class RefundTests
         Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = "12CM", .TxnType = "REDEEMTK", .CTK_Request = "G11CM1"}
         Assert.True(bmCTK.ProcCTK(lvCTK))
         SetLog("TxnType = '12CM票券', CardNo = 'G11VIP2', Remark = 'G11VIP2," & gPOSID & "," & Split(lvCTK.RMSG, "@")(1) & ",100'")
-        Dim lsOld = SetParam("TKAPID", "12CM")
-        Try
-            Dim lvForm = Open()
-            Reply(Of frmMsg)("取消交易成功", "確定")
-            lvForm.cmdVoid12CM.PerformClick()
-            Assert.Contains("G11CM1=A01,100,sold", CTKState("CTK.tickets"))
-            Assert.Equal("12CM票券_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
-        Finally
-            SetParam("TKAPID", lsOld)
-        End Try
+        Harness.Param("TKAPID", "12CM")
+        Dim lvForm = Open()
+        Harness.Reply(Of frmMsg)("確定", "取消交易成功")
+        lvForm.cmdVoid12CM.PerformClick()
+        Assert.Contains("G11CM1=A01,100,sold", CTKState("CTK.tickets"))
+        Assert.Equal("12CM票券_已沖正", Harness.Scalar("select TxnType from VCARDLOG where RefCheckNo = '" & CHK & "'"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
