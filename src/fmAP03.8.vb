@@ -357,7 +357,6 @@ ShowMove:
             End If
         End If
         ' Modal; POSOrder returns only after the order screen closes.
-        DialogResult = DialogResult.Cancel  'Mono: so that a Hide that ends the dialog enables the floor map again
         ShowDialog()
 
 ExitSub:

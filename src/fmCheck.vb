@@ -43,7 +43,7 @@ L1:     ErrorProc("initForm")
             fmInvE.txtLoveCode.Text = ""
             fmInvE.txtInvAmt.Text = ""
         End If
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 
     Private Sub fmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -79,7 +79,7 @@ L1:     ErrorProc("initForm")
         End If
         ' Hide ends the modal ShowDialog but keeps this instance, so the form can be shown again
         ' for the next checkout.
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
 L0:
         Exit Sub
 L1:     ErrorProc("fmCheck_cmdOK_Click")

@@ -136,12 +136,12 @@ L1:     Call bmBase.ErrorProc("fmDiscountType.CalcDiscount03") : Resume L0
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click, lstCode.DoubleClick
         If lstCode.SelectedIndex < 0 Then Exit Sub
         msPick = "OK"
-        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdNone_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNone.Click
         msPick = "NONE"
-        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdExit.Click

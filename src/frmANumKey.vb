@@ -128,7 +128,7 @@ L1:     Call bmBase.ErrorProc("frmANumKey.Input") : Resume L0
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click

@@ -146,17 +146,17 @@ L1:     Call bmBase.ErrorProc("frmCombo.Pick") : Resume L0
     Private Sub fgCode_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles fgCode.DoubleClick
         If fgCode.Row >= 1 Then
             mbOK = True
-            Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+            Me.Hide()
         End If
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
         mbOK = False
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 End Class

@@ -82,12 +82,12 @@ L1:     Call bmBase.WriteLog("frmMsg.ShowMsg Error " & Err.Number & ": " & Err.D
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 
     Private Sub tmrClose_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrClose.Tick
         tmrClose.Enabled = False
         mbOK = True
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 End Class

@@ -222,13 +222,13 @@ L1:     Call bmBase.ErrorProc("frmSelect.ShowList") : Resume L0
     Private Sub dgList_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgList.CellDoubleClick
         If e.RowIndex >= 0 And cmdOK.Visible Then
             mbOK = True
-            Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+            Me.Hide()
         End If
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
         mbOK = True
-        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click

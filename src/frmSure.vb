@@ -73,11 +73,11 @@ L1:     Call bmBase.ErrorProc("frmSure.ShowMsg") : Resume L0
 
     Private Sub cmdYes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdYes.Click
         mbYes = True
-        Me.DialogResult = DialogResult.OK    ' Mono: Hide alone leaves the caller disabled
+        Me.Hide()
     End Sub
 
     Private Sub cmdNo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNo.Click
         mbYes = False
-        Me.DialogResult = DialogResult.OK   'ends ShowDialog: under Mono, Hide() leaves the other forms disabled
+        Me.Hide()
     End Sub
 End Class
