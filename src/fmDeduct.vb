@@ -92,17 +92,10 @@ L1:     ErrorProc("fmDeduct_DoESVCard")
 
     ''' <summary>Reads the card: False when it was never issued. Balance and points come back.</summary>
     Private Function ReadCard(ByVal psCardNo As String, ByRef pdBalance As Decimal, ByRef piPoint As Integer) As Boolean
-        Dim loCn As New Odbc.OdbcConnection(gConnStr), loCmd As Odbc.OdbcCommand, loRd As Odbc.OdbcDataReader
-        loCn.Open()
-        loCmd = New Odbc.OdbcCommand("Select Count(*), Coalesce(Sum(TxnAmt), 0), Coalesce(Sum(TxnPoint), 0), Sum(Case When TxnType = 'ESV開卡' Then 1 Else 0 End) From VCARDLOG Where CardNo = ? And TxnType Like 'ESV%'", loCn)
-        loCmd.Parameters.AddWithValue("p0", psCardNo)
-        loRd = loCmd.ExecuteReader()
-        loRd.Read()
+        Dim loRd As FitsRS = bmADODB.ParamQuery(Nothing, "Select Count(*), Coalesce(Sum(TxnAmt), 0), Coalesce(Sum(TxnPoint), 0), Sum(Case When TxnType = 'ESV開卡' Then 1 Else 0 End) From VCARDLOG Where CardNo = ? And TxnType Like 'ESV%'", psCardNo)
         ReadCard = bmBase.ValFS(loRd(3) & "") > 0
         pdBalance = bmBase.ValFS(loRd(1) & "")
         piPoint = bmBase.ValFS(loRd(2) & "")
-        loRd.Close()
-        loCn.Close()
     End Function
 
     Private Sub cmdQuery_Click(sender As Object, e As EventArgs) Handles cmdQuery.Click

@@ -67,7 +67,6 @@ L1:     ErrorProc("fmPayType_ShowForm")
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         On Error GoTo L1
         Dim lsCode As String, ldAmt(4) As Decimal, liSlot As Integer
-        Dim loCn As Odbc.OdbcConnection, loCmd As Odbc.OdbcCommand
 
         If lstPayType.SelectedIndex < 0 Then GoTo L0
         lsCode = mlCodes(lstPayType.SelectedIndex)
@@ -81,16 +80,8 @@ L1:     ErrorProc("fmPayType_ShowForm")
             ldAmt(liSlot) = mdCheckAmt
         End If
 
-        loCn = New Odbc.OdbcConnection(gConnStr)
-        loCn.Open()
-        loCmd = New Odbc.OdbcCommand("Update OCHECK Set PayType = ?, CashAmt = ?, PayAmt1 = ?, PayAmt2 = ?, PayAmt3 = ?, PayAmt4 = ?, UpdDate = CURRENT_TIMESTAMP Where CheckNo = ?", loCn)
-        loCmd.Parameters.AddWithValue("p0", lsCode)
-        For liSlot = 0 To 4
-            loCmd.Parameters.AddWithValue("p" & (liSlot + 1), ldAmt(liSlot))
-        Next
-        loCmd.Parameters.AddWithValue("p6", msCheckNo)
-        loCmd.ExecuteNonQuery()
-        loCn.Close()
+        bmADODB.ParamExecute(Nothing, "Update OCHECK Set PayType = ?, CashAmt = ?, PayAmt1 = ?, PayAmt2 = ?, PayAmt3 = ?, PayAmt4 = ?, UpdDate = CURRENT_TIMESTAMP Where CheckNo = ?",
+                             lsCode, ldAmt(0), ldAmt(1), ldAmt(2), ldAmt(3), ldAmt(4), msCheckNo)
 
         bmADODB.WriteAPLog("AP03", _T("修改付款方式"), msCheckNo & ":" & lsCode & "/" & mdCheckAmt)
         mbOK = True

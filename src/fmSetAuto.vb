@@ -14,17 +14,13 @@ Public Class fmSetAuto
 
     Public Sub ShowForm(ByVal psTypeNo As String, ByVal psItemName As String, ByVal psItemType As String, ByVal pfgTmp As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic)
         On Error GoTo L1
-        Dim loCn As Odbc.OdbcConnection, loCmd As Odbc.OdbcCommand, loRd As Odbc.OdbcDataReader
+        Dim loRd As FitsRS
         Dim lsType As String, ldPrice As Decimal, lsLine As String
 
-        loCn = New Odbc.OdbcConnection(gConnStr)
-        loCn.Open()
-        loCmd = New Odbc.OdbcCommand("Select ItemName, ItemType, KPType, ItemCode, CtrlFlag, Price1, Price2, Price3 From MENUITEM Where TypeNo = ? And ItemNo >= 900 And Remark = ? Order By ItemNo", loCn)
-        loCmd.Parameters.AddWithValue("p0", CInt(Val(psTypeNo)))
-        loCmd.Parameters.AddWithValue("p1", psItemName)
-        loRd = loCmd.ExecuteReader()
-        Do While loRd.Read()
-            If loRd("CtrlFlag") & "" <> "" And Not (loRd("ItemName") & "").StartsWith(bmBase._T("稍後", "")) Then Continue Do
+        loRd = bmADODB.ParamQuery(Nothing, "Select ItemName, ItemType, KPType, ItemCode, CtrlFlag, Price1, Price2, Price3 From MENUITEM Where TypeNo = ? And ItemNo >= 900 And Remark = ? Order By ItemNo",
+                                  CInt(Val(psTypeNo)), psItemName)
+        Do While Not loRd.EOF
+            If loRd("CtrlFlag") & "" <> "" And Not (loRd("ItemName") & "").StartsWith(bmBase._T("稍後", "")) Then loRd.MoveNext() : Continue Do
             If psItemType = "MM" Then
                 lsType = loRd("ItemType") & ""
                 ldPrice = bmBase.ValFS(loRd("Price1") & "")
@@ -42,9 +38,8 @@ Public Class fmSetAuto
             lsLine = lsLine & vbTab & loRd("CtrlFlag") & "" & vbTab & loRd("Price1") & "" & vbTab & loRd("Price2") & "" & vbTab & loRd("Price3") & ""
             lsLine = lsLine & vbTab & "" & vbTab & "" & vbTab & "" & vbTab & "" & vbTab & "0"
             pfgTmp.AddItem(lsLine)
+            loRd.MoveNext()
         Loop
-        loRd.Close()
-        loCn.Close()
         If pfgTmp.Rows > 1 Then pfgTmp.Row = pfgTmp.Rows - 1
 L0:
         Exit Sub

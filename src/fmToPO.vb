@@ -109,7 +109,7 @@ L1:     ErrorProc("fmToPO_ShowPrePaySave")
 
     ''' <summary>Empties the fields; a member number fills name, phones and address from CUST.</summary>
     Private Sub ClearFields(ByVal psVIPNo As String)
-        Dim loCn As Odbc.OdbcConnection, loCmd As Odbc.OdbcCommand, loRd As Odbc.OdbcDataReader
+        Dim loRd As FitsRS
         mbOK = False
         txtVIPNo.Text = psVIPNo
         txtCustName.Text = "" : txtTEL1.Text = "" : txtTEL2.Text = ""
@@ -118,20 +118,14 @@ L1:     ErrorProc("fmToPO_ShowPrePaySave")
         txtPayedAmt.Text = "0" : txtRemark.Text = ""
         If Trim(psVIPNo) = "" Then Exit Sub
 
-        loCn = New Odbc.OdbcConnection(gConnStr)
-        loCn.Open()
-        loCmd = New Odbc.OdbcCommand("Select CustName, Tel1, Tel2, Mobile, BillAddr2 From CUST Where CustNo = ?", loCn)
-        loCmd.Parameters.AddWithValue("p0", Trim(psVIPNo))
-        loRd = loCmd.ExecuteReader()
-        If loRd.Read() Then
+        loRd = bmADODB.ParamQuery(Nothing, "Select CustName, Tel1, Tel2, Mobile, BillAddr2 From CUST Where CustNo = ?", Trim(psVIPNo))
+        If Not loRd.EOF Then
             txtCustName.Text = loRd("CustName") & ""
             txtTEL1.Text = loRd("Tel1") & ""
             txtTEL2.Text = loRd("Mobile") & ""
             If txtTEL2.Text = "" Then txtTEL2.Text = loRd("Tel2") & ""
             txtShipAddr.Text = loRd("BillAddr2") & ""
         End If
-        loRd.Close()
-        loCn.Close()
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
