@@ -27,7 +27,6 @@ Public Class fmTK2
     Private msItemName As String
     Private mdPrice As Decimal
     Private msTKType As String
-    Private msConnStr As String
 
     Public Sub New()
         InitializeComponent()
@@ -101,7 +100,7 @@ L1:     ErrorProc("fmTK2_ShowFormTU")
     End Function
 
     Private Function Prepare(ByVal pbSale As Boolean, ByVal psTblSeq As String, ByVal psItemName As String, ByVal pdPrice As Decimal) As Boolean
-        Dim lsHost As String, lsPort As String = "", lsDscp As String
+        Dim lsDscp As String
 
         Prepare = False
         mbOK = False
@@ -111,14 +110,6 @@ L1:     ErrorProc("fmTK2_ShowFormTU")
         mdPrice = pdPrice
         txtTKNoS.Text = "" : txtTKNoE.Text = ""
         fgTK.Rows = 1
-
-        lsHost = FitsDB.goFC.Param("TKHost", "")
-        If Not FitsDB.goFC.GetParamValue("TKHost_Port", lsPort) Then lsPort = "5432"
-        If lsHost = "S" Or lsHost = "(LOCAL)" Then
-            msConnStr = gConnStr
-        Else
-            msConnStr = "DRIVER={PostgreSQL Unicode};DATABASE=BHQ;SERVER=" & lsHost & ";PORT=" & lsPort & ";UID=IDSA;"
-        End If
 
         msTKType = ""
         lsDscp = psItemName
@@ -133,22 +124,15 @@ L1:     ErrorProc("fmTK2_ShowFormTU")
     End Function
 
     Private Function TKType(ByVal psDscp As String) As String
-        Dim loTbl As DataTable
-        loTbl = GetTable("Select Code From xxCode Where upper(CodeType) = 'TKTYPE' And Dscp = ?", psDscp)
-        If loTbl.Rows.Count = 0 Then Return ""
-        Return loTbl.Rows(0)(0) & ""
+        Dim loRS As FitsRS
+        loRS = GetTable("Select Code From xxCode Where upper(CodeType) = 'TKTYPE' And Dscp = ?", psDscp)
+        If loRS.EOF Then Return ""
+        Return loRS(0) & ""
     End Function
 
-    Private Function GetTable(ByVal psSQL As String, ByVal ParamArray pvArgs() As Object) As DataTable
-        Dim loCn As New Odbc.OdbcConnection(msConnStr), loCmd As Odbc.OdbcCommand, lvArg As Object
-        GetTable = New DataTable
-        loCn.Open()
-        loCmd = New Odbc.OdbcCommand(psSQL, loCn)
-        For Each lvArg In pvArgs
-            loCmd.Parameters.AddWithValue("p" & loCmd.Parameters.Count, lvArg)
-        Next
-        Call New Odbc.OdbcDataAdapter(loCmd).Fill(GetTable)
-        loCn.Close()
+    ''' <summary>Runs a statement on the HQ ticket database.</summary>
+    Private Function GetTable(ByVal psSQL As String, ByVal ParamArray pvArgs() As Object) As FitsRS
+        Return bmADODB.ParamQuery(My.Application.TKConnection, psSQL, pvArgs)
     End Function
 
     ''' <summary>Lists the range start..end with each ticket's state.</summary>
@@ -156,7 +140,7 @@ L1:     ErrorProc("fmTK2_ShowFormTU")
         On Error GoTo L1
         Dim lsS As String, lsE As String, lsPrefix As String, lsNo As String, lsState As String
         Dim liS As Integer, liE As Integer, liNo As Integer
-        Dim loTbl As DataTable
+        Dim loTbl As FitsRS
 
         fgTK.Rows = 1
         lsS = UCase(Trim(txtTKNoS.Text))
@@ -174,10 +158,10 @@ L1:     ErrorProc("fmTK2_ShowFormTU")
             lsNo = lsPrefix & Format(liNo, "00000")
             loTbl = GetTable("Select Coalesce(UStoreID, '') as UStoreID From tk_i Where TKNo = ? And TKType = ?", lsNo, msTKType)
             If mbSale Then
-                If loTbl.Rows.Count = 0 Then lsState = "OK" Else lsState = _T("已售出")
-            ElseIf loTbl.Rows.Count = 0 Then
+                If loTbl.EOF Then lsState = "OK" Else lsState = _T("已售出")
+            ElseIf loTbl.EOF Then
                 lsState = _T("票號不存在")
-            ElseIf loTbl.Rows(0)(0) & "" <> "" Then
+            ElseIf loTbl(0) & "" <> "" Then
                 lsState = _T("已使用")
             Else
                 lsState = "OK"
@@ -218,7 +202,7 @@ L1:     ErrorProc("fmTK2_cmdCheck_Click")
             bmBase.WriteLog(bmBK3.gPOSID & "_" & IIf(mbSale, "銷售票號:", "核銷票號:") & lsNo & "/" & msTKType & "/" & msTblSeq)
         Next
         If mbSale Then
-            If GetTable("Select TKCount From tk_h Where CsNo = ? And TKBatch = ? And TKType = ? And TKDscp = ?", bmBK3.gStoreID, lsBatch, msTKType, msItemName).Rows.Count = 0 Then
+            If GetTable("Select TKCount From tk_h Where CsNo = ? And TKBatch = ? And TKType = ? And TKDscp = ?", bmBK3.gStoreID, lsBatch, msTKType, msItemName).EOF Then
                 GetTable("Insert Into tk_h (CsNo, TKBatch, TKType, TKDscp, TKCount, TKAmt, UpdDate) Values (?, ?, ?, ?, 0, 0, CURRENT_TIMESTAMP)", bmBK3.gStoreID, lsBatch, msTKType, msItemName)
             End If
             GetTable("Update tk_h Set TKCount = TKCount + ?, TKAmt = TKAmt + ?, UpdDate = CURRENT_TIMESTAMP Where CsNo = ? And TKBatch = ? And TKType = ? And TKDscp = ?", _
