@@ -331,11 +331,7 @@ L1:
     ''' <summary>A date literal: '2024/01/31' (with the time when it has one), the form of gOPDate that the
     ''' text column PO_H.ShipDate holds; NULL when empty.</summary>
     Public Function QuotDate(ByVal pvDate As Object) As String
-        Dim ld As Date
-        If pvDate Is Nothing OrElse IsDBNull(pvDate) OrElse Trim(CStr(pvDate)) = "" Then Return "NULL"
-        If TypeOf pvDate Is Date Then ld = CDate(pvDate) Else ld = ToDate(Trim(CStr(pvDate)))
-        If ld.TimeOfDay.Ticks = 0 Then Return "'" & Format(ld, "yyyy/MM/dd") & "'"
-        Return "'" & Format(ld, "yyyy/MM/dd HH:mm:ss") & "'"
+        Return bmBase.QuotDate(pvDate)
     End Function
 
     ''' <summary>The SQL expression for the database's current date and time.</summary>
