@@ -7,9 +7,7 @@ Public Class CouponTests
     Implements IDisposable
 
     Private Const ITEMNOTE As Integer = 10
-    Private ReadOnly mvMsgs As New List(Of String)
     Private ReadOnly msCustApp As String = gvCustApp
-    Private mbDone As Boolean = False
 
     Public Sub New()
         Harness.Init()
@@ -17,7 +15,6 @@ Public Class CouponTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        mbDone = True
         Dim ldEnd = Now.AddMilliseconds(300)
         Do While Now < ldEnd
             Application.DoEvents()
@@ -25,46 +22,6 @@ Public Class CouponTests
         gvCustApp = msCustApp
         Harness.Forms.fmAP03 = Nothing
     End Sub
-
-    ' Queues: the next visible form of type T has its text recorded and this button clicked.
-    Private Sub Reply(Of T As Form)(ByVal psButton As String)
-        Harness.Answer(Function(f)
-                           If mbDone Then Return True
-                           If TypeOf f IsNot T OrElse Not f.Visible Then Return False
-                           mvMsgs.Add(Harness.AllText(f))
-                           Dim lvButton = Harness.FindButton(f, psButton)
-                           f.BeginInvoke(Sub() lvButton.PerformClick())
-                           Return True
-                       End Function)
-    End Sub
-
-    ' Queues: the next frmNumKey / frmANumKey gets psValue typed and OK.
-    Private Sub Type(ByVal psValue As String)
-        Harness.Answer(Function(f)
-                           If mbDone Then Return True
-                           If Not f.Visible Then Return False
-                           If TypeOf f Is frmNumKey Then
-                               CType(f, frmNumKey).txtInput.Text = psValue
-                               CType(f, frmNumKey).cmdOK.PerformClick()
-                           ElseIf TypeOf f Is frmANumKey Then
-                               CType(f, frmANumKey).txtInput.Text = psValue
-                               CType(f, frmANumKey).cmdOK.PerformClick()
-                           Else
-                               Return False
-                           End If
-                           Return True
-                       End Function)
-    End Sub
-
-    Private Function Order(ParamArray psItems() As String) As fmAP03
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        For Each lsItem In psItems
-            Harness.ClickButton(lvForm.pnlMenu, lsItem)
-        Next
-        Return lvForm
-    End Function
 
     Private Function LastRow(ByVal pvForm As fmAP03, ByVal piCol As Integer) As String
         Return pvForm.fgTmp(pvForm.fgTmp.Rows - 1, piCol) & ""
@@ -82,13 +39,13 @@ Public Class CouponTests
         Dim lsCP As String = "HQ" & (Now.Ticks Mod 100000000L)
         File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsCP & "=TQ81,100,sold,HIQ折抵券100元" & vbCrLf)
         gvCustApp = "DRADAVEX"
-        Dim lvForm = Order("票券")
+        Dim lvForm = Harness.OrderScreen("票券")
         lvForm.lblVipNo.Text = "HV13"
-        Type(HiqQR("HV13", lsCP))
-        Reply(Of frmMsg)("確定")
-        Type("1")
+        Harness.Key(HiqQR("HV13", lsCP))
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Key("1")
         Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
-        Assert.Contains("可抵扣數量:1", mvMsgs(0))
+        Assert.Contains("可抵扣數量:1", Harness.Texts(0))
         Assert.Equal("HIQ折抵券100元", LastRow(lvForm, 1))
         Assert.StartsWith(lsCP & "~RD", LastRow(lvForm, ITEMNOTE))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '票券核銷' AND CardNo = '" & lsCP & "' AND Remark = 'HV13' AND TxnPoint = 1")))
@@ -116,13 +73,13 @@ Public Class CouponTests
                                lvForm.BeginInvoke(Sub()
                                                       Harness.ClickButton(lvForm.pnlMenu, "票券")
                                                       lvForm.lblVipNo.Text = "HV16"
-                                                      Type(HiqQR("HV16", lsCP))
-                                                      Reply(Of frmMsg)("確定")
-                                                      Type("1")
+                                                      Harness.Key(HiqQR("HV16", lsCP))
+                                                      Harness.Reply(Of frmMsg)("確定")
+                                                      Harness.Key("1")
                                                       Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
                                                       lvForm.fgTmp.Row = lvForm.fgTmp.Rows - 1
-                                                      Reply(Of frmSure)("是")
-                                                      Reply(Of frmMsg)("確定")
+                                                      Harness.Reply(Of frmSure)("是")
+                                                      Harness.Reply(Of frmMsg)("確定")
                                                       Harness.ClickButton(lvForm.pnlMenu, "HIQ票券沖正")
                                                       lsNote = LastRow(lvForm, ITEMNOTE)
                                                       lsQty = LastRow(lvForm, 3)
@@ -154,16 +111,16 @@ Public Class CouponTests
         Dim lsCP As String = "HQ" & (Now.Ticks Mod 100000000L)
         File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), lsCP & "=TQ81,100,used,HIQ折抵券100元" & vbCrLf)
         gvCustApp = "DRADAVEX"
-        Dim lvForm = Order("票券")
+        Dim lvForm = Harness.OrderScreen("票券")
         lvForm.lblVipNo.Text = "HV13"
         Dim liRows = lvForm.fgTmp.Rows
-        Type(HiqQR("HV13", lsCP))
-        Reply(Of frmMsg)("確定")
-        Type("1")
-        Reply(Of frmMsg)("確定")
+        Harness.Key(HiqQR("HV13", lsCP))
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Key("1")
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlMenu, "HIQ票券抵扣")
-        Assert.Contains("可抵扣數量:0", mvMsgs(0))
-        Assert.Contains("數量輸入超過可抵扣數量, 請重新操作", mvMsgs(1))
+        Assert.Contains("可抵扣數量:0", Harness.Texts(0))
+        Assert.Contains("數量輸入超過可抵扣數量, 請重新操作", Harness.Texts(1))
         Assert.Equal(liRows, lvForm.fgTmp.Rows)
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -175,8 +132,8 @@ Public Class CouponTests
         Dim lsTK As String = "L13" & (Now.Ticks Mod 100000000L)
         File.AppendAllText(FSPath("C:\APICTK\APICTK.tickets"), lsTK & ",500,1,0" & vbCrLf)
         gvCustApp = "DALDATO"
-        Dim lvForm = Order("票券")
-        Type(lsTK)
+        Dim lvForm = Harness.OrderScreen("票券")
+        Harness.Key(lsTK)
         Harness.ClickButton(lvForm.pnlMenu, "總公司禮券核銷")
         Assert.Equal("路易莎總公司禮券(核銷)", LastRow(lvForm, 1))
         Assert.Equal("~" & lsTK, LastRow(lvForm, ITEMNOTE))
@@ -191,12 +148,12 @@ Public Class CouponTests
         Dim lsTK As String = "L13" & (Now.Ticks Mod 100000000L)
         File.AppendAllText(FSPath("C:\APICTK\APICTK.tickets"), lsTK & ",500,1,1" & vbCrLf)
         gvCustApp = "DALDATO"
-        Dim lvForm = Order("票券")
+        Dim lvForm = Harness.OrderScreen("票券")
         Dim liRows = lvForm.fgTmp.Rows
-        Type(lsTK)
-        Reply(Of frmMsg)("確定")
+        Harness.Key(lsTK)
+        Harness.Reply(Of frmMsg)("確定")
         Harness.ClickButton(lvForm.pnlMenu, "總公司禮券核銷")
-        Assert.Contains("無法核銷, 請與發券單位聯繫", mvMsgs(0))
+        Assert.Contains("無法核銷, 請與發券單位聯繫", Harness.Texts(0))
         Assert.Equal(liRows, lvForm.fgTmp.Rows)
         Assert.Empty(Harness.Unexpected)
     End Sub
@@ -209,13 +166,13 @@ Public Class CouponTests
         goFC.Execute("INSERT INTO PO_H (OrderNo, OrderType, PayType) VALUES ('G13TGV2', 'TGV2', 'LINEPAY')")
         Try
             gvCustApp = "TGV2"
-            Dim lvForm = Order()
+            Dim lvForm = Harness.OrderScreen()
             lvForm.fgTmp.Rows += 1
             lvForm.fgTmp(lvForm.fgTmp.Rows - 1, 1) = "TGV2電影票"
             lvForm.fgTmp(lvForm.fgTmp.Rows - 1, ITEMNOTE) = "TGVG13TGV2"
-            Reply(Of frmMsg)("確定")
+            Harness.Reply(Of frmMsg)("確定")
             Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-            Assert.Contains("該筆交易為線上點餐已付款,無法調整點單內容", mvMsgs(0))
+            Assert.Contains("該筆交易為線上點餐已付款,無法調整點單內容", Harness.Texts(0))
             Assert.Equal("TGV2電影票", LastRow(lvForm, 1))
             Assert.Empty(Harness.Unexpected)
         Finally
