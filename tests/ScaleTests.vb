@@ -7,7 +7,6 @@ Public Class ScaleTests
     Implements IDisposable
 
     Private ReadOnly msType As String, msPort As String, msState As String
-    Private ReadOnly mvMsgs As New List(Of String)
 
     Public Sub New()
         Harness.Init()
@@ -28,12 +27,7 @@ Public Class ScaleTests
     ' scale settings when made).
     Private Function Weigh(ByVal psWeight As String) As fmAP03
         IO.File.WriteAllText(msState, "Weight=" & psWeight & vbCrLf)
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        lvForm.Show()
-        Application.DoEvents()
-        Harness.ClickButton(lvForm.pnlMenu, "滷味每公斤")
-        Return lvForm
+        Return Harness.OrderScreen("滷味每公斤")
     End Function
 
     ' The weight read is the quantity, the line is priced weight x unit price (rounded) and the
@@ -53,26 +47,18 @@ Public Class ScaleTests
     ' Nothing on the scale: the code asks for a new read, then says it read nothing; no line is added.
     <Fact>
     Public Sub EmptyScaleAddsNothing()
-        For i = 1 To 2
-            Harness.Answer(Function(f) TypeOf f Is frmMsg AndAlso f.Visible AndAlso Msg(f))
-        Next
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Reply(Of frmMsg)("確定")
         Dim lvForm = Weigh("0")
         Try
             Assert.Equal(1, lvForm.fgTmp.Rows)
-            Assert.Contains("重量重讀", mvMsgs(0))
-            Assert.Contains("沒有讀取到資料", mvMsgs(1))
+            Assert.Contains("重量重讀", Harness.Texts(0))
+            Assert.Contains("沒有讀取到資料", Harness.Texts(1))
             Assert.Equal("讀取秤重機失敗", lvForm.lblMsg.Text)
             Assert.Empty(Harness.Unexpected)
         Finally
             lvForm.Dispose()
         End Try
     End Sub
-
-    ' Keeps the text of a message box and closes it.
-    Private Function Msg(ByVal pvForm As Form) As Boolean
-        mvMsgs.Add(Harness.AllText(pvForm))
-        Harness.FindButton(pvForm, "確定").PerformClick()
-        Return True
-    End Function
 
 End Class
