@@ -605,15 +605,15 @@ INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap)
 
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
  (1, 1, 'A001', '牛肉麵',   '', 'A', 180, 160, 140),
- (1, 2, 'A002', '排骨飯',   '', 'A', 150, 0, 0),
- (1, 3, 'A003', '雞腿飯',   '', 'A', 160, 0, 0),
- (1, 4, 'A004', '炒青菜',   '', 'A', 80, 0, 0),
+ (1, 2, 'A002', '排骨飯',   '', 'A', 150, 0.01, 0.01),
+ (1, 3, 'A003', '雞腿飯',   '', 'A', 160, 0.01, 0.01),
+ (1, 4, 'A004', '炒青菜',   '', 'A', 80, 0.01, 0.01),
  (2, 1, 'B001', '紅茶',     '', 'B', 50, 40, 30),
  (2, 2, 'B002', '綠茶',     '', 'B', 50, 40, 30),
- (2, 3, 'B003', '咖啡',     '', 'B', 90, 80, 0),
- (3, 1, 'C001', '蛋糕',     '', 'B', 120, 0, 0),
- (3, 2, 'C002', '布丁',     '', 'B', 60, 0, 0),
- (3, 31, 'C031', '仙草凍',  '', 'B', 45, 0, 0),
+ (2, 3, 'B003', '咖啡',     '', 'B', 90, 80, 0.01),
+ (3, 1, 'C001', '蛋糕',     '', 'B', 120, 0.01, 0.01),
+ (3, 2, 'C002', '布丁',     '', 'B', 60, 0.01, 0.01),
+ (3, 31, 'C031', '仙草凍',  '', 'B', 45, 0.01, 0.01),
  (901, 1, 'P001', '全部招待', '', '', 0, 0, 0),
  (901, 2, 'P002', '禮券',    '', '', -100, 0, 0),
  (8, 1, 'F001', '悠遊卡設定', '', '', 0, 0, 0),
@@ -684,6 +684,8 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
 -- of a kilogram, the unit is taken from the name's last two characters (公斤).
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, KPType, Price1, CtrlFlag) VALUES
  (1, 7, 'A007', '滷味每公斤', 'A', 300, 'WS');
+-- The tiers these two don't offer: 0.01 (fmAP03's C_ITEMPRICEOFF), as in the menu above.
+UPDATE MENUITEM SET Price2 = 0.01, Price3 = 0.01 WHERE ItemName IN ('牛肉麵套餐', '滷味每公斤');
 
 -- Customer coupons and tickets (job 45), menu items cmdMenuItem_Click runs by name: HIQ票券抵扣 /
 -- HIQ票券沖正 (DRADAVEX coupons through CTK; the coupon item is the type 988 row whose Remark starts

@@ -18,7 +18,7 @@ Partial Public Class fmAP03
         Dim vNewPrice As Decimal 'Double
         Dim vPrice As Decimal
         Dim Price As Decimal 'Double
-        Dim vQty As Integer
+        Dim vQty As Decimal
         Dim vRNo As Integer
         Dim vResult As String
         Dim vRow As Integer

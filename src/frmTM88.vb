@@ -50,11 +50,12 @@ L1:     Call bmBase.ErrorProc("frmTM88.TM_LPTorder") : Resume L0
 
     ''' <summary>
     ''' Kitchen list of the round psOrderTime: pbOB False = the kitchen list (OK_Printer), True =
-    ''' the drinks / own-kitchen list (OB_Printer). Quantities and notes, no prices.
+    ''' the drinks / own-kitchen list (OB_Printer). Quantities and notes, no prices. Each list
+    ''' carries its own station's lines: ORDERI.RefKPType, the item's KPType (xxCODE KPType: A 廚房, B 吧台).
     ''' </summary>
     Public Sub Print_KList(ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal psPrinter As String, Optional ByVal pbOB As Boolean = False, Optional ByVal pv5 As Object = "", Optional ByVal pv6 As Object = Nothing)
         On Error GoTo L1
-        Call OrderSlip(IIf(pbOB, bmBase._T("飲料單", ""), bmBase._T("廚房單", "")), psOrderPID, psOrderTime, False)
+        Call OrderSlip(IIf(pbOB, bmBase._T("飲料單", ""), bmBase._T("廚房單", "")), psOrderPID, psOrderTime, False, IIf(pbOB, "B", "A"))
         Call WriteSlip(psPrinter)
 L0:     Exit Sub
 L1:     Call bmBase.ErrorProc("frmTM88.Print_KList") : Resume L0
@@ -70,8 +71,8 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
     End Sub
 
     ' Lays out an open order (OPDate still empty): header, the items (of one round when
-    ' psOrderTime is given), with amounts and a total when pbAmt.
-    Private Sub OrderSlip(ByVal psTitle As String, ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal pbAmt As Boolean)
+    ' psOrderTime is given; of one station when psKPType is given), with amounts and a total when pbAmt.
+    Private Sub OrderSlip(ByVal psTitle As String, ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal pbAmt As Boolean, Optional ByVal psKPType As String = "")
         Dim lrs As FitsRS
         Dim lsSQL As String
         Dim ldQty As Decimal, ldAmt As Decimal
@@ -84,11 +85,10 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
         End If
         AddLine(bmBase._T("單號:", "") & psOrderPID)
         lsSQL = "SELECT ItemName, PriceCap, Qty, Amt, Remark, ServType, DelMark, OrderTime, OrderUserID FROM ORDERI WHERE OrderPID = ? AND OPDate IS NULL"
-        If psOrderTime & "" <> "" Then
-            lrs = Query(lsSQL & " AND OrderTime = ? ORDER BY RNo", psOrderPID, psOrderTime)
-        Else
-            lrs = Query(lsSQL & " ORDER BY RNo", psOrderPID)
-        End If
+        Dim lvArgs As New List(Of Object) From {psOrderPID}
+        If psOrderTime & "" <> "" Then lsSQL = lsSQL & " AND OrderTime = ?" : lvArgs.Add(psOrderTime)
+        If psKPType <> "" Then lsSQL = lsSQL & " AND RefKPType = ?" : lvArgs.Add(psKPType)
+        lrs = Query(lsSQL & " ORDER BY RNo", lvArgs.ToArray())
         If Not lrs.EOF Then
             lsTime = lrs("OrderTime") & ""
             lsUser = lrs("OrderUserID") & ""
@@ -137,7 +137,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintToGo") : Resume L0
         Dim lrs As FitsRS, lrsI As FitsRS
         Dim ldPay As Decimal
         CheckSlip = False
-        lrs = Query("SELECT CheckNo, CheckDate, BillTime, CustTotal, ServID, OrderAmt, Service, Discount, Tax, CheckAmt, CashAmt, PayType, VIPNO, Remark FROM OCHECK WHERE CheckNo = ?", psCheckNo)
+        lrs = Query("SELECT CheckNo, CheckDate, BillTime, CustTotal, ServID, OrderAmt, Service, Discount, Tax, CheckAmt, CashAmt, PayType, VIPNO, Remark, PayAmt1, PayAmt2, PayAmt3, PayAmt4 FROM OCHECK WHERE CheckNo = ?", psCheckNo)
         If lrs.EOF Then
             bmBase.WriteLog("frmTM88: " & bmBase._T("帳單不存在", "") & " " & psCheckNo)
             Exit Function
@@ -160,8 +160,14 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintToGo") : Resume L0
             AddAmt(bmBase._T("稅額", ""), lrs("Tax"), False)
             AddAmt(bmBase._T("應收", ""), lrs("CheckAmt"), True)
             AddAmt(bmBase._T("現金", ""), lrs("CashAmt"), False)
+            ' PayAmt1-4 are the tenders of pay types 1-4 (a split tender, PayType X); what they leave
+            ' unpaid went to the check's PayType.
             ldPay = ValNum(lrs("CheckAmt")) - ValNum(lrs("CashAmt"))
-            If lrs("PayType") & "" <> "" Then AddAmt(PayTypeDscp(lrs("PayType") & ""), ldPay, True)
+            For liPay As Integer = 1 To 4
+                AddAmt(PayTypeDscp(CStr(liPay)), lrs("PayAmt" & liPay), False)
+                ldPay = ldPay - ValNum(lrs("PayAmt" & liPay))
+            Next
+            If lrs("PayType") & "" <> "" And ldPay <> 0 Then AddAmt(PayTypeDscp(lrs("PayType") & ""), ldPay, True)
             If lrs("VIPNO") & "" <> "" Then AddLine(bmBase._T("會員:", "") & lrs("VIPNO"))
         End If
         If lrs("Remark") & "" <> "" Then AddLine(bmBase._T("備註:", "") & lrs("Remark"))

@@ -180,7 +180,8 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 11: 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier.
+    ' Job 11: 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier,
+    ' unless the item doesn't offer it (0.01).
     <Fact>
     Public Sub TakeOut()
         ClearTable("G2B")
@@ -195,10 +196,12 @@ Public Class OrderTests
         OrderTS("外帶G2", 0, Sub(f)
                                Harness.ClickButton(f.pnlMenu, "飲料")
                                Harness.ClickButton(f.pnlMenu, "紅茶")
+                               Harness.ClickButton(f.pnlMenu, "主餐")
+                               Harness.ClickButton(f.pnlMenu, "排骨飯")
                                f.cmdOK.PerformClick()
                            End Sub)
         Assert.Equal("外帶|外帶|50.00", Harness.Scalar("SELECT Remark || '|' || ServType || '|' || Amt FROM ORDERI WHERE TblName = 'G2B'"))
-        Assert.Equal("外帶|2|40.00", Harness.Scalar("SELECT ServType || '|' || PriceType || '|' || Amt FROM ORDERI WHERE TblName = '外帶G2'"))
+        Assert.Equal("外帶|2|40.00 外帶|1|150.00", Harness.Scalar("SELECT string_agg(ServType || '|' || PriceType || '|' || Amt, ' ' ORDER BY RNo) FROM ORDERI WHERE TblName = '外帶G2'"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -256,20 +259,28 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen slip.
+    ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen and
+    ' the bar slip, each with its own station's lines.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
         Harness.Setting("AP7", "KP", "OK_Printer", "G2Kitchen")
+        Harness.Setting("AP7", "KP", "OB_Printer", "G2Bar")
         ClearTable("G2A")
         OrderTS("G2A", 0, Sub(f)
                               Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                              Harness.ClickButton(f.pnlMenu, "飲料")
+                              Harness.ClickButton(f.pnlMenu, "紅茶")
                               f.cmdOK.PerformClick()
                           End Sub)
-        Assert.Equal("牛肉麵|PA|180.00", Harness.Scalar("SELECT ItemName || '|' || KPort || '|' || Amt FROM ORDERI WHERE OrderPID = 'G2A-1'"))
+        Assert.Equal("牛肉麵|PA|180.00", Harness.Scalar("SELECT ItemName || '|' || KPort || '|' || Amt FROM ORDERI WHERE OrderPID = 'G2A-1' ORDER BY RNo"))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERH WHERE OrderPID = 'G2A-1'")))
         Dim lsSlip = Harness.Printed("G2Kitchen_*")
         Assert.Contains("G2A-1", lsSlip)
         Assert.Contains("牛肉麵", lsSlip)
+        Assert.DoesNotContain("紅茶", lsSlip)
+        lsSlip = Harness.Printed("G2Bar_*")
+        Assert.Contains("紅茶", lsSlip)
+        Assert.DoesNotContain("牛肉麵", lsSlip)
         Assert.Empty(Harness.Unexpected)
     End Sub
 
@@ -311,7 +322,7 @@ Public Class OrderTests
                               Harness.ClickButton(f.pnlMenu, "綠茶")
                               f.cmdOK.PerformClick()
                           End Sub)
-        Assert.Contains("綠茶", Harness.Printed("*", "G2B"))
+        Assert.Contains("綠茶", Harness.Printed("G2Label_*", "G2B"))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM ORDERI WHERE TblName = 'G2B'")))
         Assert.Empty(Harness.Unexpected)
     End Sub

@@ -44,6 +44,20 @@ Public Class ScaleTests
         End Try
     End Sub
 
+    ' 單項折扣 on a weighed line keeps its weight: 90% of 0.42 kg x 300 (126).
+    <Fact>
+    Public Sub WeighedLineDiscount()
+        Dim lvForm = Weigh("0.420")
+        Try
+            Harness.Pick(2)                                     ' Discount codes by code desc: 95%, 90%, 80%
+            lvForm.cmdItemDiscount.PerformClick()
+            Assert.Equal(113, CInt(Int(Val(lvForm.fgTmp(1, 4)))))
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
+        End Try
+    End Sub
+
     ' Nothing on the scale: the code asks for a new read, then says it read nothing; no line is added.
     <Fact>
     Public Sub EmptyScaleAddsNothing()

@@ -242,7 +242,12 @@ Namespace AxVSPrinter8Lib
         Private Sub WriteDoc()
             Dim lsFolder As String = PrintFolder
             Directory.CreateDirectory(lsFolder)
-            Dim lsName As String = "VSP_" & DateTime.Now.ToString("yyyyMMdd_HHmmss_fff")
+            ' Named after the printer (Device), as the slip printers' files are; VSP when none is set.
+            Dim lsName As String = If(Device = "", "VSP", Device)
+            For Each lc As Char In Path.GetInvalidFileNameChars()
+                lsName = lsName.Replace(lc, "_"c)
+            Next
+            lsName = lsName.Replace("\"c, "_"c).Replace(":"c, "_"c) & "_" & DateTime.Now.ToString("yyyyMMdd_HHmmss_fff")
             Dim lsFile As String = Path.Combine(lsFolder, lsName & ".txt")
             Dim liN As Integer = 1
             While File.Exists(lsFile)
