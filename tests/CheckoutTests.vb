@@ -82,6 +82,26 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 24: a bill paid by card 130 and voucher 200 (PayType X) prints each tender by name.
+    <Fact>
+    Public Sub SplitTenderBill()
+        Harness.Setting("AP7", "KP", "BillPrinter", "G2Bill")
+        Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
+        lvForm.cmdPayAmt4.PerformClick()                        ' nothing paid yet: the whole bill
+        Harness.Key("130")
+        lvForm.cmdPayAmt1.PerformClick()
+        Harness.Key("200")
+        lvForm.cmdPayAmt4.PerformClick()
+        lvForm.cmdCheck.PerformClick()
+        Dim lsCheckNo = Harness.LastCheck("CheckNo")
+        Assert.Equal(lsCheckNo & "|X|130.00|200.00", Harness.LastCheck("CheckNo, PayType, PayAmt1, PayAmt4"))
+        Dim lsBill = Harness.Printed("G2Bill_*", lsCheckNo)
+        Assert.Matches("信用卡 +130", lsBill)
+        Assert.Matches("禮券 +200", lsBill)
+        Assert.DoesNotContain("X", lsBill)
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Job 24: cash above the amount due gets the code's message and is not taken.
     <Fact>
     Public Sub CashOverAmountRefused()
