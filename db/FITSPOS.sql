@@ -321,7 +321,7 @@ CREATE TABLE PO_H (
     InvMark     varchar(40) DEFAULT '',
     StoreID     varchar(20) DEFAULT '',
     UserID      varchar(20) DEFAULT '',
-    UpdUserID   varchar(20) DEFAULT '',
+    UpdUserID   varchar(40) DEFAULT '',     -- the user, then "<" / ">" and the check numbers of its deposit and pick-up
     Remark      varchar(400) DEFAULT '',
     FileDate    timestamp DEFAULT LOCALTIMESTAMP(0),
     UpdDate     timestamp

@@ -276,16 +276,24 @@ Public Class PreOrderTests
         End Try
     End Sub
 
-    ' Job 35, 訂金單: a PP deposit order is taken off the sale as a negative line.
+    ' Job 35, 訂金單: a PP deposit order whose deposit was sold (UpdUserID "user<check") is taken off
+    ' the sale as a negative line; paying the rest marks it picked up with the check.
     <Fact>
     Public Sub PrePayOrderTakenOff()
         AddPO("G6POA", "PP", "")
-        goFC.Execute("update PO_H set PayedAmt = 100 where OrderNo = 'G6POA'")
+        goFC.Execute("update PO_H set PayedAmt = 100, UpdUserID = 'ADMIN<2612150001' where OrderNo = 'G6POA'")
         Dim lvForm = Harness.OrderScreen("訂單")
         OnSearchPickConfirm("G6POA")
         Harness.ClickButton(lvForm.pnlMenu, "訂金單")
         Assert.Equal("訂金單", lvForm.fgTmp(1, 1) & "")
         Assert.Equal(-100D, CDec(lvForm.fgTmp(1, 4)))
+        Harness.ClickButton(lvForm.pnlMenu, "主餐")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        Harness.Key("80")
+        Harness.Reply(Of frmMsg)("確定")
+        lvForm.cmdCheck.PerformClick()
+        Assert.Equal("已取貨|ADMIN<2612150001>" & Harness.LastCheck("CheckNo"), Harness.Scalar("select Status || '|' || UpdUserID from PO_H where OrderNo = 'G6POA'"))
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
