@@ -14,9 +14,14 @@ for d in drawer cd scale; do
     [ -e /tmp/ap03-${d}0 ] || socat pty,raw,echo=0,link=/tmp/ap03-${d}0 pty,raw,echo=0,link=/tmp/ap03-${d}1 &
 done
 mono src/bin/Debug/net48/drives/C/Scale/Scale.exe /tmp/ap03-scale1 &
-# first start: the printers (AP7\KP in the VB registry, which Mono keeps under ~/.mono/registry);
-# each prints to a file named after it in the print folder
-lsKP="$HOME/.mono/registry/CurrentUser/software/vb and vba program settings/ap7/kp"
+# first start: the printers (AP7\KP in the VB registry, which Mono keeps under ~/.mono/registry, and
+# BK3\KP CPrinter, the EasyCard settlement slip's); each prints to a file named after it in the print folder
+lsReg="$HOME/.mono/registry/CurrentUser/software/vb and vba program settings"
+if [ ! -e "$lsReg/bk3/kp/values.xml" ]; then
+    mkdir -p "$lsReg/bk3/kp"
+    echo '<values><value name="CPrinter" type="string">CHECK</value></values>' > "$lsReg/bk3/kp/values.xml"
+fi
+lsKP="$lsReg/ap7/kp"
 if [ ! -e "$lsKP/values.xml" ]; then
     mkdir -p "$lsKP"
     { echo "<values>"

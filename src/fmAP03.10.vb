@@ -425,6 +425,7 @@ Partial Public Class fmAP03
       ' The value is kept in upper case, and it is empty when the parameter is absent.
       mvShowMPOStatus = UCase(mvShowMPOStatus)
     End If
+    cmdPOFinish.Visible = (mvShowMPOStatus = "Y")
     '20150730--
 
     '控制KP_DELY_FLAG的顯示20171227

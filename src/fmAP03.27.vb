@@ -124,7 +124,7 @@ Partial Public Class fmAP03
             tmpStr2 = ""
             vSQL = "SELECT ShiftID, ShiftName"
             vSQL = vSQL & " FROM SHIFT Order By ShiftID"
-            If Not frmCombo.PickItem(vSQL, tmpStr, tmpStr2, "", "") Then
+            If frmCombo.PickItem(vSQL, tmpStr, tmpStr2, "", "") Then
                 LOCHECK.ShiftID = tmpStr
                 LOCHECK.ShiftName = tmpStr2
             End If

@@ -228,6 +228,7 @@ Partial Public Class fmAP03
 
         frmMsg.ShowMsg(lsMsg, "")
 
+        fmTblInfo.ClearTblStatus(msTblName)
         ClearWorkData()
         Me.Hide()
 ExitSub:

@@ -93,6 +93,9 @@ L1:     Call bmBase.ErrorProc("fmAPLogin.ShowLogin") : Resume L0
         bmBase.gUserID = loRS("UserID") & ""
         bmBase.gGrpID = loRS("GrpID") & ""
         gUserPwd = loRS("Pwd") & ""
+        ' The outside programs (BKPunch, BKICCard ...) read the group and user from these settings.
+        SaveSetting("SYS", "ID", "GrpID", bmBase.gGrpID)
+        SaveSetting("SYS", "ID", "UserID", bmBase.gUserID)
         bmBase.WriteLog("fmAPLogin: " & bmBase.gUserID & " logged in")
         mbOK = True
         Me.DialogResult = DialogResult.OK

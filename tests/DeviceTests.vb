@@ -140,12 +140,17 @@ Public Class DeviceTests
         Assert.Contains("<CMAS_Port>7000</CMAS_Port>", lsFile)
     End Sub
 
-    ' Job 44: 出勤打卡 on the floor map starts the time clock, which punches the user.
+    ' Job 44: 出勤打卡 on the floor map starts the time clock, which punches the user logged in.
     <Fact>
     Public Sub BKPunchPunches()
         Dim lsFile = IO.Path.Combine(App.Path, "..", "DAT", "BKPunch" & Format(Now, "yyyyMM") & ".Log")
         Dim liLines = If(IO.File.Exists(lsFile), IO.File.ReadAllLines(lsFile).Length, 0)
-        SaveSetting("SYS", "ID", "UserID", "ADMIN")
+        SaveSetting("SYS", "ID", "UserID", "")
+        Harness.Reply(Of fmAPLogin)("確定", pvFill:=Sub(f)
+                                                    f.txtUserID.Text = "ADMIN"
+                                                    f.txtPwd.Text = "1234"
+                                                End Sub)
+        Assert.True(Harness.Forms.fmAPLogin.ShowLogin(goFC_IDMENU))
         FloorTool("TblShowBKPunch", "出勤打卡")
         Dim ldEnd = Now.AddSeconds(8)
         Do Until (IO.File.Exists(lsFile) AndAlso IO.File.ReadAllLines(lsFile).Length > liLines) OrElse Now > ldEnd

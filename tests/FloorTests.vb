@@ -202,7 +202,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 6: 併桌結帳 moves the balance of F1-1 to F2-1 (fmSelectTBL) and frees F1.
+    ' Job 6: 併桌結帳 moves the balance of F1-1 to F2-1 (fmSelectTBL) and frees F1, unlocked.
     <Fact>
     Public Sub JoinCheckMovesBalance()
         SeedSittings()
@@ -218,7 +218,7 @@ Public Class FloorTests
                       End Sub)
             Assert.Equal(310D, CDec(Harness.Scalar("SELECT OrderAmt FROM ORDERH WHERE OrderPID = 'F2-1'")))
             Assert.Equal(0D, CDec(Harness.Scalar("SELECT OrderAmt FROM ORDERH WHERE OrderPID = 'F1-1'")))
-            Assert.Equal(0, CInt(Harness.Scalar("SELECT SeqCount FROM TBLINFO WHERE TblName = 'F1'")))
+            Assert.Equal("0|", Harness.Scalar("SELECT SeqCount || '|' || Status FROM TBLINFO WHERE TblName = 'F1'"))
             Assert.Empty(Harness.Unexpected)
         Finally
             CloseMap(lvMap)

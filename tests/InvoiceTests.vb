@@ -322,7 +322,8 @@ Public Class InvoiceTests
         End Try
     End Sub
 
-    ' Job 31, table 補帳: a bill of an earlier day is saved under that date with its own number (..AB0001).
+    ' Job 31, table 補帳: a bill of an earlier day is saved under that date with its own number (..AB0001)
+    ' and the shift picked.
     <Fact>
     Public Sub LateBillEntry()
         UndoTable("補帳")
@@ -333,12 +334,12 @@ Public Class InvoiceTests
         Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
         lvForm.cmdShowCheck.PerformClick()
         Harness.Reply(Of frmDate)("OK", pvFill:=Sub(f) f.calDate.SetDate(CDate(lsDay)))
-        Harness.Reply(Of frmCombo)("OK")
+        Harness.Pick(2)                                         ' SHIFT by ShiftID: 早班, 晚班
         Harness.Reply(Of frmMsg)("確定")
         lvForm.cmdCheck.PerformClick()
         Dim lsCheckNo = Harness.Scalar("SELECT CheckNo FROM ORDERH WHERE TblName = '補帳'") & ""
         Assert.Matches("^" & Format(CDate(lsDay), "yyMMdd") & "AB\d{4}$", lsCheckNo)
-        Assert.Equal(lsDay & "|180.00", Harness.Scalar("SELECT concat_ws('|', to_char(CheckDate, 'YYYY/MM/DD'), CheckAmt) FROM OCHECK WHERE CheckNo = '" & lsCheckNo & "'"))
+        Assert.Equal(lsDay & "|180.00|2|晚班", Harness.Scalar("SELECT concat_ws('|', to_char(CheckDate, 'YYYY/MM/DD'), CheckAmt, ShiftID, ShiftName) FROM OCHECK WHERE CheckNo = '" & lsCheckNo & "'"))
         Assert.Equal("補帳|" & lsDay, Harness.Scalar("SELECT concat_ws('|', Remark, to_char(OPDate, 'YYYY/MM/DD')) FROM ORDERH WHERE CheckNo = '" & lsCheckNo & "'"))
         Assert.Equal("補帳完成後,請到[帳務查詢]作業中執行[重轉DD檔] ", Harness.Texts.Last)
         Assert.Empty(Harness.Unexpected)

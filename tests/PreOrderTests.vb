@@ -13,6 +13,7 @@ Public Class PreOrderTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
         Delete()
     End Sub
 
@@ -176,6 +177,24 @@ Public Class PreOrderTests
             Assert.Empty(Harness.Unexpected)
         Finally
             lvMap.Dispose()
+        End Try
+    End Sub
+
+    ' Job 34: with ShowMPOStatus = Y the order screen shows its own 訂單完成, which finishes an order.
+    <Fact>
+    Public Sub OrderScreenFinishesOrder()
+        AddPO("G6PO8", "TGV2", "已取貨")
+        IO.File.AppendAllText(FSPath("C:\GoBK\GoOrder.state"), msGoID & "=accept" & vbCrLf)
+        Harness.Param("ShowMPOStatus", "Y")
+        Dim lvForm = Harness.OrderScreen()
+        Try
+            Assert.True(lvForm.cmdPOFinish.Visible)
+            OnPOFinish("G6PO8", "訂單完成通知成功")
+            lvForm.cmdPOFinish.PerformClick()
+            Assert.Equal("F", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO8'") & "")
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            lvForm.Dispose()
         End Try
     End Sub
 
