@@ -160,42 +160,35 @@ Public Class PreOrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 34: 訂單完成 on the floor map tells the GO platform that a picked-up order is finished
-    ' and marks it (PO_H.InvType F).
-    <Fact>
-    Public Sub PickedUpOrderFinished()
+    ' Job 34: the 訂單完成 button of a screen (shown with ShowMPOStatus = Y) tells the GO platform
+    ' that a picked-up order is finished and marks it (PO_H.InvType F).
+    Private Sub FinishThrough(ByVal pvScreen As Form, ByVal pvButton As Button)
         AddPO("G6PO5", "TGV2", "已取貨")
         ' the platform knows the order as accepted (GoOrder.exe keeps its orders in GoOrder.state)
         IO.File.AppendAllText(FSPath("C:\GoBK\GoOrder.state"), msGoID & "=accept" & vbCrLf)
-        Dim lvMap = Harness.Forms.fmTblInfo
         Try
-            lvMap.Show()
+            Assert.True(pvButton.Visible)
             OnPOFinish("G6PO5", "訂單完成通知成功")
-            lvMap.cmdPOFinish.Visible = True    ' shown with ShowMPOStatus = Y
-            lvMap.cmdPOFinish.PerformClick()
+            pvButton.PerformClick()
             Assert.Equal("F", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO5'") & "")
             Assert.Empty(Harness.Unexpected)
         Finally
-            lvMap.Dispose()
+            pvScreen.Dispose()
         End Try
     End Sub
 
-    ' Job 34: with ShowMPOStatus = Y the order screen shows its own 訂單完成, which finishes an order.
+    <Fact>
+    Public Sub PickedUpOrderFinished()
+        Harness.Param("ShowMPOStatus", "Y")
+        Harness.Forms.fmTblInfo.Show()
+        FinishThrough(Harness.Forms.fmTblInfo, Harness.Forms.fmTblInfo.cmdPOFinish)
+    End Sub
+
     <Fact>
     Public Sub OrderScreenFinishesOrder()
-        AddPO("G6PO8", "TGV2", "已取貨")
-        IO.File.AppendAllText(FSPath("C:\GoBK\GoOrder.state"), msGoID & "=accept" & vbCrLf)
         Harness.Param("ShowMPOStatus", "Y")
         Dim lvForm = Harness.OrderScreen()
-        Try
-            Assert.True(lvForm.cmdPOFinish.Visible)
-            OnPOFinish("G6PO8", "訂單完成通知成功")
-            lvForm.cmdPOFinish.PerformClick()
-            Assert.Equal("F", Harness.Scalar("select InvType from PO_H where OrderNo = 'G6PO8'") & "")
-            Assert.Empty(Harness.Unexpected)
-        Finally
-            lvForm.Dispose()
-        End Try
+        FinishThrough(lvForm, lvForm.cmdPOFinish)
     End Sub
 
     ' Job 34: an order that the platform refuses to finish (never accepted there) stays open.
