@@ -239,6 +239,8 @@ Public Class InvPrinter
     ''' <summary>Filled by saveInvE / getInvData.</summary>
     Public RandomCode As String = ""
     Public PayType As String = ""
+    ''' <summary>The time the invoice was issued (HH:mm:ss), kept by saveInvE so that a reprint shows it.</summary>
+    Public InvTime As String = ""
     Public NTAmt As Decimal = 0
     Public InvPreTaxAmt As Decimal = 0
 
@@ -249,7 +251,7 @@ Public Class InvPrinter
         ll.Add(If(pbReprint, "電子發票證明聯(補印)", "電子發票證明聯"))
         ll.Add(PeriodText())
         ll.Add(InvNoText())
-        ll.Add(Format(CVDate(InvDate), "yyyy-MM-dd") & " " & Format(Now, "HH:mm:ss") & If(InvType = "3" Or BNo <> "", "  格式 25", ""))
+        ll.Add(Format(CVDate(InvDate), "yyyy-MM-dd") & " " & If(InvTime <> "", InvTime, Format(Now, "HH:mm:ss")) & If(InvType = "3" Or BNo <> "", "  格式 25", ""))
         ll.Add("隨機碼 " & RandomCode & "    總計 " & Format(InvAmt, "0"))
         ll.Add("賣方 " & gStoreID & If(BNo <> "", "    買方 " & BNo, ""))
         If BNo <> "" Then ll.AddRange(ItemLines(poItems))

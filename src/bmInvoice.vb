@@ -310,7 +310,8 @@ L1:
     ''' charge line, and a 折讓 line for the difference to the invoice amount (one 餐費 line when
     ''' arg 5, a typed amount, is set); fills RandomCode, PayType, NTAmt, InvPreTaxAmt of the printer;
     ''' writes INVE: ListNo 0 LineType H "InvDate|CheckNo|BNo|CarrierType|CarrierCode|LoveCode|
-    ''' RandomCode|InvAmt|PreTax|NTAmt|PayType", then one I row per item.
+    ''' RandomCode|InvAmt|PreTax|NTAmt|PayType|InvTime|TblName|BottomLine1|Remark" (the printed
+    ''' time, table, tender line and remark, for a reprint), then one I row per item.
     ''' </summary>
     Public Function saveInvE(ByVal poPrn As InvPrinter, ByVal puOCheck As OCHECK, ByVal poRS As FitsRS, ByRef poItems As List(Of String), ByVal pdSetAmt As Decimal) As Boolean
         Dim ldSum As Decimal = 0, ldNT As Decimal = 0, ldQty As Decimal, ldAmt As Decimal
@@ -352,11 +353,12 @@ L1:
         End If
         poPrn.RandomCode = Format(New Random().Next(0, 10000), "0000")
         poPrn.PayType = NzStr(puOCheck.PayType)
+        poPrn.InvTime = Format(Now, "HH:mm:ss")
 
         ParamExecute(Nothing, "DELETE FROM INVE WHERE InvNo = ?", poPrn.InvNO)
         lsHead = Format(CVDate(poPrn.InvDate), "yyyy/MM/dd") & "|" & poPrn.CheckNo & "|" & poPrn.BNo & "|" & poPrn.CarrierType & "|" &
             poPrn.CarrierCode & "|" & poPrn.LoveCode & "|" & poPrn.RandomCode & "|" & poPrn.InvAmt & "|" & poPrn.InvPreTaxAmt & "|" &
-            poPrn.NTAmt & "|" & poPrn.PayType
+            poPrn.NTAmt & "|" & poPrn.PayType & "|" & poPrn.InvTime & "|" & poPrn.TblName & "|" & poPrn.BottomLine1 & "|" & poPrn.Remark
         ParamExecute(Nothing, "INSERT INTO INVE (InvNo, ListNo, LineType, LineText, OPDate) VALUES (?, 0, 'H', ?, ?)", poPrn.InvNO, lsHead, CVDate(gOPDate))
         liList = 0
         For Each lsItem As String In poItems
@@ -407,6 +409,8 @@ L1:
                 If UBound(la) >= 10 Then
                     poPrn.CarrierType = la(3) : poPrn.CarrierCode = la(4) : poPrn.LoveCode = la(5)
                     poPrn.RandomCode = la(6) : poPrn.InvPreTaxAmt = CDec(ValFS(la(8))) : poPrn.NTAmt = CDec(ValFS(la(9))) : poPrn.PayType = la(10)
+                    ' What the first print showed: its time, table, tender line and remark.
+                    If UBound(la) >= 14 Then poPrn.InvTime = la(11) : poPrn.TblName = la(12) : poPrn.BottomLine1 = la(13) : poPrn.Remark = la(14)
                 End If
             Else
                 poItems.Add(NzStr(loRS(1)))

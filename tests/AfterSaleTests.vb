@@ -79,9 +79,12 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 37: the check, the order slip, the kitchen and drink lists and the packing list again.
+    ' Job 37: the check, the order slip, the kitchen and drink lists (each its station's lines) and
+    ' the packing list again.
     <Fact>
     Public Sub ReprintsGoToTheirPrinters()
+        goFC.Execute("update ORDERI set RefKPType = 'A' where OrderPID = '" & PID & "'")
+        goFC.Execute("insert into ORDERI (OrderPID, TblName, TypeNo, ItemName, Qty, RefKPType, RefCheckNo, OrderTime) values ('" & PID & "', 'G7', 2, 'G7茶', 1, 'B', '" & CHK & "', '11:50')")
         Dim lvKeys = {"BillPrinter", "OrderPrinter", "OK_Printer", "OB_Printer", "PackPrinter"}
         For Each lsKey In lvKeys
             Harness.ClearPrinted("G7" & lsKey & "*")
@@ -97,8 +100,9 @@ Public Class AfterSaleTests
             lvButton.PerformClick()
         Next
         For Each lsKey In lvKeys
-            Assert.Contains("G7麵", Harness.Printed("G7" & lsKey & "*"))
+            Assert.Contains(If(lsKey = "OB_Printer", "G7茶", "G7麵"), Harness.Printed("G7" & lsKey & "*"))
         Next
+        Assert.DoesNotContain("G7茶", Harness.Printed("G7OK_Printer*"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 

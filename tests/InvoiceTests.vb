@@ -79,6 +79,27 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Jobs 25 and 37: the e-invoice proof of 收款 and its reprint (補印發票, a second later) carry the
+    ' same time, tender and table.
+    <Fact>
+    Public Sub EInvoiceReprintedAsPrinted()
+        EInvoiceSettings()
+        Dim lvForm = Harness.Checkout("排骨飯")
+        lvForm.cmdPayAmt5.PerformClick()
+        lvForm.cmdCheck.PerformClick()
+        Dim lsFirst = Harness.Printed("INV_LPT7_YY00000001_T70E2_*")
+        Threading.Thread.Sleep(1100)
+        Harness.ClearPrinted("INV_LPT7_YY00000001_T70E2_*")
+        Dim lvQuery = Harness.QueryScreen()
+        lvQuery.tabPage.SelectedIndex = 4
+        Harness.SelectRow(lvQuery.fgInv, "YY00000001", 2)
+        lvQuery.cmdRePrintInv.PerformClick()
+        lvQuery.Dispose()
+        Assert.Contains("銀聯卡150", lsFirst)
+        Assert.Equal(lsFirst.Replace("電子發票證明聯", "電子發票證明聯(補印)"), Harness.Printed("INV_LPT7_YY00000001_T70E2_*"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Job 24: a pay-type button (銀聯卡, pay type 5) with nothing paid yet takes the whole bill
     ' without the keypad; 收款 saves it under that pay type.
     <Fact>
