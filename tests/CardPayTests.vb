@@ -84,7 +84,7 @@ Public Class CardPayTests
     End Sub
 
     ' Job 27: 悠遊卡3 deducts the bill from the EasyCard on the reader (fmUCardPay3.UCard_Deduct,
-    ' ICERAPI) and logs the deduction in UCARDLOG2.
+    ' ICERAPI) and logs the deduction in UCARDLOG2; 悠遊卡設定 then works on the same form.
     <Fact>
     Public Sub EasyCardDeduct()
         SetCard(500)
@@ -92,6 +92,11 @@ Public Class CardPayTests
         PayWith(lvForm, lvForm.cmdPayAmt6)
         Assert.Equal("6", Harness.LastCheck("PayType"))
         Assert.Equal(320D, CDec(Harness.Scalar("SELECT BalanceAmt FROM UCARDLOG2 WHERE CardID = '1000000000000G10' ORDER BY RNo DESC LIMIT 1")))
+        ' then 悠遊卡設定 on the same form answers on its settings tab (其它作業)
+        Dim liTab As Integer = -1
+        Harness.Reply(Of fmUCardPay3)("離開", pvFill:=Sub(f) liTab = f.TabPage.SelectedIndex)
+        Harness.Forms.fmUCardPay3.ShowForm()
+        Assert.Equal(1, liTab)
         Assert.Empty(Harness.Unexpected)
     End Sub
 

@@ -78,7 +78,6 @@ Public Class DeviceTests
     ' test says otherwise).
     Private Sub UCardMaint()
         If GetSetting("BK35", "UDongle", "SignOn", Chr(0)) = Chr(0) Then SaveSetting("BK35", "UDongle", "SignOn", Format(Now, "yyyy/MM/dd"))
-        Harness.Forms.fmUCardPay3 = Nothing    'a fresh form: a payment may have left the default one on its own tab
         FunctionItem("悠遊卡設定")
     End Sub
 

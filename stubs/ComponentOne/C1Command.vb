@@ -43,6 +43,7 @@ Namespace C1.Win.C1Command
         Private ReadOnly mlPages As New List(Of C1DockingTabPage)
         Private mbHiding As Boolean
         Private mbMoved As Boolean
+        Private mvToSelect As C1DockingTabPage     'a hidden page SelectedIndex named
 
         Public Event SelectedIndexChanging(ByVal sender As Object, ByVal e As SelectedIndexChangingEventArgs)
         Public Event SelectedTabChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -76,6 +77,8 @@ Namespace C1.Win.C1Command
                 ElseIf mlPages(value).TabVisible Then
                     MyBase.SelectedTab = mlPages(value)
                     If mbMoved Then OnSelectedIndexChanged(EventArgs.Empty)
+                Else
+                    mvToSelect = mlPages(value)     'selected once it is shown
                 End If
             End Set
         End Property
@@ -116,7 +119,8 @@ Namespace C1.Win.C1Command
                     For liIx = 0 To mlPages.IndexOf(pPage) - 1
                         If MyBase.TabPages.Contains(mlPages(liIx)) Then liPos += 1
                     Next
-                    Dim loSelected As TabPage = MyBase.SelectedTab
+                    Dim loSelected As TabPage = If(mvToSelect Is pPage, pPage, MyBase.SelectedTab)
+                    mvToSelect = Nothing
                     MyBase.TabPages.Insert(liPos, pPage)
                     ' The page that was selected stays selected.
                     If loSelected IsNot Nothing AndAlso MyBase.SelectedTab IsNot loSelected Then MyBase.SelectedTab = loSelected
