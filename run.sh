@@ -32,6 +32,8 @@ if [ ! -e "$lsKP/values.xml" ]; then
       echo "</values>"; } > "$lsKP/values.xml"
 fi
 export MONO_IOMAP=all
+# the program's folder holds the taskkill stand-in that the program runs by its bare name
+export PATH="$PWD/src/bin/Debug/net48:$PATH"
 if [ -z "$DISPLAY" ]; then
     exec xvfb-run -a mono src/bin/Debug/net48/AP03.exe
 else

@@ -2,9 +2,19 @@ Imports Xunit
 
 ' Adjusting the order and the bill on the order screen fmAP03: JOBS.md part B, jobs 14-21.
 Public Class CheckAdjustTests
+    Implements IDisposable
+
+    Private ReadOnly msCustApp As String = gvCustApp
+    Private ReadOnly msCustCheckType As String = gvCustCheckType
 
     Public Sub New()
         Harness.Init()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Harness.Restore()
+        gvCustApp = msCustApp
+        gvCustCheckType = msCustCheckType
     End Sub
 
     ' A sent order of table G3B (own keys): one ORDERH row and the lines (item, qty, price).
@@ -87,6 +97,43 @@ Public Class CheckAdjustTests
         Assert.Equal("18", lvForm.lblDiscount.Text)
         Harness.Raise(lvForm.lblVipNo, "OnDoubleClick")
         Assert.Equal("", lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17 with TKAPID 12CM: 會員 asks CTK for the member of a mobile and shows its name, card type,
+    ' points, amount and status.
+    <Fact>
+    Public Sub MemberLookup12CM()
+        Harness.Param("TKAPID", "12CM")
+        Dim lsMobile = Harness.NewKey("09")
+        Harness.CTKMember(Harness.NewKey("CM"), "陳十二", 120, ",G,3500,正常," & lsMobile)
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Harness.Key(lsMobile)
+        Harness.Reply(Of frmMsg)("確定")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Matches("會員姓名:陳十二\s+會員卡別:G\s+累積點數:120\s+累積金額:3,?500\s+狀態:正常", Harness.Texts(0))
+        Assert.Equal(lsMobile, lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17 with CustApp and CustCheckType DRADAVEX: 會員 (fmHIQVIP) asks CTK (DRADAVEX2 VIPQUERY) for the member of a
+    ' mobile, shows its tiers and points, and the bill takes its card number.
+    <Fact>
+    Public Sub MemberLookupDRADAVEX()
+        gvCustApp = "DRADAVEX"
+        gvCustCheckType = "DRADAVEX"
+        Dim lsVIP = Harness.NewKey("DV"), lsMobile = Harness.NewKey("09")
+        Harness.CTKMember(lsVIP, "林大德", 80, ",C01,12500,正常," & lsMobile & ",1990/01/02,C02,20000,健康幣,")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Harness.Reply(Of fmHIQVIP)("確認", pvFill:=Sub(f) f.txtVIPNo.Text = lsMobile)
+        Harness.Reply(Of frmSure)("離開")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Contains("會員 : 林大德", Harness.Texts(1))
+        Assert.Contains("升階會員資格 : 水鑽", Harness.Texts(1))
+        Assert.Contains("尚餘金額才可升級 : 7500", Harness.Texts(1))
+        Assert.Equal(lsVIP, lvForm.lblVipNo.Text)
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub

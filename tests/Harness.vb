@@ -282,15 +282,18 @@ Friend Module Harness
         IO.File.AppendAllText(FSPath("C:\CTK\CTK.tickets"), psTK & "=" & psData & vbCrLf)
     End Sub
 
-    ''' <summary>A member of the CTK stand-in with its points.</summary>
-    Public Sub CTKMember(ByVal psVIP As String, ByVal psName As String, ByVal piPoints As Integer)
-        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), psVIP & "=" & psName & "," & piPoints & vbCrLf)
+    ''' <summary>A member of the CTK stand-in with its points; psMore: the further fields of its record
+    ''' (",CardType,Amount,Status,Mobile,Birthday,NextTier,Threshold,PointType,Tags").</summary>
+    Public Sub CTKMember(ByVal psVIP As String, ByVal psName As String, ByVal piPoints As Integer, Optional ByVal psMore As String = "")
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.members"), psVIP & "=" & psName & "," & piPoints & psMore & vbCrLf)
     End Sub
 
-    ''' <summary>A payment of 300 for check psCheckNo that the CTK stand-in approved; its transaction ID.</summary>
+    ''' <summary>A payment of 300 for check psCheckNo that the CTK stand-in approved; its transaction ID.
+    ''' The card log row that CTK wrote for it is the check's only one.</summary>
     Public Function CTKPaid(ByVal psAPID As String, ByVal psCheckNo As String) As String
         Dim lvCTK As New bmCTK.UDT_CTK With {.TKAPID = psAPID, .TxnType = "PAYMENT", .TxnAmt = 300, .CheckNo = psCheckNo}
         Assert.True(bmCTK.ProcCTK(lvCTK))
+        goFC.Execute("DELETE FROM VCARDLOG WHERE RefCheckNo = '" & psCheckNo & "' AND RNo <> " & lvCTK.VCardLog_RNo)
         Return lvCTK.CTK_TxnID
     End Function
 

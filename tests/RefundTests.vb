@@ -63,6 +63,36 @@ Public Class RefundTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' A check paid 200 LINE Pay + 130 街口 at 收款: CTK logs both payments (VCARDLOG, linked to the
+    ' check), LinePay退款 and 街口退款 refund them from the card log and CTK marks the rows.
+    <Fact>
+    Public Sub CheckoutPaymentsRefunded()
+        Dim lvOrder = Harness.Checkout("牛肉麵", "排骨飯")
+        lvOrder.cmdPayAmt2.PerformClick()                       ' nothing paid yet: the whole bill
+        Harness.Key("130")
+        lvOrder.cmdPayAmt3.PerformClick()
+        Harness.Key("200")
+        lvOrder.cmdPayAmt2.PerformClick()
+        Harness.Key(Harness.NewKey("LP"))
+        Harness.Key(Harness.NewKey("JK"))
+        lvOrder.cmdCheck.PerformClick()
+        lvOrder.Dispose()
+        Dim lsWhere = " from VCARDLOG where RefCheckNo = '" & Harness.LastCheck("CheckNo") & "'"
+        Dim lsLP = Harness.Scalar("select CardNo" & lsWhere & " and Remark like 'LPAY,%'") & ""
+        Dim lsJK = Harness.Scalar("select CardNo" & lsWhere & " and Remark like 'JKOS,%'") & ""
+        mvForm = Harness.QueryScreen()
+        mvForm.tabPage.SelectedIndex = 5
+        Harness.SelectRow(mvForm.fgVCardLog, lsLP, 3)
+        mvForm.cmdVoidLinePay.PerformClick()
+        Harness.SelectRow(mvForm.fgVCardLog, lsJK, 3)
+        Harness.Reply(Of frmSure)("是", "確定要發動沖銷?")
+        mvForm.cmdVoidJKOS.PerformClick()
+        Assert.Equal("PAYMENT|200.00|已沖正 PAYMENT|130.00|已沖正", Harness.Scalar("select string_agg(TxnType || '|' || TxnAmt || '|' || POSID, ' ' order by Remark desc)" & lsWhere))
+        Assert.DoesNotContain(lsLP, Harness.CTKState("CTK.payments"))
+        Assert.DoesNotContain(lsJK, Harness.CTKState("CTK.payments"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' 12CM會員沖正 of an accrual without reference takes the points back from the member (DEDUCTPT)
     ' and marks the row; a second reversal is refused.
     <Fact>

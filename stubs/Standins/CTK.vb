@@ -9,9 +9,15 @@ Option Explicit On
 ' a temp name and renamed.
 ' What it answers, by TxnType (service TKAPID is kept in the records):
 '   PAYMENT / ORDERPAY           approve TxnAmt (> 0): RMSG "TxnID,Amount", CTK_TxnID = TxnID;
-'                                kept in CTK.payments ("TxnID,TKAPID,Amount,CheckNo")
+'                                recorded in the POS card log (VCARDLOG of the ConnectionString in
+'                                AP03.exe.config beside it): RefCheckNo = CheckNo (else the POSID,
+'                                which the POS replaces by the check), TxnType PAYMENT (UPAY
+'                                悠遊付付款), CardNo = TxnID, TxnAmt, TxnDate = OPDate, POSID, UserID,
+'                                Remark "TKAPID,TxnID"; its RNo answered as VCardLog_RNo; kept in
+'                                CTK.payments ("TxnID=TKAPID,Amount,CheckNo,RNo")
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
-'                                CTK_Request): RMSG "TxnID,-Amount"
+'                                CTK_Request): RMSG "TxnID,-Amount"; its card log row is marked
+'                                reversed (POSID 已沖正)
 '   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
 '                                added to the member: RMSG "Added,Total"; 12CM ADDPOINT request
 '                                "Mobile,Amount,Desc,Items": RMSG "Added,Ref", the accrual kept in
@@ -35,14 +41,18 @@ Option Explicit On
 '                                "1,VIPNo,Coupon,Name|n|n" (n = 1 unused, 0 used); COUPREDM marks it
 '                                used (JKOS_PayInfo "cancel": takes the use back): RMSG
 '                                "1,VIPNo,Coupon,Ref,Quantity", Ref made from the coupon and LINE_PayInfo
-'   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo):
-'                                RMSG "Name,Points,VIPNo" (S123 vipquery: "1,VIPNo,Name,Points")
+'   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo; its
+'                                number or mobile): RMSG "Name,Points,VIPNo" (S123 vipquery:
+'                                "1,VIPNo,Name,Points"; 12CM "Name,CardType,Points,Amount,Status";
+'                                DRADAVEX2 "CardType,Status,Mobile,VIPNo,Number asked,Birthday,Name,
+'                                Tier,Next tier,Threshold,PointType,Points,Amount,Tags", the tiers
+'                                named from their codes C01 海鑽, C02 水鑽, C03 鑽石, C04 白金)
 '   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
 '   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and the member reversals CANCELTXN /
 '   REFUNDGIFT (TAOD)             recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
-' Members are kept in CTK.members ("VIPNo=Name,Points"; a member is enrolled by its first
-' points), tickets in CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a
+' Members are kept in CTK.members ("VIPNo=Name,Points[,CardType,Amount,Status,Mobile,Birthday,
+' NextTier,Threshold,PointType,Tags]"; a member is enrolled by its first points), tickets in CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a
 ' ticket not in it is unknown). Every request is logged in CTK.log.
 Public Module bmCTK
 
@@ -95,7 +105,11 @@ Public Module bmCTK
             Case "PAYMENT", "ORDERPAY"
                 If ldAmt <= 0 Then Refuse(poAns, "0001", "amount must be above 0") : Exit Sub
                 lsID = lsAPID & Now.ToString("yyyyMMddHHmmss") & (HashOf(Req(poReq, "CheckNo") & "|" & ldAmt & "|" & Now.Ticks) Mod 10000UI).ToString("0000")
-                loPay(lsID) = lsAPID & "," & ldAmt.ToString("0") & "," & Req(poReq, "CheckNo")
+                poAns("VCardLog_RNo") = CardLog("INSERT INTO VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnDate, POSID, UserID, Remark)" &
+                    " VALUES (?, ?, ?, ?, ?, ?, ?, ?) RETURNING RNo", If(Req(poReq, "CheckNo") <> "", Req(poReq, "CheckNo"), Req(poReq, "POSID")),
+                    If(lsAPID = "UPAY", "悠遊付付款", "PAYMENT"), lsID, ldAmt, Date.ParseExact(Req(poReq, "OPDate"), "yyyy/MM/dd", Nothing),
+                    Req(poReq, "POSID"), Req(poReq, "UserID"), lsAPID & "," & lsID) & ""
+                loPay(lsID) = lsAPID & "," & ldAmt.ToString("0") & "," & Req(poReq, "CheckNo") & "," & poAns("VCardLog_RNo")
                 SaveState("CTK.payments", loPay)
                 poAns("CTK_TxnID") = lsID
                 poAns("RMSG") = lsID & "," & ldAmt.ToString("0")
@@ -191,6 +205,12 @@ Public Module bmCTK
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
                 If lsAPID = "S123" Then
                     poAns("RMSG") = "1," & lsVIP & "," & lsM(0) & "," & lsM(1)
+                ElseIf lsAPID = "12CM" Then
+                    poAns("RMSG") = lsM(0) & "," & Field(lsM, 2) & "," & lsM(1) & "," & NumOf(Field(lsM, 3)) & "," & Field(lsM, 4)
+                ElseIf lsAPID = "DRADAVEX2" Then
+                    poAns("RMSG") = String.Join(",", Field(lsM, 2), Field(lsM, 4), If(Field(lsM, 5) <> "", Field(lsM, 5), lsVIP), lsVIP, lsTK,
+                        Field(lsM, 6), lsM(0), TierName(Field(lsM, 2)), TierName(Field(lsM, 7)), NumOf(Field(lsM, 8)), Field(lsM, 9), lsM(1),
+                        NumOf(Field(lsM, 3)), Field(lsM, 10))
                 Else
                     poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & lsVIP
                 End If
@@ -206,6 +226,7 @@ Public Module bmCTK
                     poAns("CTK_TxnID") = lsID
                     poAns("RMSG") = lsID & ",-" & Split(loPay(lsID), ",")(1)
                     lsM = Split(loPay(lsID), ",")
+                    If lsM.Length > 3 AndAlso lsM(3) <> "" Then CardLog("UPDATE VCARDLOG SET POSID = '已沖正' WHERE RNo = ?", CInt(lsM(3)))
                     If lsM(0) = "12CM" AndAlso lsM.Length > 2 Then
                         ldPts = NumOf(lsM(1)) : lsVIP = lsM(2)
                         lsM = Member(loVIP, lsVIP, True)
@@ -221,12 +242,41 @@ Public Module bmCTK
         End Select
     End Sub
 
-    ''' <summary>Name and points of a member ("Name,Points"); a new one when pbAdd.</summary>
-    Private Function Member(ByVal poVIP As Dictionary(Of String, String), ByVal psVIP As String, ByVal pbAdd As Boolean) As String()
+    ''' <summary>A member's record ("Name,Points,..."), found by its number or its mobile (psVIP is then
+    ''' set to its number); a new one when pbAdd.</summary>
+    Private Function Member(ByVal poVIP As Dictionary(Of String, String), ByRef psVIP As String, ByVal pbAdd As Boolean) As String()
         Dim lsValue As String = ""
-        If psVIP <> "" AndAlso poVIP.TryGetValue(psVIP, lsValue) Then Return (lsValue & ",0").Split(","c).Take(2).ToArray
+        Dim lsNo As String = psVIP
+        If psVIP <> "" AndAlso Not poVIP.ContainsKey(psVIP) Then psVIP = If(poVIP.Keys.FirstOrDefault(Function(k) Field(poVIP(k).Split(","c), 5) = lsNo), psVIP)
+        If psVIP <> "" AndAlso poVIP.TryGetValue(psVIP, lsValue) Then Return If(lsValue.Contains(","), lsValue, lsValue & ",0").Split(","c)
         If pbAdd Then Return {"Member " & psVIP, "0"}
         Return Nothing
+    End Function
+
+    ''' <summary>Field piIndex of a record ("" when it has fewer fields).</summary>
+    Private Function Field(ByVal psF() As String, ByVal piIndex As Integer) As String
+        Return If(piIndex < psF.Length, psF(piIndex), "")
+    End Function
+
+    ''' <summary>The name of a DRADAVEX member tier code (the code itself when it is not one of them).</summary>
+    Private Function TierName(ByVal psCode As String) As String
+        Dim liTier As Integer = Array.IndexOf({"C01", "C02", "C03", "C04"}, psCode)
+        Return If(liTier < 0, psCode, {"海鑽", "水鑽", "鑽石", "白金"}(liTier))
+    End Function
+
+    ''' <summary>Runs one statement on the POS database (ConnectionString of AP03.exe.config beside this
+    ''' exe) with its ? parameters; its first value. Nothing when no database is set.</summary>
+    Private Function CardLog(ByVal psSQL As String, ByVal ParamArray pvArgs() As Object) As Object
+        If AppSetting("ConnectionString") = "" Then Return Nothing
+        Using loConn As New Data.Odbc.OdbcConnection(AppSetting("ConnectionString"))
+            loConn.Open()
+            Using loCmd As New Data.Odbc.OdbcCommand(psSQL, loConn)
+                For Each lvArg As Object In pvArgs
+                    loCmd.Parameters.AddWithValue("p" & loCmd.Parameters.Count, lvArg)
+                Next
+                Return loCmd.ExecuteScalar
+            End Using
+        End Using
     End Function
 
     ''' <summary>Looks a ticket up and, for psNew "used"/"sold", changes its status.</summary>

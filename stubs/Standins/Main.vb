@@ -3,7 +3,7 @@ Option Explicit On
 
 ' Stand-in entry point: this one exe is copied under the name of each outside program that AP03
 ' starts (CTK.exe, APICTK.exe, ICERAPI.exe, BKICCard.exe, InvPost.exe, BKPrintInv.exe,
-' GoOrder.exe, ddpost.exe, APSendHQ.exe, BKPunch.exe, EDC.exe, SVC.exe, Scale.exe) and plays the program whose file
+' GoOrder.exe, ddpost.exe, APSendHQ.exe, BKPunch.exe, EDC.exe, SVC.exe, Scale.exe, taskkill) and plays the program whose file
 ' name it was started under. Each program's part is in its own file. Shared helpers are here.
 Public Module bmMain
 
@@ -24,9 +24,10 @@ Public Module bmMain
             Case "EDC" : Main = bmEDC.Run(psArgs)
             Case "SVC" : Main = bmSVC.Run(psArgs)
             Case "SCALE" : Main = bmScale.Run(psArgs)
+            Case "TASKKILL" : Main = bmTaskkill.Run(psArgs)
             Case Else
                 Console.Error.WriteLine("Standins: copy this exe under the name of the program to play " &
-                    "(CTK, APICTK, ICERAPI, BKICCard, InvPost, BKPrintInv, GoOrder, ddpost, APSendHQ, BKPunch, EDC, SVC, Scale).")
+                    "(CTK, APICTK, ICERAPI, BKICCard, InvPost, BKPrintInv, GoOrder, ddpost, APSendHQ, BKPunch, EDC, SVC, Scale, taskkill).")
                 Main = 2
         End Select
         Exit Function

@@ -14,6 +14,8 @@ ROOT="$1"
 APP="${2:-$(dirname "$ROOT")}"
 put() { mkdir -p "$(dirname "$1")"; cp "$EXE" "$1"; }
 put "$ROOT/C/CTK/CTK.exe"
+# CTK logs its payments in the POS database named there
+[ -f "$APP/AP03.exe.config" ] && cp "$APP/AP03.exe.config" "$ROOT/C/CTK/"
 put "$ROOT/C/APICTK/APICTK.EXE"
 put "$ROOT/D/UDongle2/ICERAPI.exe"
 mkdir -p "$ROOT/D/UDongle2/ICERData" "$ROOT/C/BKClient"
@@ -23,3 +25,5 @@ put "$ROOT/C/EDC/EDC.exe"
 put "$ROOT/C/SVC/SVC.exe"
 put "$ROOT/C/Scale/Scale.exe"
 for n in BKICCard InvPost BKPrintInv APSendHQ BKPunch; do put "$APP/$n.exe"; done
+# taskkill, which the POS runs by its bare name: run.sh and .ci/run put APPDIR on the PATH
+put "$APP/taskkill" && chmod +x "$APP/taskkill"
