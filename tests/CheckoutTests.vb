@@ -87,11 +87,7 @@ Public Class CheckoutTests
     Public Sub SplitTenderBill()
         Harness.Setting("AP7", "KP", "BillPrinter", "G2Bill")
         Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
-        lvForm.cmdPayAmt4.PerformClick()                        ' nothing paid yet: the whole bill
-        Harness.Key("130")
-        lvForm.cmdPayAmt1.PerformClick()
-        Harness.Key("200")
-        lvForm.cmdPayAmt4.PerformClick()
+        Harness.SplitTender(lvForm.cmdPayAmt4, lvForm.cmdPayAmt1)
         lvForm.cmdCheck.PerformClick()
         Dim lsCheckNo = Harness.LastCheck("CheckNo")
         Assert.Equal(lsCheckNo & "|X|130.00|200.00", Harness.LastCheck("CheckNo, PayType, PayAmt1, PayAmt4"))

@@ -221,6 +221,16 @@ Friend Module Harness
         Return lvForm
     End Function
 
+    ''' <summary>Splits a bill of 330 on the checkout panel: 130 on pvPart, 200 on pvRest (which first takes
+    ''' the whole bill, as a pay button does while nothing is paid).</summary>
+    Public Sub SplitTender(ByVal pvRest As Button, ByVal pvPart As Button)
+        pvRest.PerformClick()
+        Key("130")
+        pvPart.PerformClick()
+        Key("200")
+        pvRest.PerformClick()
+    End Sub
+
     ''' <summary>Columns of the newest OCHECK row, joined with "|".</summary>
     Public Function LastCheck(ByVal psCols As String) As String
         Return Scalar("SELECT concat_ws('|', " & psCols & ") FROM OCHECK ORDER BY RNo DESC LIMIT 1") & ""

@@ -68,11 +68,7 @@ Public Class RefundTests
     <Fact>
     Public Sub CheckoutPaymentsRefunded()
         Dim lvOrder = Harness.Checkout("牛肉麵", "排骨飯")
-        lvOrder.cmdPayAmt2.PerformClick()                       ' nothing paid yet: the whole bill
-        Harness.Key("130")
-        lvOrder.cmdPayAmt3.PerformClick()
-        Harness.Key("200")
-        lvOrder.cmdPayAmt2.PerformClick()
+        Harness.SplitTender(lvOrder.cmdPayAmt2, lvOrder.cmdPayAmt3)
         Harness.Key(Harness.NewKey("LP"))
         Harness.Key(Harness.NewKey("JK"))
         lvOrder.cmdCheck.PerformClick()
