@@ -4,6 +4,8 @@
 set -e
 cd "$(dirname "$0")"
 pg_ctlcluster 15 main start 2>/dev/null || true
+# the free Ming face that stands for the forms' 新細明體 (fonts.conf)
+dpkg -s fonts-arphic-uming >/dev/null 2>&1 || { apt-get update -qq; DEBIAN_FRONTEND=noninteractive apt-get install -y -qq fonts-arphic-uming >/dev/null; }
 bash db/setup.sh
 dotnet build src/AP03.vbproj -nologo -v q
 dotnet build stubs/Standins/Standins.vbproj -nologo -v q -c Release
@@ -32,6 +34,7 @@ if [ ! -e "$lsKP/values.xml" ]; then
       echo "</values>"; } > "$lsKP/values.xml"
 fi
 export MONO_IOMAP=all
+export FONTCONFIG_FILE="$PWD/fonts.conf"
 # the program's folder holds the taskkill stand-in that the program runs by its bare name
 export PATH="$PWD/src/bin/Debug/net48:$PATH"
 if [ -z "$DISPLAY" ]; then

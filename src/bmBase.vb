@@ -265,6 +265,16 @@ Public Module bmBase
         Return FileSystem.Dir()
     End Function
 
+    ' VB's Format: a String that holds a number or a date is formatted as one, as the code expects
+    ' (frmDate.DatePicked "yyyy/MM/dd" ...); Mono's run-time gives back the style itself for any String.
+    Public Function Format(ByVal Expression As Object, Optional ByVal Style As String = "") As String
+        If TypeOf Expression Is String AndAlso Style <> "" Then
+            If IsNumeric(Expression) Then Return Strings.Format(CDbl(Expression), Style)
+            If IsDate(Expression) Then Return Strings.Format(CDate(Expression), Style)
+        End If
+        Return Strings.Format(Expression, Style)
+    End Function
+
     Public Function FileExists(ByVal psFile As String) As Boolean
         If psFile Is Nothing OrElse psFile = "" Then Return False
         Return File.Exists(FSPath(psFile))
@@ -360,17 +370,13 @@ Public Module bmBase
         Return lsMsg
     End Function
 
-    ''' <summary>Shows a text file (log, error list) in the message box; long files show their end.</summary>
+    ''' <summary>Shows a whole text file (log, error list) in the message box's scrolling text box, its end in view.</summary>
     Public Sub OpenTxtFile(ByVal psFile As String)
-        Const MAX_CHARS As Integer = 6000
-        Dim lsText As String
         If Not FileExists(psFile) Then
             frmMsg.ShowMsg(_T("沒找到檔案:") & psFile)
             Exit Sub
         End If
-        lsText = File.ReadAllText(FSPath(psFile))
-        If lsText.Length > MAX_CHARS Then lsText = "..." & lsText.Substring(lsText.Length - MAX_CHARS)
-        frmMsg.ShowMsg(lsText)
+        frmMsg.ShowText(File.ReadAllText(FSPath(psFile)), psFile)
     End Sub
 #End Region
 

@@ -9,6 +9,7 @@ Public Class frmMsg
     Friend WithEvents cmdOK As Button
     Private WithEvents tmrClose As Timer
     Private mbOK As Boolean
+    Private mvText As TextBox       'the box of ShowText while it is shown
 
     Public Sub New()
         InitializeComponent()
@@ -48,6 +49,23 @@ Public Class frmMsg
     Public Function ShowMsg(ByVal psMsg As String, Optional ByVal pvTitle As Object = "", Optional ByVal pvFlag As Object = False) As Boolean
         ShowMsg = Show1(psMsg, pvTitle, 14)
     End Function
+
+    ''' <summary>A long text (a log file) in a read-only box that scrolls, its last lines in view.</summary>
+    Public Sub ShowText(ByVal psText As String, Optional ByVal pvTitle As Object = "")
+        mvText = New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .WordWrap = False,
+                                   .Bounds = lblMsg.Bounds, .Text = psText}
+        Me.Controls.Add(mvText)
+        lblMsg.Visible = False
+        Call Show1("", pvTitle, 14)
+        lblMsg.Visible = True
+        Me.Controls.Remove(mvText)
+        mvText.Dispose()
+        mvText = Nothing
+    End Sub
+
+    Private Sub frmMsg_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+        If Me.Visible AndAlso mvText IsNot Nothing Then mvText.SelectionStart = mvText.TextLength : mvText.ScrollToCaret()
+    End Sub
 
     ''' <summary>The same box with a large font (LF), for the change amount after checkout.</summary>
     Public Sub ShowMsgLF(ByVal psMsg As String, Optional ByVal pvTitle As Object = "", Optional ByVal pvFlag As Object = False)

@@ -124,7 +124,7 @@ Public Class CheckAdjustTests
     Public Sub MemberLookupDRADAVEX()
         gvCustApp = "DRADAVEX"
         gvCustCheckType = "DRADAVEX"
-        Dim lsVIP = Harness.NewKey("DV"), lsMobile = Harness.NewKey("09")
+        Dim lsVIP = Harness.NewKey("DV"), lsMobile = "09" & (Now.Ticks Mod 100000000L).ToString("00000000")   ' a mobile: 10 digits from 09
         Harness.CTKMember(lsVIP, "林大德", 80, ",C01,12500,正常," & lsMobile & ",1990/01/02,C02,20000,健康幣,")
         Dim lvForm = Harness.OrderScreen("牛肉麵")
         Harness.Reply(Of fmHIQVIP)("確認", pvFill:=Sub(f) f.txtVIPNo.Text = lsMobile)

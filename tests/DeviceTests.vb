@@ -125,6 +125,19 @@ Public Class DeviceTests
         Assert.Equal(liCount + 1, CInt(Harness.Scalar("select count(*) from UCARDLOG2 where TxnType = '退款'")))
     End Sub
 
+    ' 補印清機表 reprints the settlement of the day picked (frmDate; xxAPLOG UCARD_CLEAR) on BK3\KP CPrinter.
+    <Fact>
+    Public Sub UCardSettlementReprinted()
+        Dim lsSerial = Harness.NewKey("H")
+        goFC.Execute("DELETE FROM xxAPLOG WHERE ProgID = 'UCARD_CLEAR'")
+        goFC.Execute("INSERT INTO xxAPLOG (UserID, LoginWS, ProgID, ActionID, LogMsg, Remark) VALUES ('ADMIN', '" & gPOSID & "', 'UCARD_CLEAR', '" &
+                     Format(CDate(gOPDate), "yyyy/MM/dd") & "', 'D1||330||2||0||0||0||0||20261215093000||" & lsSerial & "', 'B1')")
+        SaveSetting("BK3", "KP", "CPrinter", "G9Check")
+        Harness.Reply(Of fmUCardPay3)("補印清機表") : Harness.Reply(Of frmDate)("OK") : Harness.Reply(Of fmUCardPay3)("離開")
+        UCardMaint()
+        Assert.Contains(lsSerial, Harness.Printed("G9Check_*"))
+    End Sub
+
     ' The settings (port, host, TCP port) go into the reader's parameter file.
     <Fact>
     Public Sub UCardSettingsFile()
