@@ -52,8 +52,8 @@ Option Explicit On
 '   REFUNDGIFT (TAOD)             recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
 ' Members are kept in CTK.members ("VIPNo=Name,Points[,CardType,Amount,Status,Mobile,Birthday,
-' NextTier,Threshold,PointType,Tags]"; a member is enrolled by its first points), tickets in CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a
-' ticket not in it is unknown). Every request is logged in CTK.log.
+' NextTier,Threshold,PointType,Tags]"; a member is enrolled by its first points), tickets in
+' CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a ticket not in it is unknown). Every request is logged in CTK.log.
 Public Module bmCTK
 
     Public Function Run(ByVal psArgs() As String) As Integer
@@ -267,8 +267,9 @@ Public Module bmCTK
     ''' <summary>Runs one statement on the POS database (ConnectionString of AP03.exe.config beside this
     ''' exe) with its ? parameters; its first value. Nothing when no database is set.</summary>
     Private Function CardLog(ByVal psSQL As String, ByVal ParamArray pvArgs() As Object) As Object
-        If AppSetting("ConnectionString") = "" Then Return Nothing
-        Using loConn As New Data.Odbc.OdbcConnection(AppSetting("ConnectionString"))
+        Dim lsConn As String = AppSetting("ConnectionString")
+        If lsConn = "" Then Return Nothing
+        Using loConn As New Data.Odbc.OdbcConnection(lsConn)
             loConn.Open()
             Using loCmd As New Data.Odbc.OdbcCommand(psSQL, loConn)
                 For Each lvArg As Object In pvArgs
