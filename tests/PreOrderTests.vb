@@ -180,6 +180,7 @@ Public Class PreOrderTests
     <Fact>
     Public Sub PickedUpOrderFinished()
         Harness.Param("ShowMPOStatus", "Y")
+        Harness.Forms.fmTblInfo.Dispose()     ' the floor map reads ShowMPOStatus when it loads
         Harness.Forms.fmTblInfo.Show()
         FinishThrough(Harness.Forms.fmTblInfo, Harness.Forms.fmTblInfo.cmdPOFinish)
     End Sub
