@@ -561,7 +561,9 @@ INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
  ('RETURNCODE', '02', '出餐太慢', ''),
  ('CustType', '01', '一般', ''),
  ('KPType', 'A', '廚房', ''),
- ('KPType', 'B', '吧台', '');
+ ('KPType', 'B', '吧台', ''),
+ -- DRADAVEX member types: a member whose tags (CTK VIPQUERY) hold the code is uploaded with 0 points
+ ('DRADAVEXCustType', 'STAFF', '員工', '');
 
 -- Login user ADMIN, password 1234. The login compares IDCryptB(typed password) with xxUSER.Pwd:
 -- the upper-case hex SHA-256 of the password.

@@ -236,7 +236,7 @@ L2:     frmMsg.ShowMsg(bmBase._T("新增點單明細失敗", ""), "", False)
 
     ''' <summary>
     ''' Slips of the return round psTime of order psOrderPID: the order slip on AP7\KP\OrderPrinter
-    ''' unless pbNoPrintOrder, the kitchen list on AP7\KP\OK_Printer unless pbNoPrintKB.
+    ''' unless pbNoPrintOrder, the kitchen and bar lists on AP7\KP\OK_Printer and OB_Printer unless pbNoPrintKB.
     ''' </summary>
     Public Sub ItemReturn_Print(ByVal psOrderPID As String, ByVal psTime As String, ByVal pbNoPrintKB As Boolean, ByVal pbNoPrintOrder As Boolean)
         On Error GoTo L1
@@ -248,6 +248,8 @@ L2:     frmMsg.ShowMsg(bmBase._T("新增點單明細失敗", ""), "", False)
         If Not pbNoPrintKB Then
             lsPrinter = GetSetting("AP7", "KP", "OK_Printer", "")
             If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, False, "")
+            lsPrinter = GetSetting("AP7", "KP", "OB_Printer", "")
+            If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, True, "")
         End If
 L0:     Exit Sub
 L1:     Call bmBase.ErrorProc("fmQryOrder.ItemReturn_Print") : Resume L0

@@ -376,7 +376,7 @@ ErrorHandler:
         vData = "" & rs("LogMsg")
 
 
-        PrintCheck(gPOSID, vUserID, vRemark, vData)
+        PrintCheck(gPOSID, vUserID, "" & rs("Remark"), vData)
 
 
 ErrorHandler_Exit:

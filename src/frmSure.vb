@@ -52,6 +52,10 @@ Public Class frmSure
         ShowMsg = False
         mbYes = False
         lblMsg.Text = psMsg & ""
+        ' the label, the buttons below it and the form follow the text's height
+        lblMsg.Height = Math.Max(206, TextRenderer.MeasureText(lblMsg.Text, lblMsg.Font, New Size(lblMsg.Width, 0), TextFormatFlags.WordBreak).Height)
+        cmdYes.Top = lblMsg.Bottom + 8 : cmdNo.Top = cmdYes.Top
+        Me.ClientSize = New Size(560, cmdYes.Bottom + 12)
         Me.Text = pvTitle & ""
         cmdYes.Text = IIf(psYes = "", bmBase._T("是", ""), psYes)
         cmdNo.Text = IIf(psNo = "", bmBase._T("否", ""), psNo)

@@ -55,8 +55,8 @@ L1:     Call bmBase.ErrorProc("frmTM88.TM_LPTorder") : Resume L0
     ''' </summary>
     Public Sub Print_KList(ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal psPrinter As String, Optional ByVal pbOB As Boolean = False, Optional ByVal pv5 As Object = "", Optional ByVal pv6 As Object = Nothing)
         On Error GoTo L1
-        Call OrderSlip(IIf(pbOB, bmBase._T("飲料單", ""), bmBase._T("廚房單", "")), psOrderPID, psOrderTime, False, IIf(pbOB, "B", "A"))
-        Call WriteSlip(psPrinter)
+        ' a station with no line in the round gets no slip
+        If OrderSlip(IIf(pbOB, bmBase._T("飲料單", ""), bmBase._T("廚房單", "")), psOrderPID, psOrderTime, False, IIf(pbOB, "B", "A")) Then Call WriteSlip(psPrinter)
 L0:     Exit Sub
 L1:     Call bmBase.ErrorProc("frmTM88.Print_KList") : Resume L0
     End Sub
@@ -72,7 +72,8 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
 
     ' Lays out an open order (OPDate still empty): header, the items (of one round when
     ' psOrderTime is given; of one station when psKPType is given), with amounts and a total when pbAmt.
-    Private Sub OrderSlip(ByVal psTitle As String, ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal pbAmt As Boolean, Optional ByVal psKPType As String = "")
+    ' True when it has lines.
+    Private Function OrderSlip(ByVal psTitle As String, ByVal psOrderPID As String, ByVal psOrderTime As String, ByVal pbAmt As Boolean, Optional ByVal psKPType As String = "")
         Dim lrs As FitsRS
         Dim lsSQL As String
         Dim ldQty As Decimal, ldAmt As Decimal
@@ -89,6 +90,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
         If psOrderTime & "" <> "" Then lsSQL = lsSQL & " AND OrderTime = ?" : lvArgs.Add(psOrderTime)
         If psKPType <> "" Then lsSQL = lsSQL & " AND RefKPType = ?" : lvArgs.Add(psKPType)
         lrs = Query(lsSQL & " ORDER BY RNo", lvArgs.ToArray())
+        OrderSlip = Not lrs.EOF
         If Not lrs.EOF Then
             lsTime = lrs("OrderTime") & ""
             lsUser = lrs("OrderUserID") & ""
@@ -106,7 +108,7 @@ L1:     Call bmBase.ErrorProc("frmTM88.PrintPack") : Resume L0
         Loop
         AddRule()
         AddItem(bmBase._T("合計", ""), ldQty, ldAmt, pbAmt)
-    End Sub
+    End Function
 
     '================ check slips (OCHECK) ================
 

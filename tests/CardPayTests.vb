@@ -93,10 +93,14 @@ Public Class CardPayTests
         Assert.Equal("6", Harness.LastCheck("PayType"))
         Assert.Equal(320D, CDec(Harness.Scalar("SELECT BalanceAmt FROM UCARDLOG2 WHERE CardID = '1000000000000G10' ORDER BY RNo DESC LIMIT 1")))
         ' then 悠遊卡設定 on the same form answers on its settings tab (其它作業)
-        Dim liTab As Integer = -1
-        Harness.Reply(Of fmUCardPay3)("離開", pvFill:=Sub(f) liTab = f.TabPage.SelectedIndex)
+        Dim liTab As Integer = -1, lbButtons As Boolean
+        Harness.Reply(Of fmUCardPay3)("離開", pvFill:=Sub(f)
+                                                        liTab = f.TabPage.SelectedIndex
+                                                        lbButtons = f.cmdSignOn.Visible
+                                                    End Sub)
         Harness.Forms.fmUCardPay3.ShowForm()
         Assert.Equal(1, liTab)
+        Assert.True(lbButtons)
         Assert.Empty(Harness.Unexpected)
     End Sub
 

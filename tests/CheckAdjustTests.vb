@@ -128,12 +128,34 @@ Public Class CheckAdjustTests
         Harness.CTKMember(lsVIP, "林大德", 80, ",C01,12500,正常," & lsMobile & ",1990/01/02,C02,20000,健康幣,")
         Dim lvForm = Harness.OrderScreen("牛肉麵")
         Harness.Reply(Of fmHIQVIP)("確認", pvFill:=Sub(f) f.txtVIPNo.Text = lsMobile)
-        Harness.Reply(Of frmSure)("離開")
+        Dim lbWhole As Boolean      ' the box shows all fourteen lines above its buttons
+        Harness.Reply(Of frmSure)("離開", pvFill:=Sub(f) lbWhole = f.cmdYes.Top > f.lblMsg.Top + TextRenderer.MeasureText(f.lblMsg.Text, f.lblMsg.Font, New Drawing.Size(f.lblMsg.Width, 0), TextFormatFlags.WordBreak).Height)
         lvForm.cmdVipNo.PerformClick()
+        Assert.True(lbWhole)
         Assert.Contains("會員 : 林大德", Harness.Texts(1))
         Assert.Contains("升階會員資格 : 水鑽", Harness.Texts(1))
         Assert.Contains("尚餘金額才可升級 : 7500", Harness.Texts(1))
         Assert.Equal(lsVIP, lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Jobs 17 and 45 (DRADAVEX): paying a member's check asks CTK for the member's type (a tag that is
+    ' a DRADAVEXCustType code) and uploads the sale (UPLOADTX), logged with the upload's reference.
+    <Fact>
+    Public Sub MemberCheckoutDRADAVEX()
+        gvCustApp = "DRADAVEX"
+        gvCustCheckType = "DRADAVEX"
+        Dim lsVIP = Harness.NewKey("DV")
+        Harness.CTKMember(lsVIP, "林小德", 10, ",C01,0,正常,,,,,,STAFF")
+        Dim lvForm = Harness.OrderScreen("雞腿飯")
+        lvForm.lblVipNo.Text = lsVIP
+        Harness.Key("500")
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Reply(Of frmMsg)("確定", "會員類別 : STAFF", Sub(f) Harness.TaskkillDone())
+        Harness.Reply(Of frmMsg)("確定", "CTK上傳會員交易明細成功")
+        lvForm.cmdCashCheck.PerformClick()
+        Assert.StartsWith("UT", Harness.Scalar("SELECT TxnDept FROM VCARDLOG WHERE TxnType = '上傳交易明細' AND Remark = '" & lsVIP & "'") & "")
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub

@@ -136,6 +136,7 @@ Public Class DeviceTests
         Harness.Reply(Of fmUCardPay3)("補印清機表") : Harness.Reply(Of frmDate)("OK") : Harness.Reply(Of fmUCardPay3)("離開")
         UCardMaint()
         Assert.Contains(lsSerial, Harness.Printed("G9Check_*"))
+        Assert.Matches("批次號碼:\s*B1", Harness.Printed("G9Check_*"))
     End Sub
 
     ' The settings (port, host, TCP port) go into the reader's parameter file.

@@ -24,12 +24,29 @@ Friend Module Harness
         Unexpected.Clear()
         Texts.Clear()
         mdStart = Now.AddSeconds(-1)
+        TaskkillDone()
         If mbReady Then Return
         bmMain.LoadSettings()
         gUserID = "ADMIN"
         gGrpID = "ADMIN"
         StartTimer()
         mbReady = True
+    End Sub
+
+    ''' <summary>Waits for the taskkill that the program starts, not waited for, after a CTK query: a user
+    ''' acts after it has run (a CTK.exe started sooner would be ended too).</summary>
+    Public Sub TaskkillDone()
+        Dim lvWatch = Stopwatch.StartNew()
+        Do While lvWatch.ElapsedMilliseconds < 5000 AndAlso IO.Directory.GetDirectories("/proc").Any(
+                Function(d)
+                    Try
+                        Return IO.File.ReadAllText(d & "/cmdline").Contains("/taskkill")
+                    Catch
+                        Return False    ' not a process, or ended meanwhile
+                    End Try
+                End Function)
+            Threading.Thread.Sleep(50)
+        Loop
     End Sub
 
     ''' <summary>The program's default form instances (fmAP03, fmTblInfo, frmMsg ...).</summary>

@@ -260,7 +260,7 @@ Public Class OrderTests
     End Sub
 
     ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen and
-    ' the bar slip, each with its own station's lines.
+    ' the bar slip, each with its own station's lines; a round with no line for a station prints no slip there.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
         Harness.Setting("AP7", "KP", "OK_Printer", "G2Kitchen")
@@ -281,6 +281,35 @@ Public Class OrderTests
         lsSlip = Harness.Printed("G2Bar_*")
         Assert.Contains("紅茶", lsSlip)
         Assert.DoesNotContain("牛肉麵", lsSlip)
+        Harness.ClearPrinted("G2Bar_*")
+        Threading.Thread.Sleep(1000)    ' a round is its OrderTime, to the second
+        OrderTS("G2A", 1, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "牛肉麵")
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        Assert.Equal("", Harness.Printed("G2Bar_*"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
+    ' Job 14: a drink returned at the table is printed on the bar list (OB_Printer), its station.
+    <Fact>
+    Public Sub ItemReturnPrintsOnBar()
+        Harness.Setting("AP7", "KP", "OB_Printer", "G2RetBar")
+        ClearTable("G2B")
+        OrderTS("G2B", 0, Sub(f)
+                              Harness.ClickButton(f.pnlMenu, "飲料")
+                              Harness.ClickButton(f.pnlMenu, "紅茶")
+                              f.cmdOK.PerformClick()
+                          End Sub)
+        Harness.ClearPrinted("G2RetBar_*")
+        OrderTS("G2B", 1, Sub(f)
+                              f.fgTmp.Row = 1
+                              Harness.Key("1")
+                              Harness.Pick(1)
+                              f.cmdItemReturn.PerformClick()
+                              f.cmdExit.PerformClick()
+                          End Sub)
+        Assert.Contains("紅茶", Harness.Printed("G2RetBar_*"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 

@@ -124,6 +124,8 @@ Namespace C1.Win.C1Command
                     MyBase.TabPages.Insert(liPos, pPage)
                     ' The page that was selected stays selected.
                     If loSelected IsNot Nothing AndAlso MyBase.SelectedTab IsNot loSelected Then MyBase.SelectedTab = loSelected
+                    ' A page shown selected has its controls shown (Mono may have it selected already, by position).
+                    If MyBase.SelectedTab Is pPage Then CType(pPage, Control).Visible = True
                 Else
                     If MyBase.TabPages.Contains(pPage) Then MyBase.TabPages.Remove(pPage)
                 End If

@@ -47,7 +47,9 @@ Option Explicit On
 '                                DRADAVEX2 "CardType,Status,Mobile,VIPNo,Number asked,Birthday,Name,
 '                                Tier,Next tier,Threshold,PointType,Points,Amount,Tags", the tiers
 '                                named from their codes C01 海鑽, C02 水鑽, C03 鑽石, C04 白金)
-'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / UPLOADTX / ORDERSED, the order
+'   UPLOADTX (DRADAVEX2)         the member's sale (LINE_PayInfo ",VIPNo,CheckNo,..."): RMSG
+'                                "1,VIPNo,CheckNo,Ref", Ref made from the upload
+'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / ORDERSED, the order
 '   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and the member reversals CANCELTXN /
 '   REFUNDGIFT (TAOD)             recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
@@ -215,7 +217,10 @@ Public Module bmCTK
                     poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & lsVIP
                 End If
 
-            Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "UPLOADTX", "ORDERSED",
+            Case "UPLOADTX"
+                lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
+                poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, 2) & ",UT" & HashOf(Req(poReq, "LINE_PayInfo")).ToString("x8")
+            Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "ORDERSED",
                  "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR", "CANCELTXN", "REFUNDGIFT"
                 poAns("RMSG") = "1," & If(lsR(0) <> "", lsR(0), If(lsTK <> "", lsTK, Req(poReq, "CheckNo")))
 
