@@ -27,6 +27,9 @@ Friend Module Harness
         TaskkillDone()
         If mbReady Then Return
         bmMain.LoadSettings()
+        ' Mono flushes the VB registry (SaveSetting) on a timer due 3 s after a write; unloading the tests'
+        ' domain as such a timer fires can hang Mono, so the run ends after they have fired.
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub(s, e) Threading.Thread.Sleep(3500)
         gUserID = "ADMIN"
         gGrpID = "ADMIN"
         StartTimer()
@@ -108,8 +111,10 @@ Friend Module Harness
     End Function
 
     Private Sub mvTimer_Tick(sender As Object, e As EventArgs) Handles mvTimer.Tick
+        ' a dialog already hidden whose ShowDialog has not returned yet: the next answer waits for it
+        Dim lbClosing = Application.OpenForms.Cast(Of Form).Any(Function(o) o.Modal AndAlso Not o.Visible)
         For Each lvForm As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If mvAnswers.Count > 0 AndAlso mvAnswers.Peek()(lvForm) Then
+            If mvAnswers.Count > 0 AndAlso Not lbClosing AndAlso mvAnswers.Peek()(lvForm) Then
                 mvAnswers.Dequeue()
                 mvSeen.Clear()
                 Exit For
