@@ -265,7 +265,7 @@ Friend Module Harness
         Do
             For Each lsFile In IO.Directory.GetFiles(gPrintDir, psPattern).Where(Function(s) IO.File.GetLastWriteTime(s) >= mdStart).OrderByDescending(Function(s) IO.File.GetLastWriteTime(s))
                 Dim lsText = IO.File.ReadAllText(lsFile)
-                If lsText.Contains(psText) Then Return lsText
+                If lsText <> "" AndAlso lsText.Contains(psText) Then Return lsText    ' "": made, not yet written
             Next
             Threading.Thread.Sleep(100)
         Loop While lvWatch.ElapsedMilliseconds < 5000
