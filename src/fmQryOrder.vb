@@ -246,12 +246,22 @@ L2:     frmMsg.ShowMsg(bmBase._T("新增點單明細失敗", ""), "", False)
             If lsPrinter <> "" Then frmTM88.PrintOrderS1(psOrderPID, psTime, lsPrinter, "", "", Nothing)
         End If
         If Not pbNoPrintKB Then
-            lsPrinter = GetSetting("AP7", "KP", "OK_Printer", "")
-            If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, False, "")
-            lsPrinter = GetSetting("AP7", "KP", "OB_Printer", "")
-            If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, True, "")
+            For Each lsPrinter In Printers(GetSetting("AP7", "KP", "OK_Printer", ""))
+                If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, False, "")
+            Next
+            For Each lsPrinter In Printers(GetSetting("AP7", "KP", "OB_Printer", ""))
+                If lsPrinter <> "" Then frmTM88.Print_KList(psOrderPID, psTime, lsPrinter, True, "")
+            Next
         End If
 L0:     Exit Sub
 L1:     Call bmBase.ErrorProc("fmQryOrder.ItemReturn_Print") : Resume L0
     End Sub
+
+    ''' <summary>The printers of a station setting, as the send (SaveNewOrder) reads it: a list split at
+    ''' "," or else at "/" (a separator first in the setting is no list).</summary>
+    Private Function Printers(ByVal psSetting As String) As String()
+        If InStr(psSetting, ",") > 1 Then Return Split(psSetting, ",")
+        If InStr(psSetting, "/") > 1 Then Return Split(psSetting, "/")
+        Return {psSetting}
+    End Function
 End Class

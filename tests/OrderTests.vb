@@ -291,17 +291,18 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 14: a drink returned at the table is printed on the bar list (OB_Printer), its station.
+    ' Job 14: a drink returned at the table is printed on the bar list (OB_Printer), its station, on each
+    ' printer of a list as the send prints.
     <Fact>
     Public Sub ItemReturnPrintsOnBar()
-        Harness.Setting("AP7", "KP", "OB_Printer", "G2RetBar")
+        Harness.Setting("AP7", "KP", "OB_Printer", "G2RetBar,G2RetBar2")
         ClearTable("G2B")
         OrderTS("G2B", 0, Sub(f)
                               Harness.ClickButton(f.pnlMenu, "飲料")
                               Harness.ClickButton(f.pnlMenu, "紅茶")
                               f.cmdOK.PerformClick()
                           End Sub)
-        Harness.ClearPrinted("G2RetBar_*")
+        Harness.ClearPrinted("G2RetBar*")
         OrderTS("G2B", 1, Sub(f)
                               f.fgTmp.Row = 1
                               Harness.Key("1")
@@ -310,6 +311,7 @@ Public Class OrderTests
                               f.cmdExit.PerformClick()
                           End Sub)
         Assert.Contains("紅茶", Harness.Printed("G2RetBar_*"))
+        Assert.Contains("紅茶", Harness.Printed("G2RetBar2_*"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 
