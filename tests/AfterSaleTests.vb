@@ -326,6 +326,24 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 41 (TAOD members): 會員沖正 of a coupon used at checkout gives it back (REFUNDGIFT), so that it
+    ' can be used again, and marks the row.
+    <Fact>
+    Public Sub RefundTAODCoupon()
+        Harness.Param("TKAPID", "TAOD")
+        Dim lsTK = Harness.NewKey("TC")
+        Harness.CTKTicket(lsTK, "P003,100,used,TAOD券")
+        goFC.Execute("update VCARDLOG set TxnType = '優惠券抵用', CardNo = 'TA701', Remark = 'TAOD:" & lsTK & "' where RefCheckNo = '" & CHK & "'")
+        Dim lvForm = Open()
+        lvForm.tabPage.SelectedIndex = 5
+        Harness.SelectRow(lvForm.fgVCardLog, CHK, 1)
+        Harness.Reply(Of frmSure)("是", "確定要發動沖正?")
+        lvForm.cmdVoidTAOD.PerformClick()
+        Assert.Equal("已沖正", Harness.Scalar("select POSID from VCARDLOG where RefCheckNo = '" & CHK & "'"))
+        Assert.Contains(lsTK & "=P003,100,sold,", Harness.CTKState("CTK.tickets"))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Job 41 (TAOD members): 會員沖正 cancels the point accrual (CancelTransaction) once.
     <Fact>
     Public Sub ReverseMemberPoints()

@@ -118,6 +118,66 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
+    ' Job 17 with TKAPID OCBS: 會員 reads the member card on the reader (OCBS USERDATA); with no card on
+    ' the reader the cashier is told and types the number.
+    <Fact>
+    Public Sub MemberLookupOCBSReader()
+        Harness.Param("TKAPID", "OCBS")
+        Dim lsVIP = Harness.NewKey("OC"), lsReader = FSPath("C:\CTK\CTK.reader")
+        Harness.CTKMember(lsVIP, "陳讀卡", 40)
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Try
+            IO.File.WriteAllText(lsReader, "CardNo=" & lsVIP & vbCrLf)
+            lvForm.cmdVipNo.PerformClick()
+            Assert.Equal(lsVIP, lvForm.lblVipNo.Text)
+            IO.File.Delete(lsReader)
+            Harness.Reply(Of frmMsg)("確定", "請手動輸入會員手機號碼")
+            Harness.Key("0911000222")
+            lvForm.cmdVipNo.PerformClick()
+            Assert.Contains("no card on the reader", Harness.Texts(0))
+            Assert.Equal("0911000222", lvForm.lblVipNo.Text)
+            Assert.Empty(Harness.Unexpected)
+        Finally
+            IO.File.Delete(lsReader)
+            lvForm.Dispose()
+        End Try
+    End Sub
+
+    ' Job 17 with TKAPID OCBS2 and OCARDTYPE 2: 會員 asks CTK (OCBS VIPQUERY) for the typed member and
+    ' shows its name, points and the amount it can pay (可扣抵金額).
+    <Fact>
+    Public Sub MemberLookupOCBS2()
+        Harness.Param("TKAPID", "OCBS2")
+        Harness.Param("OCARDTYPE", "2")
+        Dim lsVIP = Harness.NewKey("OC")
+        Harness.CTKMember(lsVIP, "陳儲值", 60, ",2,850")
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Harness.Key(lsVIP)
+        Harness.Reply(Of frmMsg)("確定")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Matches("會員姓名 : 陳儲值\s+剩餘點數 : 60\s+可扣抵金額 : 850", Harness.Texts(0))
+        Assert.Equal(lsVIP, lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
+    ' Job 17 with TKAPID TAOD: 會員 asks CTK (TAOD QUERYVIP) for the member of a mobile; the screen takes
+    ' its member number, and the box shows its name, card type and points.
+    <Fact>
+    Public Sub MemberLookupTAOD()
+        Harness.Param("TKAPID", "TAOD")
+        Dim lsVIP = Harness.NewKey("TA"), lsMobile = Harness.NewKey("09")
+        Harness.CTKMember(lsVIP, "陳桃園", 80, ",金卡,0,," & lsMobile)
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        Harness.Key(lsMobile)
+        Harness.Reply(Of frmMsg)("確定")
+        lvForm.cmdVipNo.PerformClick()
+        Assert.Matches("會員編號:" & lsVIP & "\s+會員姓名:陳桃園\s+會員卡別:金卡\s+累積點數:80", Harness.Texts(0))
+        Assert.Equal(lsVIP, lvForm.lblVipNo.Text)
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
     ' Job 17 with CustApp and CustCheckType DRADAVEX: 會員 (fmHIQVIP) asks CTK (DRADAVEX2 VIPQUERY) for the member of a
     ' mobile, shows its tiers and points, and the bill takes its card number.
     <Fact>

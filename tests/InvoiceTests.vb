@@ -48,6 +48,26 @@ Public Class InvoiceTests
         Return lsDir
     End Function
 
+    ' Jobs 27 and 25: paying by LINE Pay keeps the member on screen (the wallet's card number) and offers
+    ' the wallet's carrier for the e-invoice.
+    <Fact>
+    Public Sub LinePayMemberAndCarrier()
+        EInvoiceSettings()
+        Dim lsBar = Harness.NewKey("LP"), lsVIP = Harness.NewKey("LV")
+        IO.File.AppendAllText(FSPath("C:\CTK\CTK.wallets"), lsBar & "=" & lsVIP & ",/LPC1234," & vbCrLf)
+        Dim lvForm = Harness.OrderScreen("牛肉麵")
+        lvForm.cmdShowCheck.PerformClick()
+        lvForm.lblVipNo.Text = lsVIP
+        lvForm.cmdPayAmt2.PerformClick()
+        Harness.Key(lsBar)
+        Harness.Reply(Of frmSure)("是", "是否使用LINE Pay預設載具?")
+        Harness.Reply(Of frmSure)("否", "是否要印載具交易明細?")
+        lvForm.cmdCheck.PerformClick()
+        Assert.Equal(lsVIP, Harness.LastCheck("VIPNo"))
+        Assert.Contains("|0|/LPC1234||", Harness.Scalar("SELECT LineText FROM INVE WHERE InvNo = 'YY00000001' AND LineType = 'H'") & "")
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Jobs 30 and 25: 發票設定 takes a mobile carrier in fmInvE; 收款 issues the e-invoice: INVOICE
     ' and INVE rows, the upload file for InvPost, invLast.txt, the next number, the carrier slip.
     <Fact>

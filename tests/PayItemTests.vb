@@ -57,6 +57,29 @@ Public Class PayItemTests
         lvForm.Dispose()
     End Sub
 
+    ' Job 27: a LINE Pay payment whose result is unknown (CTK 1099) is looked up (LPAY QRYTXN) and, when
+    ' the payment is found, the check is saved; one that was never taken is refused and saves nothing.
+    <Fact>
+    Public Sub LinePayPendingQueried()
+        Dim lsBar As String = Harness.NewKey("LP"), lsLost As String = Harness.NewKey("LL")
+        File.AppendAllText(FSPath("C:\CTK\CTK.wallets"), lsBar & "=,,pending" & vbCrLf & lsLost & "=,,lost" & vbCrLf)
+        Dim liRNo As Integer = CInt(Harness.Scalar("SELECT COALESCE(MAX(RNo), 0) FROM OCHECK"))
+        Dim lvForm = Harness.Checkout("牛肉麵")
+        lvForm.cmdPayAmt2.PerformClick()
+        Harness.Key(lsLost)
+        Harness.Reply(Of frmSure)("是", "payment not found")
+        lvForm.cmdCheck.PerformClick()
+        Application.DoEvents()
+        Assert.Equal(0, CInt(Harness.Scalar("SELECT COUNT(*) FROM OCHECK WHERE RNo > " & liRNo)))
+        Harness.Key(lsBar)
+        lvForm.cmdCheck.PerformClick()
+        Application.DoEvents()
+        Assert.Matches("LPAY/QRYTXN .* => 0000", Harness.CTKState("CTK.log"))
+        Assert.Equal(180D, CDec(Harness.LastCheck("PayAmt2")))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
+    End Sub
+
     ' Job 28: a member deduction item (CtrlFlag VD) opens fmDeductVIP on the member's FITSCRM
     ' balance; the amount typed is written to DWNPAY and added as a negative line.
     <Fact>

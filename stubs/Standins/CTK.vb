@@ -14,7 +14,13 @@ Option Explicit On
 '                                which the POS replaces by the check), TxnType PAYMENT (UPAY
 '                                悠遊付付款), CardNo = TxnID, TxnAmt, TxnDate = OPDate, POSID, UserID,
 '                                Remark "TKAPID,TxnID"; its RNo answered as VCardLog_RNo; kept in
-'                                CTK.payments ("TxnID=TKAPID,Amount,CheckNo,RNo")
+'                                CTK.payments ("TxnID=TKAPID,Amount,CheckNo,RNo,Barcode"); the paying
+'                                barcode (TKNo, else field 3 of OtherPay_PayInfo) answered with its
+'                                wallet of CTK.wallets ("Barcode=CardNo,Carrier,Status"): LINE_CardNo,
+'                                CarrierCode and, with a carrier, OtherPay_RCarrierType 3J0002 and
+'                                OtherPay_RCarrierCode (blank where it holds none); Status pending:
+'                                recorded, answered 1099 (result unknown); lost: 1099, not recorded
+'   QRYTXN (LPAY)                the payment CTK_Request of CTK.payments answered as PAYMENT answers
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
 '                                CTK_Request): RMSG "TxnID,-Amount"; its card log row is marked
 '                                reversed (POSID 已沖正)
@@ -31,7 +37,8 @@ Option Explicit On
 '                                a ticket (TKNo or the first field of CTK_Request): RMSG
 '                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
 '                                it used, REFUNDTK takes the use back (12CM: the remark
-'                                "VIPNo,POSID,Hash,Amount", the ticket whose hash it is), 禮券銷售 marks it sold;
+'                                "VIPNo,POSID,Hash,Amount", the ticket whose hash it is; TAOD REFUNDGIFT:
+'                                the coupon CTK_Request), 禮券銷售 marks it sold;
 '                                LNTK TKNo "OPDate,TxnNo,Code,Qty,RefTxnNo": the ticket is Code, and
 '                                a RefTxnNo (the redemption's TxnNo) takes its use back; 12CM
 '                                QUERYTK answers the ticket's batch (its number) and REDEEMTK of
@@ -42,7 +49,10 @@ Option Explicit On
 '                                used (JKOS_PayInfo "cancel": takes the use back): RMSG
 '                                "1,VIPNo,Coupon,Ref,Quantity", Ref made from the coupon and LINE_PayInfo
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo; its
-'                                number or mobile): RMSG "Name,Points,VIPNo" (S123 vipquery:
+'                                number or mobile; USERDATA with neither: the card on the reader,
+'                                CTK.reader "CardNo=VIPNo", refused when none: RMSG "VIPNo"): RMSG
+'                                "Name,Points,VIPNo" (OCBS "Name,Points,Amount"; TAOD "VIPNo,Name,
+'                                CardType,Points"; S123 vipquery:
 '                                "1,VIPNo,Name,Points"; 12CM "Name,CardType,Points,Amount,Status";
 '                                DRADAVEX2 "CardType,Status,Mobile,VIPNo,Number asked,Birthday,Name,
 '                                Tier,Next tier,Threshold,PointType,Points,Amount,Tags", the tiers
@@ -50,8 +60,8 @@ Option Explicit On
 '   UPLOADTX (DRADAVEX2)         the member's sale (LINE_PayInfo ",VIPNo,CheckNo,..."): RMSG
 '                                "1,VIPNo,CheckNo,Ref", Ref made from the upload
 '   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / ORDERSED, the order
-'   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and the member reversals CANCELTXN /
-'   REFUNDGIFT (TAOD)             recorded in CTK.log: RMSG
+'   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and
+'   the member reversal CANCELTXN (TAOD)  recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
 ' Members are kept in CTK.members ("VIPNo=Name,Points[,CardType,Amount,Status,Mobile,Birthday,
 ' NextTier,Threshold,PointType,Tags]"; a member is enrolled by its first points), tickets in
@@ -101,20 +111,34 @@ Public Module bmCTK
         Dim ldAmt As Decimal = NumOf(Req(poReq, "TxnAmt"))
         Dim loPay As Dictionary(Of String, String) = ReadState("CTK.payments")
         Dim loVIP As Dictionary(Of String, String) = ReadState("CTK.members")
-        Dim lsID As String, lsVIP As String, ldPts As Decimal, lsM() As String
+        Dim lsID As String, lsVIP As String, ldPts As Decimal, lsM() As String, lsPayer As String
 
         Select Case lsType
             Case "PAYMENT", "ORDERPAY"
                 If ldAmt <= 0 Then Refuse(poAns, "0001", "amount must be above 0") : Exit Sub
+                lsPayer = If(lsTK <> "", lsTK, Field(Split(Req(poReq, "OtherPay_PayInfo"), ","), 3))    ' the paying barcode
+                lsM = Wallet(poAns, lsPayer)
                 lsID = lsAPID & Now.ToString("yyyyMMddHHmmss") & (HashOf(Req(poReq, "CheckNo") & "|" & ldAmt & "|" & Now.Ticks) Mod 10000UI).ToString("0000")
+                poAns("CTK_TxnID") = lsID
+                poAns("RMSG") = lsID & "," & ldAmt.ToString("0")
+                If lsM(2) = "pending" OrElse lsM(2) = "lost" Then
+                    poAns("CTK_RCode") = "1099"
+                    poAns("ErrorMsg") = "payment result unknown " & lsID
+                    If lsM(2) = "lost" Then Exit Sub
+                End If
                 poAns("VCardLog_RNo") = CardLog("INSERT INTO VCARDLOG (RefCheckNo, TxnType, CardNo, TxnAmt, TxnDate, POSID, UserID, Remark)" &
                     " VALUES (?, ?, ?, ?, ?, ?, ?, ?) RETURNING RNo", If(Req(poReq, "CheckNo") <> "", Req(poReq, "CheckNo"), Req(poReq, "POSID")),
                     If(lsAPID = "UPAY", "悠遊付付款", "PAYMENT"), lsID, ldAmt, Date.ParseExact(Req(poReq, "OPDate"), "yyyy/MM/dd", Nothing),
                     Req(poReq, "POSID"), Req(poReq, "UserID"), lsAPID & "," & lsID) & ""
-                loPay(lsID) = lsAPID & "," & ldAmt.ToString("0") & "," & Req(poReq, "CheckNo") & "," & poAns("VCardLog_RNo")
+                loPay(lsID) = lsAPID & "," & ldAmt.ToString("0") & "," & Req(poReq, "CheckNo") & "," & poAns("VCardLog_RNo") & "," & lsPayer
                 SaveState("CTK.payments", loPay)
-                poAns("CTK_TxnID") = lsID
-                poAns("RMSG") = lsID & "," & ldAmt.ToString("0")
+            Case "QRYTXN"
+                If Not loPay.ContainsKey(lsR(0)) Then Refuse(poAns, "0001", "payment not found " & lsR(0)) : Exit Sub
+                lsM = Split(loPay(lsR(0)), ",")
+                Wallet(poAns, Field(lsM, 4))
+                poAns("CTK_TxnID") = lsR(0)
+                poAns("RMSG") = lsR(0) & "," & lsM(1)
+                poAns("VCardLog_RNo") = Field(lsM, 3)
 
             Case "GETPOINT", "ADDPOINT", "MIXTRANS"
                 lsVIP = If(lsAPID = "12CM", lsR(0), If(lsR.Length > 1, lsR(1), lsTK))
@@ -178,7 +202,8 @@ Public Module bmCTK
                 lsM = Member(loVIP, lsR(0), False)
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsR(0)) : Exit Sub
                 poAns("RMSG") = "TK" & HashOf(lsR(0)).ToString("x8") & ",SK" & HashOf("SK" & lsR(0)).ToString("x8")
-            Case "REFUNDTK"
+            Case "REFUNDTK", "REFUNDGIFT"
+                If lsType = "REFUNDGIFT" Then lsTK = lsR(0)
                 If lsAPID = "12CM" AndAlso lsR.Length > 2 Then
                     lsTK = ReadState("CTK.tickets").Keys.FirstOrDefault(Function(k) HashOf(k).ToString("x8") = lsR(2))
                 End If
@@ -203,9 +228,17 @@ Public Module bmCTK
 
             Case "VIPQUERY", "QUERYVIP", "CUSTDATA", "USERDATA"
                 lsVIP = If(lsR(0) <> "", lsR(0), lsTK)
+                If lsVIP = "" AndAlso lsType = "USERDATA" Then lsVIP = StateValue(ReadState("CTK.reader"), "CardNo", "")
+                If lsVIP = "" AndAlso lsType = "USERDATA" Then Refuse(poAns, "0001", "no card on the reader") : Exit Sub
                 lsM = Member(loVIP, lsVIP, False)
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
-                If lsAPID = "S123" Then
+                If lsType = "USERDATA" Then
+                    poAns("RMSG") = lsVIP
+                ElseIf lsAPID = "OCBS" Then
+                    poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & NumOf(Field(lsM, 3))
+                ElseIf lsAPID = "TAOD" Then
+                    poAns("RMSG") = lsVIP & "," & lsM(0) & "," & Field(lsM, 2) & "," & lsM(1)
+                ElseIf lsAPID = "S123" Then
                     poAns("RMSG") = "1," & lsVIP & "," & lsM(0) & "," & lsM(1)
                 ElseIf lsAPID = "12CM" Then
                     poAns("RMSG") = lsM(0) & "," & Field(lsM, 2) & "," & lsM(1) & "," & NumOf(Field(lsM, 3)) & "," & Field(lsM, 4)
@@ -221,7 +254,7 @@ Public Module bmCTK
                 lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
                 poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, 2) & ",UT" & HashOf(Req(poReq, "LINE_PayInfo")).ToString("x8")
             Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "ORDERSED",
-                 "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR", "CANCELTXN", "REFUNDGIFT"
+                 "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR", "CANCELTXN"
                 poAns("RMSG") = "1," & If(lsR(0) <> "", lsR(0), If(lsTK <> "", lsTK, Req(poReq, "CheckNo")))
 
             Case Else
@@ -246,6 +279,17 @@ Public Module bmCTK
                 End If
         End Select
     End Sub
+
+    ''' <summary>Answers, for a paying barcode, the wallet's card number (LINE_CardNo) and its invoice
+    ''' carrier (CarrierCode; OtherPay_RCarrierType 3J0002 and OtherPay_RCarrierCode) kept in CTK.wallets
+    ''' ("Barcode=CardNo,Carrier,Status"), blank where it holds none; its record.</summary>
+    Private Function Wallet(ByVal poAns As Dictionary(Of String, String), ByVal psBarcode As String) As String()
+        Dim lsW() As String = (StateValue(ReadState("CTK.wallets"), psBarcode, "") & ",,").Split(","c)
+        poAns("LINE_CardNo") = lsW(0)
+        poAns("CarrierCode") = lsW(1)
+        If lsW(1) <> "" Then poAns("OtherPay_RCarrierType") = "3J0002" : poAns("OtherPay_RCarrierCode") = lsW(1)
+        Return lsW
+    End Function
 
     ''' <summary>A member's record ("Name,Points,..."), found by its number or its mobile (psVIP is then
     ''' set to its number); a new one when pbAdd.</summary>
