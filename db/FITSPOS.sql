@@ -702,6 +702,65 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Remark) VALUES
  (988, 1, 'TQ81', 'HIQ折抵券100元', '', '', -100, 'HIQ折抵券100元/100');
 
+-- The services that cmdPayItem_Click and cmdMenuItem_Click run by item name or CtrlFlag: more pay
+-- items (TH points; 健康幣 (DRADAVEX coins); 墨攻 voucher sale and balance vouchers; OCBS stored value
+-- and point coupons (TKAPID OCBS); 點數抵扣 on the stored-value machine (SVCTYPE); CtrlFlag TR (a
+-- ticket, keeping the pressed item), QQ (quantity asked again), P+ (member points added), DI (the
+-- discount dialog); 員工點 (CustApp LANRAREL: the user's password)), on the pay panel's next page.
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, CtrlFlag, Price1) VALUES
+ (901, 15, 'P015', 'TH點數抵扣',         '',     0),
+ (901, 16, 'P016', '健康幣抵扣',         '',     0),
+ (901, 17, 'P017', '健康幣沖正',         '',     0),
+ (901, 18, 'P018', '墨攻禮券銷售',       '',     0),
+ (901, 19, 'P019', '墨攻餘額券補登',     '',     0),
+ (901, 20, 'P020', '墨攻餘額券補登[開]', '',     0),
+ (901, 21, 'P021', 'OCBS儲值折抵',       '',     0),
+ (901, 22, 'P022', 'OCBS儲值累點',       '',     0),
+ (901, 23, 'P023', 'OCBS點數抵扣',       '',     -100),
+ (901, 24, 'P024', '點數抵扣',           '',     0),
+ (901, 25, 'P025', '合作票券',           'TR',   -100),
+ (901, 26, 'P026', '折價券',             'QQ',   -50),
+ (901, 27, 'P027', '會員集點',           'P+10', 0),
+ (901, 28, 'P028', '折扣券',             'DI90', 0),
+ (901, 29, 'P029', '員工點',             '',     -1);
+-- Menu items of the coupons and vouchers: DRADAVEX coupon sale reversal, 墨攻TK tickets (ZALTEZA),
+-- member number clear and card, several coupons redeemed at once (the type 988 row whose Remark
+-- starts with the coupon's name), 墨攻 voucher voids, DALDATO voucher sales (APICTK), BHQ ticket
+-- sale and use voids.
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
+ (118, 5,  'TQ05', '銷售票券沖正',               '', '', 0, 0, 0),
+ (118, 6,  'TQ06', '墨攻TK票券核銷',             '', '', 0, 0, 0),
+ (118, 7,  'TQ07', '取消墨攻TK票券核銷',         '', '', 0, 0, 0),
+ (118, 8,  'TQ08', 'HIQ清除會員號碼',            '', '', 0, 0, 0),
+ (118, 9,  'TQ09', 'HIQ我的會員卡',              '', '', 0, 0, 0),
+ (118, 10, 'TQ10', 'HIQ厚道消費抵用券多張核銷',  '', '', 0, 0, 0),
+ (118, 11, 'TQ11', '墨攻銷售取消',               '', '', 0, 0, 0),
+ (118, 12, 'TQ12', '取消墨攻抵扣',               '', '', 0, 0, 0),
+ (118, 13, 'TQ13', '取消墨攻餘額券補登',         '', '', 0, 0, 0),
+ (118, 14, 'TQ14', '路易莎禮券銷售(單張)',       '', '', 0, 0, 0),
+ (118, 15, 'TQ15', '青焰禮券銷售(單張)',         '', '', 0, 0, 0),
+ (118, 16, 'TQ16', '取消銷售票券',               '', '', 0, 0, 0),
+ (118, 17, 'TQ17', '取消使用票券',               '', '', 0, 0, 0);
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Remark) VALUES
+ (988, 2, 'TQ82', '厚道消費抵用券面額500元', '', '', -500, '厚道消費抵用券面額500元/500');
+-- DRADAVEX coupon sales (CustApp DRADAVEX; the 墨攻 ones are also the change a checkout gives when
+-- vouchers pay more than the bill): the Remark's part before "/" is the code the coupon service sells (the CTK stand-in's CTK.coupons names its coupon and face value).
+INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
+ (119, '票券銷售', '', '', '', '');
+INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Remark) VALUES
+ (119, 1, 'TB01', '厚道消費抵用券(500面額)10張',   '', '', 5000, 'HD500/厚道消費抵用券面額500元'),
+ (119, 2, 'TB02', '褐藻生活館商品抵用券面額500元', '', '', 500,  'HZ500/褐藻生活館商品抵用券面額500元'),
+ (119, 3, 'TB03', 'Hi-Q健康禮物券面額500元',       '', '', 500,  'HG500/Hi-Q健康禮物券面額500元'),
+ (119, 4, 'TB04', '墨攻票券抵用券面額100元',       '', '', 100,  'MG100/墨攻票券抵用券面額100元'),
+ (119, 5, 'TB05', '墨攻票券抵用券面額50元',        '', '', 50,   'MG50/墨攻票券抵用券面額50元'),
+ (119, 6, 'TB06', '墨攻票券抵用券面額10元',        '', '', 10,   'MG10/墨攻票券抵用券面額10元'),
+ (119, 7, 'TB07', '墨攻票券抵用券面額1元',         '', '', 1,    'MG1/墨攻票券抵用券面額1元');
+-- TH點數抵扣: the share of each kitchen port's amount that points may pay, in percent (ProgCode; Remark
+-- for a member number starting with 0); the stored-value card machine's folder.
+UPDATE xxCODE SET ProgCode = '10', Remark = '10' WHERE CodeType = 'KPType';
+INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
+ ('SVC_DIR', 'C:\SVC', 'folder of the stored-value card machine (SVCTYPE)');
+
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),
  (1,    2, '加辣',   ''),

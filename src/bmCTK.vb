@@ -20,8 +20,8 @@ Imports System.Text
 '''    then renamed, so that it appears complete). Keys read back: CTK_RCode (required; "0000" =
 '''    success), RMSG (the reply data, usually comma-separated), ErrorMsg, CTK_TxnID, CTK_RData,
 '''    LINE_CardNo, LINE_PayInfo, JKOS_PayInfo, OtherPay_PayInfo, OtherPay_RCarrierCode,
-'''    OtherPay_RCarrierType, CarrierCode, VCardLog_RNo, TKNo, TKPrice, StoreNo. Keys not in the
-'''    answer keep their value.
+'''    OtherPay_RCarrierType, CarrierCode, VCardLog_RNo, TKNo, TKAPID (a ticket's issuer), TKPrice,
+'''    StoreNo. Keys not in the answer keep their value.
 ''' 4. ProcCTK waits up to CALL_TIME_OUT seconds (0 = 60) for OUT.txt with a CTK_RCode line, then
 '''    returns True for CTK_RCode 0000. Otherwise ErrorMsg holds the reason and it returns False.
 ''' </summary>
@@ -175,6 +175,7 @@ L1:
         If poAns.TryGetValue("CarrierCode", lsValue) Then puData.CarrierCode = lsValue
         If poAns.TryGetValue("VCardLog_RNo", lsValue) Then puData.VCardLog_RNo = lsValue
         If poAns.TryGetValue("TKNo", lsValue) Then puData.TKNo = lsValue
+        If poAns.TryGetValue("TKAPID", lsValue) Then puData.TKAPID = lsValue
         If poAns.TryGetValue("TKPrice", lsValue) Then puData.TKPrice = CDec(ValFS(lsValue))
         If poAns.TryGetValue("StoreNo", lsValue) Then puData.StoreNo = lsValue
     End Sub

@@ -243,6 +243,16 @@ Friend Module Harness
         Return lvForm
     End Function
 
+    ''' <summary>Clicks the pay item psName of the checkout panel, turning its pages (下一頁) to it.</summary>
+    Public Sub PayItem(ByVal pvForm As fmAP03, ByVal psName As String)
+        For liPage = 1 To 4
+            Dim lvButton = FindButton(pvForm.pnlPayItem, psName)
+            If lvButton IsNot Nothing AndAlso lvButton.Visible Then Exit For
+            ClickButton(pvForm.pnlPayItem, "下一頁")
+        Next
+        ClickButton(pvForm.pnlPayItem, psName)
+    End Sub
+
     ''' <summary>Splits a bill of 330 on the checkout panel: 130 on pvPart, 200 on pvRest (which first takes
     ''' the whole bill, as a pay button does while nothing is paid).</summary>
     Public Sub SplitTender(ByVal pvRest As Button, ByVal pvPart As Button)

@@ -113,7 +113,7 @@ Public Module bmCTK
         Dim loVIP As Dictionary(Of String, String) = ReadState("CTK.members")
         Dim lsID As String, lsVIP As String, ldPts As Decimal, lsM() As String, lsPayer As String
 
-        Select Case lsType
+        Select Case If(lsType = "VOID" AndAlso (lsAPID = "ZALTEZA" OrElse lsAPID = "TH"), lsAPID & "/VOID", lsType)
             Case "PAYMENT", "ORDERPAY"
                 If ldAmt <= 0 Then Refuse(poAns, "0001", "amount must be above 0") : Exit Sub
                 lsPayer = If(lsTK <> "", lsTK, Field(Split(Req(poReq, "OtherPay_PayInfo"), ","), 3))    ' the paying barcode
@@ -143,7 +143,7 @@ Public Module bmCTK
             Case "GETPOINT", "ADDPOINT", "MIXTRANS"
                 lsVIP = If(lsAPID = "12CM", lsR(0), If(lsR.Length > 1, lsR(1), lsTK))
                 If lsVIP = "" Then Refuse(poAns, "0001", "no member") : Exit Sub
-                If lsR.Length > 2 OrElse lsAPID = "12CM" Then ldAmt = NumOf(lsR(If(lsAPID = "12CM", 1, 2)))
+                If lsR.Length > 2 OrElse lsAPID = "12CM" Then ldAmt = NumOf(lsR(If(lsAPID = "12CM", 1, If(lsR.Length > 3, 3, 2))))
                 ldPts = If(lsType = "MIXTRANS", 0, Math.Floor(ldAmt / 100))
                 lsM = Member(loVIP, lsVIP, True)
                 lsM(1) = (NumOf(lsM(1)) + ldPts).ToString("0")
@@ -159,7 +159,13 @@ Public Module bmCTK
 
             Case "CASHDIST", "REDEEM", "DEDUCTPT"
                 If lsType = "REDEEM" AndAlso lsAPID <> "OCBS" Then
-                    Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                    lsM = Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "used")
+                    If lsM Is Nothing Then Exit Sub
+                    poAns("CTK_TxnID") = "TX" & HashOf(poAns("TKNo") & "|" & Now.Ticks).ToString("x8")
+                    If Field(lsM, 4) = "OCBS" OrElse Field(lsM, 4) = "TF_M" Then
+                        lsVIP = Field(lsM, 5)
+                        poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & NumOf(Field(Member(loVIP, lsVIP, True), 1)) & "," & lsVIP & "," & lsVIP
+                    End If
                     Exit Sub
                 End If
                 If lsType = "CASHDIST" Then
@@ -181,11 +187,12 @@ Public Module bmCTK
                 End If
 
             Case "TKINFO", "QUERYTK"
-                Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "")
-                If lsAPID = "12CM" AndAlso Not poAns.ContainsKey("CTK_RCode") Then poAns("RMSG") = poAns("TKNo")
-                If lsAPID = "HIQT" AndAlso Not poAns.ContainsKey("CTK_RCode") Then
-                    lsM = Split(poAns("RMSG"), ",")
-                    poAns("RMSG") = lsM(4) & "," & lsM(2) & "," & lsM(1) & "," & lsM(1) & ","
+                lsID = If(lsAPID <> "HIQT", "", If(Field(lsR, 2) = "S", "sold", If(Field(lsR, 2) = "U", "used", "")))
+                lsM = Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), lsID)
+                If lsM Is Nothing Then Exit Sub
+                If lsAPID = "12CM" Then poAns("RMSG") = poAns("TKNo")
+                If lsAPID = "HIQT" Then
+                    poAns("RMSG") = lsM(3) & "," & lsM(1) & "," & poAns("TKNo") & "," & If(Field(lsM, 6) <> "", Field(lsM, 6), poAns("TKNo")) & "," & Field(lsM, 7)
                 End If
             Case "REDEEMTK", "TKREDEEM"
                 If lsAPID = "LNTK" AndAlso lsTKF.Length > 2 Then
@@ -202,12 +209,21 @@ Public Module bmCTK
                 lsM = Member(loVIP, lsR(0), False)
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsR(0)) : Exit Sub
                 poAns("RMSG") = "TK" & HashOf(lsR(0)).ToString("x8") & ",SK" & HashOf("SK" & lsR(0)).ToString("x8")
-            Case "REFUNDTK", "REFUNDGIFT"
+            Case "REFUNDTK", "REFUNDGIFT", "VOIDTK", "ZALTEZA/VOID"
                 If lsType = "REFUNDGIFT" Then lsTK = lsR(0)
                 If lsAPID = "12CM" AndAlso lsR.Length > 2 Then
                     lsTK = ReadState("CTK.tickets").Keys.FirstOrDefault(Function(k) HashOf(k).ToString("x8") = lsR(2))
                 End If
                 Ticket(poReq, poAns, If(lsTK <> "", lsTK, lsR(0)), "back")
+            Case "DEDUCT", "TH/VOID"
+                lsVIP = lsTK
+                lsM = Member(loVIP, lsVIP, False)
+                If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsTK) : Exit Sub
+                ldPts = If(lsType = "DEDUCT", -Math.Min(ldAmt, NumOf(lsM(1))), ldAmt)
+                lsM(1) = (NumOf(lsM(1)) + ldPts).ToString("0")
+                loVIP(lsVIP) = String.Join(",", lsM)
+                SaveState("CTK.members", loVIP)
+                poAns("RMSG") = If(lsType = "DEDUCT", (-ldPts).ToString("0"), "1") & "," & lsM(1)
             Case "USEGIFT", "禮券核銷"
                 Ticket(poReq, poAns, If(lsType = "USEGIFT" AndAlso Split(Req(poReq, "TKNo"), ",").Length > 2, Split(Req(poReq, "TKNo"), ",")(2), If(lsTK <> "", lsTK, lsR(0))), "used")
             Case "禮券銷售"
@@ -226,6 +242,55 @@ Public Module bmCTK
                 If poAns.ContainsKey("CTK_RCode") Then Exit Sub
                 poAns("RMSG") = "1," & lsTK & "," & lsID & ",RD" & HashOf(lsID & "|" & Req(poReq, "LINE_PayInfo")).ToString("x8") & "," & Req(poReq, "Quantity")
 
+            Case "COUPSEND"
+                lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
+                Dim lsCat() As String = (StateValue(ReadState("CTK.coupons"), Field(lsM, 3), "") & ",").Split(","c)
+                If lsCat(0) = "" Then Refuse(poAns, "0001", "coupon not on sale " & Field(lsM, 3)) : Exit Sub
+                If NumOf(Field(lsM, 4)) < 1 Then Refuse(poAns, "0001", "quantity must be above 0") : Exit Sub
+                Dim loTK As Dictionary(Of String, String) = ReadState("CTK.tickets")
+                Dim loNew As New List(Of String)
+                lsID = "PR" & HashOf(Req(poReq, "LINE_PayInfo") & "|" & Now.Ticks).ToString("x8")
+                Do While loNew.Count < NumOf(Field(lsM, 4))
+                    lsVIP = "CP" & HashOf(lsID & "|" & loNew.Count).ToString("x8")
+                    If Not loTK.ContainsKey(lsVIP) Then loNew.Add(lsVIP) : loTK(lsVIP) = Field(lsM, 3) & "," & lsCat(1) & ",sold," & lsCat(0) & ",," & Field(lsM, 1)
+                Loop
+                SaveState("CTK.tickets", loTK)
+                poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, 2) & "," & loNew.Count & "," & lsID & "," & String.Join("|", loNew)
+            Case "COUPVOID", "COUPMULT"
+                lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
+                lsR = Split(If(lsType = "COUPVOID", Field(lsM, 3), Req(poReq, "LINE_CardNo")), "|")
+                Dim loTK As Dictionary(Of String, String) = ReadState("CTK.tickets")
+                For Each lsCP As String In lsR
+                    Dim lsT() As String = (StateValue(loTK, lsCP, "") & ",,,").Split(","c)
+                    If lsT(2) <> "sold" Then Refuse(poAns, "0001", "coupon " & lsCP & " is " & If(lsT(2) = "", "unknown", lsT(2))) : Exit Sub
+                Next
+                For Each lsCP As String In lsR
+                    Ticket(poReq, poAns, lsCP, If(lsType = "COUPVOID", "unsold", "used"))
+                Next
+                If lsType = "COUPVOID" Then
+                    poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, 2) & ",CV" & HashOf(Req(poReq, "LINE_PayInfo")).ToString("x8") & "," & Field(lsM, 3)
+                Else
+                    poAns("RMSG") = "1," & lsTK & "," & String.Join("|", lsR.Select(Function(c) c & "@RD" & HashOf(c & "|" & Req(poReq, "LINE_PayInfo")).ToString("x8"))) &
+                        "," & String.Join("|", lsR) & "," & lsR.Length & "," & Field(lsM, 0) & "," & lsTK
+                End If
+            Case "COUPONQY"
+                lsVIP = lsTK
+                If Member(loVIP, lsVIP, False) Is Nothing Then Refuse(poAns, "0001", "member not found " & lsTK) : Exit Sub
+                poAns("RMSG") = "1," & lsVIP & ",-," & String.Join(",", ReadState("CTK.tickets").Where(
+                    Function(t) Field(t.Value.Split(","c), 2) = "sold" AndAlso Field(t.Value.Split(","c), 5) = lsVIP).Select(
+                    Function(t) Field(t.Value.Split(","c), 3) & "|normal|1|" & t.Key & "|||" & t.Key & "|" & t.Value.Split(","c)(0) & "@" & Field(t.Value.Split(","c), 1)))
+            Case "POINTRED", "POINTADD"
+                lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
+                lsVIP = Field(lsM, 1)
+                Dim lsVM() As String = Member(loVIP, lsVIP, False)
+                If lsVM Is Nothing Then Refuse(poAns, "0001", "member not found " & Field(lsM, 1)) : Exit Sub
+                ldPts = If(lsType = "POINTRED", -NumOf(Field(lsM, 7)), Math.Abs(NumOf(Field(lsM, 4))))
+                If NumOf(lsVM(1)) + ldPts < 0 Then Refuse(poAns, "0001", "points not enough: " & lsVM(1)) : Exit Sub
+                lsVM(1) = (NumOf(lsVM(1)) + ldPts).ToString("0")
+                loVIP(lsVIP) = String.Join(",", lsVM)
+                SaveState("CTK.members", loVIP)
+                poAns("RMSG") = "1," & lsVIP & "," & Field(lsM, 2) & ",PT" & HashOf(Req(poReq, "LINE_PayInfo") & "|" & Now.Ticks).ToString("x8")
+
             Case "VIPQUERY", "QUERYVIP", "CUSTDATA", "USERDATA"
                 lsVIP = If(lsR(0) <> "", lsR(0), lsTK)
                 If lsVIP = "" AndAlso lsType = "USERDATA" Then lsVIP = StateValue(ReadState("CTK.reader"), "CardNo", "")
@@ -236,6 +301,8 @@ Public Module bmCTK
                     poAns("RMSG") = lsVIP
                 ElseIf lsAPID = "OCBS" Then
                     poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & NumOf(Field(lsM, 3))
+                ElseIf lsAPID = "TH" Then
+                    poAns("RMSG") = lsVIP & "," & lsM(0) & "," & lsM(1)
                 ElseIf lsAPID = "TAOD" Then
                     poAns("RMSG") = lsVIP & "," & lsM(0) & "," & Field(lsM, 2) & "," & lsM(1)
                 ElseIf lsAPID = "S123" Then
@@ -250,10 +317,11 @@ Public Module bmCTK
                     poAns("RMSG") = lsM(0) & "," & lsM(1) & "," & lsVIP
                 End If
 
-            Case "UPLOADTX"
+            Case "UPLOADTX", "UPLOADCA"
                 lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
-                poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, 2) & ",UT" & HashOf(Req(poReq, "LINE_PayInfo")).ToString("x8")
-            Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "UPLOADCA", "ORDERSED",
+                poAns("RMSG") = "1," & Field(lsM, 1) & "," & Field(lsM, If(lsType = "UPLOADCA", 4, 2)) & If(lsType = "UPLOADCA", ",UC", ",UT") &
+                    HashOf(Req(poReq, "LINE_PayInfo")).ToString("x8")
+            Case "SENDCHECK", "SENDDETAIL", "SENDDATA", "ADDTRANS", "ORDERSED",
                  "ACCEPTOR", "REJECTOR", "CANCELOR", "FINISHOR", "CANCELTXN"
                 poAns("RMSG") = "1," & If(lsR(0) <> "", lsR(0), If(lsTK <> "", lsTK, Req(poReq, "CheckNo")))
 
@@ -329,17 +397,19 @@ Public Module bmCTK
         End Using
     End Function
 
-    ''' <summary>Looks a ticket up and, for psNew "used"/"sold", changes its status.</summary>
-    Private Sub Ticket(ByVal poReq As Dictionary(Of String, String), ByVal poAns As Dictionary(Of String, String), ByVal psTK As String, ByVal psNew As String)
+    ''' <summary>Looks a ticket up and, for psNew "used"/"sold"/"unsold", changes its status ("back": a
+    ''' used one sold again); its record, Nothing when refused.</summary>
+    Private Function Ticket(ByVal poReq As Dictionary(Of String, String), ByVal poAns As Dictionary(Of String, String), ByVal psTK As String, ByVal psNew As String) As String()
         Dim loTK As Dictionary(Of String, String) = ReadState("CTK.tickets")
         Dim lsT() As String
-        If psTK = "" OrElse Not loTK.ContainsKey(psTK) Then Refuse(poAns, "0001", "ticket not found " & psTK) : Exit Sub
-        lsT = (loTK(psTK) & ",,,").Split(","c).Take(4).ToArray
+        If psTK = "" OrElse Not loTK.ContainsKey(psTK) Then Refuse(poAns, "0001", "ticket not found " & psTK) : Return Nothing
+        lsT = loTK(psTK).Split(","c)
+        If lsT.Length < 4 Then ReDim Preserve lsT(3)
         If psNew = "back" Then
-            If lsT(2) <> "used" Then Refuse(poAns, "0001", "ticket " & psTK & " is not used") : Exit Sub
+            If lsT(2) <> "used" Then Refuse(poAns, "0001", "ticket " & psTK & " is not used") : Return Nothing
             psNew = "sold"
-        ElseIf lsT(2) = "used" OrElse (psNew = "sold" AndAlso lsT(2) = "sold") OrElse (psNew = "used" AndAlso lsT(2) = "unsold") Then
-            Refuse(poAns, "0001", "ticket " & psTK & " is " & lsT(2)) : Exit Sub
+        ElseIf lsT(2) = "used" OrElse lsT(2) = psNew OrElse (psNew = "used" AndAlso lsT(2) = "unsold") Then
+            Refuse(poAns, "0001", "ticket " & psTK & " is " & lsT(2)) : Return Nothing
         End If
         If psNew <> "" Then
             lsT(2) = psNew
@@ -349,6 +419,8 @@ Public Module bmCTK
         ' No TKPrice: the POS reads one as "ticket expired, redeem at this price" (ProcItem_TK).
         poAns("TKNo") = psTK
         poAns("RMSG") = lsT(0) & "," & psTK & "," & lsT(1) & "," & lsT(2) & "," & lsT(3)
-    End Sub
+        If Field(lsT, 4) <> "" Then poAns("TKAPID") = lsT(4)
+        Return lsT
+    End Function
 
 End Module

@@ -9,7 +9,8 @@ Option Explicit On
 ' The card on the reader is the first line of SVC.cards beside it ("CardNo=Balance,Points").
 ' 01 query; 61 top-up; 81 stored-value deduction (51 when the balance is short); 82 its reversal
 ' (the amount back); 71 / 72 point deduction / exchange (51 when short); 86 accrual of 1 point
-' per 100; 85 its reversal. BalPoint is the balance (points for 71/72/85/86); ROC is computed from
+' per 100; 85 its reversal. The ROC of each 81 / 86 is kept with its amount in SVC.rocs
+' ("ROC=Amount"): an 82 / 85 that names it reverses that amount, once. BalPoint is the balance (points for 71/72/85/86); ROC is computed from
 ' the card, type, amount and time. Every answer is logged in SVC.log.
 Public Module bmSVC
 
@@ -29,6 +30,8 @@ Public Module bmSVC
         Dim lsV() As String = (StateValue(loCards, lsCard, "0,0") & ",0").Split(","c)
         Dim ldBal As Decimal = NumOf(lsV(0)), ldPts As Decimal = NumOf(lsV(1))
         Dim ldAmt As Decimal = NumOf(lsF(2))
+        Dim loROCs As Dictionary(Of String, String) = ReadState("SVC.rocs")
+        If (lsF(0) = "82" OrElse lsF(0) = "85") AndAlso loROCs.ContainsKey(lsF(5)) Then ldAmt = NumOf(loROCs(lsF(5))) : loROCs.Remove(lsF(5))
         Dim lsCode As String = "00", lsMsg As String = "OK"
         Dim lbPoint As Boolean = False
         Select Case lsF(0)
@@ -48,6 +51,8 @@ Public Module bmSVC
             lsMsg = If(lsCode = "51", "餘額不足", If(lsCode = "14", "無卡片", "交易類別錯誤"))
         End If
         Dim lsROC As String = (HashOf(lsCard & "|" & lsF(0) & "|" & ldAmt & "|" & Now.Ticks) Mod 1000000000000UL).ToString("000000000000")
+        If lsCode = "00" AndAlso (lsF(0) = "81" OrElse lsF(0) = "86") Then loROCs(lsROC) = ldAmt.ToString("0")
+        If lsCode = "00" Then SaveState("SVC.rocs", loROCs)
         Dim lsOut As String = lsCode & "|" & lsCard & "|" & If(lbPoint, ldPts, ldBal).ToString("0") & "|" & lsROC & "|" & lsMsg
         WriteAnswer(Here("SVC_OUT.txt"), lsOut & vbCrLf)
         WriteLog("SVC.log", String.Join("|", lsF.Take(8)) & " => " & lsOut)

@@ -16,6 +16,8 @@ put() { mkdir -p "$(dirname "$1")"; cp "$EXE" "$1"; }
 put "$ROOT/C/CTK/CTK.exe"
 # CTK logs its payments in the POS database named there
 [ -f "$APP/AP03.exe.config" ] && cp "$APP/AP03.exe.config" "$ROOT/C/CTK/"
+# the coupons that the coupon service sells (COUPSEND): code=name,face value
+[ -f "$ROOT/C/CTK/CTK.coupons" ] || cp "$(dirname "$0")/CTK.coupons" "$ROOT/C/CTK/"
 put "$ROOT/C/APICTK/APICTK.EXE"
 put "$ROOT/D/UDongle2/ICERAPI.exe"
 mkdir -p "$ROOT/D/UDongle2/ICERData" "$ROOT/C/BKClient"
