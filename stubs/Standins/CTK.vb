@@ -24,7 +24,8 @@ Option Explicit On
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
 '                                CTK_Request): RMSG "TxnID,-Amount"; its card log row is marked
 '                                reversed (POSID 已沖正)
-'   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount": 1 point per 100 (MIXTRANS 0)
+'   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount" (four fields: the amount is field 3):
+'                                1 point per 100 (MIXTRANS 0)
 '                                added to the member: RMSG "Added,Total"; 12CM ADDPOINT request
 '                                "Mobile,Amount,Desc,Items": RMSG "Added,Ref", the accrual kept in
 '                                CTK.payments ("Ref=12CM,Points,VIPNo") so that a VOIDTXN of Ref
@@ -33,21 +34,39 @@ Option Explicit On
 '                                (one point pays 1)
 '   GETTOKEN (TAOD)              member (CTK_Request): RMSG "Token,SecretKey" made from its number
 '   REDEEM (OCBS) / DEDUCTPT     request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
-'   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / TKINFO / USEGIFT / QUERYTK / 禮券銷售 / 禮券核銷
-'                                a ticket (TKNo or the first field of CTK_Request): RMSG
-'                                "ItemCode,TKNo,Price,Status,Name"; REDEEM*, USEGIFT, 禮券核銷 mark
-'                                it used, REFUNDTK takes the use back (12CM: the remark
+'   DEDUCT / VOID (TH)           member TKNo: DEDUCT takes the smaller of TxnAmt and its points: RMSG
+'                                "Deducted,Balance"; VOID gives TxnAmt back: RMSG "1,Balance"
+'   REDEEM / REDEEMTK / TKREDEEM / REFUNDTK / VOIDTK / VOID (ZALTEZA) / TKINFO / USEGIFT / QUERYTK /
+'   禮券銷售 / 禮券核銷            a ticket (TKNo or the first field of CTK_Request): RMSG
+'                                "ItemCode,TKNo,Price,Status,Name", TKAPID its issuer where its record
+'                                names one; REDEEM*, USEGIFT, 禮券核銷 mark it used (REDEEM answers a
+'                                CTK_TxnID; an OCBS / TF_M ticket: RMSG "ItemCode,Price,Points,
+'                                Member,Member", the points its member has), REFUNDTK, VOIDTK and
+'                                ZALTEZA VOID take the use back (12CM: the remark
 '                                "VIPNo,POSID,Hash,Amount", the ticket whose hash it is; TAOD REFUNDGIFT:
 '                                the coupon CTK_Request), 禮券銷售 marks it sold;
 '                                LNTK TKNo "OPDate,TxnNo,Code,Qty,RefTxnNo": the ticket is Code, and
 '                                a RefTxnNo (the redemption's TxnNo) takes its use back; 12CM
 '                                QUERYTK answers the ticket's batch (its number) and REDEEMTK of
-'                                the batch "ItemCode@Hash@POSID@Price"; HIQT QUERYTK answers
-'                                "Name,Price,TKNo,TKNo,UseFlag" (a voucher of its own type, unused)
+'                                the batch "ItemCode@Hash@POSID@Price"; HIQT QUERYTK (request
+'                                "TKNo,0,S|U") sells (S) or uses (U) the voucher and answers
+'                                "Name,Price,TKNo,Kind,Open" (Kind: the record's, else TKNo)
 '   COUPSGQY / COUPREDM (DRADAVEX2)  member TKNo, coupon LINE_CardNo (a ticket): COUPSGQY RMSG
 '                                "1,VIPNo,Coupon,Name|n|n" (n = 1 unused, 0 used); COUPREDM marks it
 '                                used (JKOS_PayInfo "cancel": takes the use back): RMSG
 '                                "1,VIPNo,Coupon,Ref,Quantity", Ref made from the coupon and LINE_PayInfo
+'   COUPSEND (DRADAVEX2)         LINE_PayInfo "C,VIPNo,TxnID,Code,Qty": Qty new coupons of the code
+'                                (its name and face value in CTK.coupons, "Code=Name,Price") for the
+'                                member: RMSG "1,VIPNo,TxnID,Qty,PurchaseRef,c1|...|cQty"
+'   COUPVOID / COUPMULT          COUPVOID takes sold coupons back (LINE_PayInfo "C,VIPNo,TxnID,c1|..."):
+'                                RMSG "1,VIPNo,TxnID,Ref,c1|..."; COUPMULT uses the coupons of
+'                                LINE_CardNo "c1|...": RMSG "1,VIPNo,c1@R1|...,c1|...,n,OPTime,VIPNo";
+'                                all refused when one is unknown or not sold and unused
+'   COUPONQY                     the member TKNo's unused coupons, one page: RMSG "1,VIPNo,-,rec,..."
+'                                (rec "Name|normal|1|Coupon|||Coupon|ItemCode@Price"; none: "1,VIPNo,-,")
+'   POINTRED / POINTADD          the member of LINE_PayInfo field 1 gives (field 7; refused when
+'                                short) or gets back (field 4) points: RMSG "1,VIPNo,TxnID,Ref", TxnID
+'                                field 2 of the request
 '   VIPQUERY / QUERYVIP / CUSTDATA / USERDATA  member (first field of CTK_Request or TKNo; its
 '                                number or mobile; USERDATA with neither: the card on the reader,
 '                                CTK.reader "CardNo=VIPNo", refused when none: RMSG "VIPNo"): RMSG
@@ -57,15 +76,17 @@ Option Explicit On
 '                                DRADAVEX2 "CardType,Status,Mobile,VIPNo,Number asked,Birthday,Name,
 '                                Tier,Next tier,Threshold,PointType,Points,Amount,Tags", the tiers
 '                                named from their codes C01 海鑽, C02 水鑽, C03 鑽石, C04 白金)
-'   UPLOADTX (DRADAVEX2)         the member's sale (LINE_PayInfo ",VIPNo,CheckNo,..."): RMSG
-'                                "1,VIPNo,CheckNo,Ref", Ref made from the upload
-'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / UPLOADCA / ORDERSED, the order
+'   UPLOADTX / UPLOADCA          the member's sale (LINE_PayInfo ",VIPNo,CheckNo,...") or its void
+'                                (",VIPNo,ID,cancel,CheckNo,..."): RMSG "1,VIPNo,CheckNo,Ref", Ref made
+'                                from the upload
+'   SENDCHECK / SENDDETAIL / SENDDATA / ADDTRANS / ORDERSED, the order
 '   status calls ACCEPTOR / REJECTOR / CANCELOR / FINISHOR and
 '   the member reversal CANCELTXN (TAOD)  recorded in CTK.log: RMSG
 '                                "1,<first field of CTK_Request or TKNo>"
 ' Members are kept in CTK.members ("VIPNo=Name,Points[,CardType,Amount,Status,Mobile,Birthday,
 ' NextTier,Threshold,PointType,Tags]"; a member is enrolled by its first points), tickets in
-' CTK.tickets ("TKNo=ItemCode,Price,Status,Name", the issuer's list: a ticket not in it is unknown). Every request is logged in CTK.log.
+' CTK.tickets ("TKNo=ItemCode,Price,Status,Name[,Issuer,Member,Kind,Open]", Status unsold, sold or used;
+' the issuer's list: a ticket not in it is unknown). Every request is logged in CTK.log.
 Public Module bmCTK
 
     Public Function Run(ByVal psArgs() As String) As Integer
