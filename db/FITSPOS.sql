@@ -745,10 +745,11 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (988, 2, 'TQ82', '厚道消費抵用券面額500元', '', '', -500, '厚道消費抵用券面額500元/500');
 -- DRADAVEX coupon sales (CustApp DRADAVEX; the 墨攻 ones are also the change a checkout gives when
 -- vouchers pay more than the bill): the Remark's part before "/" is the code the coupon service sells (the CTK stand-in's CTK.coupons names its coupon and face value).
+-- The ten-coupon item is priced as one coupon: its sale adds a line of Price1 for each coupon.
 INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
  (119, '票券銷售', '', '', '', '');
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Remark) VALUES
- (119, 1, 'TB01', '厚道消費抵用券(500面額)10張',   '', '', 5000, 'HD500/厚道消費抵用券面額500元'),
+ (119, 1, 'TB01', '厚道消費抵用券(500面額)10張',   '', '', 500,  'HD500/厚道消費抵用券面額500元'),
  (119, 2, 'TB02', '褐藻生活館商品抵用券面額500元', '', '', 500,  'HZ500/褐藻生活館商品抵用券面額500元'),
  (119, 3, 'TB03', 'Hi-Q健康禮物券面額500元',       '', '', 500,  'HG500/Hi-Q健康禮物券面額500元'),
  (119, 4, 'TB04', '墨攻票券抵用券面額100元',       '', '', 100,  'MG100/墨攻票券抵用券面額100元'),
