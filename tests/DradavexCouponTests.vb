@@ -8,7 +8,6 @@ Public Class DradavexCouponTests
     Private Const TABLE As String = "G26C"
     Private ReadOnly msCustApp As String = gvCustApp
     Private ReadOnly msCustCheckType As String = gvCustCheckType
-    Private ReadOnly msTableService As String = gsTableService
     Private msMobile As String
 
     Public Sub New()
@@ -22,7 +21,6 @@ Public Class DradavexCouponTests
         Harness.Forms.fmAP03.Dispose()
         gvCustApp = msCustApp
         gvCustCheckType = msCustCheckType
-        gsTableService = msTableService
     End Sub
 
     ' A member of the CTK stand-in of tier C01 (the member box reads no other), its mobile in msMobile.
@@ -31,27 +29,6 @@ Public Class DradavexCouponTests
         msMobile = "09" & (Now.Ticks Mod 100000000L).ToString("00000000")
         Harness.CTKMember(lsVIP, "林券券", 50, ",C01,12500,正常," & msMobile & ",1990/01/02,C02,20000,健康幣,")
         Return lsVIP
-    End Function
-
-    ' The order screen on a table of its own in table service, opened as the floor map opens it
-    ' (POSOrder, modal; hidden at once and shown again modeless here): lines are saved as added.
-    Private Function OpenTable() As fmAP03
-        gsTableService = "Y"
-        goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 126, '" & TABLE & "', 1)")
-        Harness.Undo("delete from ORDERI where TblName = '" & TABLE & "'")
-        Harness.Undo("delete from ORDERH where TblName = '" & TABLE & "'")
-        Harness.Undo("delete from TBLINFO where TblName = '" & TABLE & "'")
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Modal Then Return False
-                           f.Hide()
-                           Return True
-                       End Function)
-        lvForm.POSOrder("1", "126", TABLE, 0)
-        lvForm.Show()
-        Application.DoEvents()
-        Return lvForm
     End Function
 
     ' Queues the dialogs of a sale to the member on screen: the member box (its answer left with
@@ -106,7 +83,7 @@ Public Class DradavexCouponTests
     <Fact>
     Public Sub TenCouponSale()
         Dim lsVIP = Member()
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         lvForm.lblVipNo.Text = lsVIP
         Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
         SaleDialogs()
@@ -128,7 +105,7 @@ Public Class DradavexCouponTests
     <Fact>
     Public Sub TypedQuantitySale()
         Dim lsVIP = Member()
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         lvForm.lblVipNo.Text = lsVIP
         Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
         Harness.Reply(Of frmMsg)("確定", "票券的數量")
@@ -152,7 +129,7 @@ Public Class DradavexCouponTests
     <Fact>
     Public Sub SingleCouponSale()
         Dim lsVIP = Member()
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
         Harness.Reply(Of frmMsg)("確定", "請先輸入會員資料")
         Harness.Reply(Of fmHIQVIP)("確認", pvFill:=Sub(f) f.txtVIPNo.Text = msMobile)
@@ -171,7 +148,7 @@ Public Class DradavexCouponTests
     <Fact>
     Public Sub SoldCouponReversed()
         Dim lsVIP = Member()
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         lvForm.lblVipNo.Text = lsVIP
         Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
         SaleDialogs()
@@ -235,7 +212,7 @@ Public Class DradavexCouponTests
     <Fact>
     Public Sub SeveralCouponsRedeemed()
         Dim lsVIP = Member()
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         lvForm.lblVipNo.Text = lsVIP
         Harness.ClickButton(lvForm.pnlMenu, "票券")
         Harness.Reply(Of frmMsg)("確定", "將對會員 : ", Sub(f) Harness.TaskkillDone())
@@ -267,7 +244,7 @@ Public Class DradavexCouponTests
         Dim lsVIP = Member()
         Dim lsVoucher = Harness.NewKey("HQ"), lsAHQ = Harness.NewKey("AHQ")
         Harness.CTKTicket(lsVoucher, "P003,1000,sold,Hi-Q健康禮券")
-        Dim lvForm = OpenTable()
+        Dim lvForm = Harness.TableOrder(TABLE, "126")
         Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
         lvForm.cmdShowCheck.PerformClick()
         Harness.Answer(Function(f)

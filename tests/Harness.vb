@@ -235,6 +235,31 @@ Friend Module Harness
         Return lvForm
     End Function
 
+    ''' <summary>The order screen of a table of its own (its TBLINFO row made, its rows removed in Restore) in
+    ''' table service, opened as the floor map opens it (POSOrder, modal; hidden at once and shown again
+    ''' modeless): its lines are saved as they are added.</summary>
+    Public Function TableOrder(ByVal psTable As String, ByVal psTblNo As String) As fmAP03
+        Dim lsTS As String = gsTableService
+        mvUndo.Add(Sub() gsTableService = lsTS)
+        gsTableService = "Y"
+        For Each lsSQL In {"DELETE FROM ORDERI WHERE TblName = '#'", "DELETE FROM ORDERH WHERE TblName = '#'", "DELETE FROM TBLINFO WHERE TblName = '#'"}
+            goFC.Execute(lsSQL.Replace("#", psTable))
+            Undo(lsSQL.Replace("#", psTable))
+        Next
+        goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, SeqCount) VALUES (1, " & psTblNo & ", '" & psTable & "', 1)")
+        Forms.fmAP03.Dispose()
+        Dim lvForm = Forms.fmAP03
+        Answer(Function(f)
+                   If f IsNot lvForm OrElse Not f.Visible OrElse Not f.Modal Then Return False
+                   f.Hide()
+                   Return True
+               End Function)
+        lvForm.POSOrder("1", psTblNo, psTable, 1)
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
     ''' <summary>A fresh order screen with these items, on its checkout panel (結帳).</summary>
     Public Function Checkout(ParamArray psItems() As String) As fmAP03
         Dim lvForm = OrderScreen(psItems)

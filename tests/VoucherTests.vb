@@ -8,7 +8,6 @@ Public Class VoucherTests
     Implements IDisposable
 
     Private Const TABLE As String = "V211"
-    Private ReadOnly msTableService As String = gsTableService
 
     Public Sub New()
         Harness.Init()
@@ -18,7 +17,6 @@ Public Class VoucherTests
         Harness.Restore()
         Harness.Forms.fmAP03.Dispose()
         Harness.Forms.fmTblInfo.Dispose()
-        gsTableService = msTableService
     End Sub
 
     ' Name|Amt|note of the grid's last line; with pbServType: |ServType (T00N / T00Y, which table
@@ -28,25 +26,9 @@ Public Class VoucherTests
         Return pvForm.fgTmp(liRow, 1) & "|" & ValFS(pvForm.fgTmp(liRow, 4) & "") & "|" & pvForm.fgTmp(liRow, 10) & If(pbServType, "|" & pvForm.fgTmp(liRow, 22), "")
     End Function
 
-    ' Table service: the order screen of table V211 opened as the floor map opens it (POSOrder, modal;
-    ' hidden at once and shown again modeless) with 牛肉麵, on its checkout panel; emptied in Restore.
+    ' The order screen of table V211 in table service with 牛肉麵, on its checkout panel.
     Private Function OpenTable() As fmAP03
-        gsTableService = "Y"
-        For Each lsSQL In {"DELETE FROM ORDERI WHERE TblName = '#'", "DELETE FROM ORDERH WHERE TblName = '#'", "DELETE FROM TBLINFO WHERE TblName = '#'"}
-            goFC.Execute(lsSQL.Replace("#", TABLE))
-            Harness.Undo(lsSQL.Replace("#", TABLE))
-        Next
-        goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, SeqCount) VALUES (1, 96, '" & TABLE & "', 1)")
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        Harness.Answer(Function(f)
-                           If f IsNot lvForm OrElse Not f.Visible OrElse Not f.Modal Then Return False
-                           f.Hide()
-                           Return True
-                       End Function)
-        lvForm.POSOrder("1", "96", TABLE, 1)
-        lvForm.Show()
-        Application.DoEvents()
+        Dim lvForm = Harness.TableOrder(TABLE, "96")
         Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
         lvForm.cmdShowCheck.PerformClick()
         Return lvForm
