@@ -1,7 +1,7 @@
 Imports Xunit
 
 ' With CustApp and CustCheckType DRADAVEX (HIQ): the member's health coins (健康幣), the void of a
-' member's bill, 墨攻TK tickets and the member menu items (the DRADAVEX issue, parts 4-7).
+' member's bill, 墨攻TK tickets and the member menu items: JOBS.md jobs 26, 39 and 45.
 Public Class DradavexMemberTests
     Implements IDisposable
 
@@ -62,7 +62,7 @@ Public Class DradavexMemberTests
         Return Harness.Scalar("select string_agg(TxnType || ':' || POSID, ',' order by RNo) from VCARDLOG where Remark = '" & psVIP & "' and TxnType <> '中介會員'") & ""
     End Function
 
-    ' Part 4, at a table (which saves each pay line): 健康幣抵扣 refuses 50 coins of a member's 40, takes 30
+    ' Job 26, at a table (which saves each pay line): 健康幣抵扣 refuses 50 coins of a member's 40, takes 30
     ' (POINTRED) at -30; 健康幣沖正 gives them back (POINTADD), marks the log row and zeroes the line.
     <Fact>
     Public Sub CoinsRedeemedAndReversed()
@@ -109,7 +109,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Part 5: voiding a member's bill that sold a coupon and took 30 coins takes the coupon (COUPVOID) and
+    ' Job 39: voiding a member's bill that sold a coupon and took 30 coins takes the coupon (COUPVOID) and
     ' the coins (POINTADD) back and cancels the upload (UPLOADCA), each logged, the sale's rows 已沖正.
     <Fact>
     Public Sub MemberBillVoided()
@@ -149,7 +149,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Part 6: 墨攻TK票券核銷 refuses a used ticket with the service's message, redeems another (ZALTEZA
+    ' Job 45: 墨攻TK票券核銷 refuses a used ticket with the service's message, redeems another (ZALTEZA
     ' REDEEM) and logs it 墨攻票券核銷 with the service's transaction (CTK_TxnID) as RefCheckNo.
     <Fact>
     Public Sub ZaltezaTicketRedeemed()
@@ -169,7 +169,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Part 6: 取消墨攻TK票券核銷 takes a redeemed ticket's use back (ZALTEZA VOID) and marks its log row 已沖正.
+    ' Job 45: 取消墨攻TK票券核銷 takes a redeemed ticket's use back (ZALTEZA VOID) and marks its log row 已沖正.
     <Fact>
     Public Sub ZaltezaRedemptionCancelled()
         Dim lsTK = Harness.NewKey("ZT")
@@ -184,7 +184,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Part 7: HIQ清除會員號碼 on a member's order opened again clears the member number and its mark on
+    ' Job 45: HIQ清除會員號碼 on a member's order opened again clears the member number and its mark on
     ' the order (ORDERH Remark CN:).
     <Fact>
     Public Sub MemberNumberCleared()
@@ -201,7 +201,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Part 7: HIQ我的會員卡 makes the member card of the app's scanned QR code (its 12th quoted string)
+    ' Job 45: HIQ我的會員卡 makes the member card of the app's scanned QR code (its 12th quoted string)
     ' the bill's member.
     <Fact>
     Public Sub MemberCardScanned()
