@@ -297,9 +297,12 @@ Public Module bmCTK
             Case "COUPONQY"
                 lsVIP = lsTK
                 If Member(loVIP, lsVIP, False) Is Nothing Then Refuse(poAns, "0001", "member not found " & lsTK) : Exit Sub
-                poAns("RMSG") = "1," & lsVIP & ",-," & String.Join(",", ReadState("CTK.tickets").Where(
-                    Function(t) Field(t.Value.Split(","c), 2) = "sold" AndAlso Field(t.Value.Split(","c), 5) = lsVIP).Select(
-                    Function(t) Field(t.Value.Split(","c), 3) & "|normal|1|" & t.Key & "|||" & t.Key & "|" & t.Value.Split(","c)(0) & "@" & Field(t.Value.Split(","c), 1)))
+                Dim loRecs As New List(Of String)
+                For Each loT As KeyValuePair(Of String, String) In ReadState("CTK.tickets")
+                    lsM = loT.Value.Split(","c)
+                    If Field(lsM, 2) = "sold" AndAlso Field(lsM, 5) = lsVIP Then loRecs.Add(Field(lsM, 3) & "|normal|1|" & loT.Key & "|||" & loT.Key & "|" & lsM(0) & "@" & Field(lsM, 1))
+                Next
+                poAns("RMSG") = "1," & lsVIP & ",-," & String.Join(",", loRecs)
             Case "POINTRED", "POINTADD"
                 lsM = Split(Req(poReq, "LINE_PayInfo"), ",")
                 lsVIP = Field(lsM, 1)
@@ -429,7 +432,7 @@ Public Module bmCTK
         If psNew = "back" Then
             If lsT(2) <> "used" Then Refuse(poAns, "0001", "ticket " & psTK & " is not used") : Return Nothing
             psNew = "sold"
-        ElseIf lsT(2) = "used" OrElse lsT(2) = psNew OrElse (psNew = "used" AndAlso lsT(2) = "unsold") Then
+        ElseIf lsT(2) = "used" OrElse (psNew <> "" AndAlso lsT(2) = psNew) OrElse (psNew = "used" AndAlso lsT(2) = "unsold") Then
             Refuse(poAns, "0001", "ticket " & psTK & " is " & lsT(2)) : Return Nothing
         End If
         If psNew <> "" Then
