@@ -12,22 +12,6 @@ Public Class ChargeTests
         Harness.Restore()
     End Sub
 
-    ' A fresh order screen on table psTable, opened as the floor map opens it (POSOrder, modal; hidden
-    ' at once and shown again modeless here).
-    Private Function OpenTable(ByVal psTable As String, ByVal psTblNo As String) As fmAP03
-        Harness.Forms.fmAP03.Dispose()
-        Dim lvForm = Harness.Forms.fmAP03
-        Harness.Answer(Function(f)
-                           If TypeOf f IsNot fmAP03 OrElse Not f.Visible OrElse Not f.Modal Then Return False
-                           f.Hide()
-                           Return True
-                       End Function)
-        lvForm.POSOrder("1", psTblNo, psTable, 0)
-        lvForm.Show()
-        Application.DoEvents()
-        Return lvForm
-    End Function
-
     ' Job 18: 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
     <Fact>
     Public Sub TotalDiscountLine()
@@ -101,7 +85,7 @@ Public Class ChargeTests
         goFC.Execute("DELETE FROM TBLINFO WHERE TblName = 'G9'")
         goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, RoomPrice) VALUES (1, 91, 'G9', 500)")
         Try
-            Dim lvForm = OpenTable("G9", "91")
+            Dim lvForm = Harness.TableScreen("G9", "91", 0)
             Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
             Harness.Click(Of frmSure)("是")
             lvForm.cmdShowCheck.PerformClick()
@@ -131,7 +115,7 @@ Public Class ChargeTests
                                CType(f, fmTelCust_T2).cmdOK.PerformClick()
                                Return True
                            End Function)
-            Dim lvForm = OpenTable("外送+", "23")
+            Dim lvForm = Harness.TableScreen("外送+", "23", 0)
             Assert.Contains("沒有找到相關函式庫", Harness.Forms.fmTelCust_T2.lblMsg.Text)
             Assert.Equal("0955666777", lvForm.lblVipNo.Text)
             Assert.Equal("林先生|0955666777", Harness.Scalar("SELECT CustName || '|' || Mobile FROM CUST WHERE CustNo = '0955666777'"))

@@ -7,7 +7,6 @@ Public Class DradavexMemberTests
 
     Private ReadOnly msCustApp As String = gvCustApp
     Private ReadOnly msCustCheckType As String = gvCustCheckType
-    Private ReadOnly msTableService As String = gsTableService
 
     Public Sub New()
         Harness.Init()
@@ -20,7 +19,6 @@ Public Class DradavexMemberTests
         Harness.Forms.fmAP03.Dispose()
         gvCustApp = msCustApp
         gvCustCheckType = msCustCheckType
-        gsTableService = msTableService
     End Sub
 
     ' A C01 member of the CTK stand-in whose points are its coins; its number.
@@ -67,38 +65,25 @@ Public Class DradavexMemberTests
     <Fact>
     Public Sub CoinsRedeemedAndReversed()
         Dim lsVIP = Member(40)
-        goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 93, 'HC1', 1)")
-        Harness.Undo("delete from TBLINFO where TblName = 'HC1'")
-        Harness.Undo("delete from ORDERH where TblName = 'HC1'")
-        Harness.Undo("delete from ORDERI where TblName = 'HC1'")
-        gsTableService = "Y"
-        Dim lvForm = Harness.Forms.fmAP03, lsLine As String = "", liLeft As Integer, lsZeroed As String = ""
-        Harness.Answer(Function(f)
-                           If f IsNot lvForm OrElse Not f.Visible Then Return False
-                           lvForm.BeginInvoke(Sub()
-                                                  Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
-                                                  lvForm.lblVipNo.Text = lsVIP
-                                                  lvForm.cmdShowCheck.PerformClick()
-                                                  MemberBox()
-                                                  Ok("本次可抵扣上限金額為:54")
-                                                  Harness.Key("50")
-                                                  Ok("健康幣餘額不足, 上限:40")
-                                                  Harness.PayItem(lvForm, "健康幣抵扣")
-                                                  RedeemCoins(30)
-                                                  Harness.PayItem(lvForm, "健康幣抵扣")
-                                                  Dim liRow = lvForm.fgTmp.Rows - 1
-                                                  lsLine = lvForm.fgTmp(liRow, 1) & "|" & lvForm.fgTmp(liRow, 4) & "|" & lvForm.fgTmp(liRow, 10)
-                                                  liLeft = Coins(lsVIP)
-                                                  lvForm.fgTmp.Row = liRow
-                                                  Harness.Reply(Of frmSure)("是", "沖正後無法復原")
-                                                  Ok("健康幣沖正成功")
-                                                  Harness.PayItem(lvForm, "健康幣沖正")
-                                                  lsZeroed = lvForm.fgTmp(liRow, 4) & "|" & lvForm.fgTmp(liRow, 10)
-                                                  lvForm.cmdExit.PerformClick()
-                                              End Sub)
-                           Return True
-                       End Function)
-        lvForm.POSOrder("1", "93", "HC1", 1)
+        Dim lvForm = Harness.TableOrder("HC1", "93")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.lblVipNo.Text = lsVIP
+        lvForm.cmdShowCheck.PerformClick()
+        MemberBox()
+        Ok("本次可抵扣上限金額為:54")
+        Harness.Key("50")
+        Ok("健康幣餘額不足, 上限:40")
+        Harness.PayItem(lvForm, "健康幣抵扣")
+        RedeemCoins(30)
+        Harness.PayItem(lvForm, "健康幣抵扣")
+        Dim liRow = lvForm.fgTmp.Rows - 1
+        Dim lsLine As String = lvForm.fgTmp(liRow, 1) & "|" & lvForm.fgTmp(liRow, 4) & "|" & lvForm.fgTmp(liRow, 10)
+        Dim liLeft As Integer = Coins(lsVIP)
+        lvForm.fgTmp.Row = liRow
+        Harness.Reply(Of frmSure)("是", "沖正後無法復原")
+        Ok("健康幣沖正成功")
+        Harness.PayItem(lvForm, "健康幣沖正")
+        Dim lsZeroed As String = lvForm.fgTmp(liRow, 4) & "|" & lvForm.fgTmp(liRow, 10)
         Dim lsRef = Harness.Scalar("select TxnDept || '~' || RefCheckNo from VCARDLOG where TxnType = '健康幣抵扣' and Remark = '" & lsVIP & "'") & ""
         Assert.Equal("健康幣抵扣|-30|" & lsRef, lsLine)
         Assert.Equal(10, liLeft)

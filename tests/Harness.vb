@@ -235,9 +235,24 @@ Friend Module Harness
         Return lvForm
     End Function
 
-    ''' <summary>The order screen of a table of its own (its TBLINFO row made, its rows removed in Restore) in
-    ''' table service, opened as the floor map opens it (POSOrder, modal; hidden at once and shown again
-    ''' modeless): its lines are saved as they are added.</summary>
+    ''' <summary>A fresh order screen of table psTable at sitting piSeq, opened as the floor map opens it
+    ''' (POSOrder, modal; hidden at once and shown again modeless here).</summary>
+    Public Function TableScreen(ByVal psTable As String, ByVal psTblNo As String, ByVal piSeq As Integer) As fmAP03
+        Forms.fmAP03.Dispose()
+        Dim lvForm = Forms.fmAP03
+        Answer(Function(f)
+                   If f IsNot lvForm OrElse Not f.Visible OrElse Not f.Modal Then Return False
+                   f.Hide()
+                   Return True
+               End Function)
+        lvForm.POSOrder("1", psTblNo, psTable, piSeq)
+        lvForm.Show()
+        Application.DoEvents()
+        Return lvForm
+    End Function
+
+    ''' <summary>The order screen (TableScreen) of a table of its own (its TBLINFO row made, its rows removed
+    ''' in Restore) in table service: its lines are saved as they are added.</summary>
     Public Function TableOrder(ByVal psTable As String, ByVal psTblNo As String) As fmAP03
         Dim lsTS As String = gsTableService
         mvUndo.Add(Sub() gsTableService = lsTS)
@@ -247,17 +262,7 @@ Friend Module Harness
             Undo(lsSQL.Replace("#", psTable))
         Next
         goFC.Execute("INSERT INTO TBLINFO (AreaNo, TblNo, TblName, SeqCount) VALUES (1, " & psTblNo & ", '" & psTable & "', 1)")
-        Forms.fmAP03.Dispose()
-        Dim lvForm = Forms.fmAP03
-        Answer(Function(f)
-                   If f IsNot lvForm OrElse Not f.Visible OrElse Not f.Modal Then Return False
-                   f.Hide()
-                   Return True
-               End Function)
-        lvForm.POSOrder("1", psTblNo, psTable, 1)
-        lvForm.Show()
-        Application.DoEvents()
-        Return lvForm
+        Return TableScreen(psTable, psTblNo, 1)
     End Function
 
     ''' <summary>A fresh order screen with these items, on its checkout panel (結帳).</summary>
