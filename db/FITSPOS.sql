@@ -658,7 +658,8 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (35, 7, 'PO07', '轉訂單',     '', '', 0, 0, 0);
 
 -- Invoice menu items and tables (jobs 30-32): 載具輸入/統編輸入 Do_InputInvInfo, 發票重開 InvVoidSet,
--- 問卷網址 the questionnaire QR slip; tables 預開發票 genInvoiceTxnS, 補開發票 GenInvoiceNoTxn, 補帳.
+-- 問卷網址 the questionnaire QR slip; tables 預開發票 genInvoiceTxnS, 補開發票 GenInvoiceNoTxn, 補帳;
+-- 票券購買, where the DRADAVEX coupon sales are rung up (a member's bill void gives its coupons back).
 INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
  (312, '發票', '', '', '', '');
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Price1, Price2, Price3) VALUES
@@ -670,7 +671,8 @@ INSERT INTO TBLAREA (AreaNo, AreaName) VALUES (3, '發票');
 INSERT INTO TBLINFO (AreaNo, TblNo, TblName, TblType, TblSeat, SeqCount) VALUES
  (3, 1, '預開發票', '', 0, 0),
  (3, 2, '補開發票', '', 0, 0),
- (3, 3, '補帳', '', 0, 0);
+ (3, 3, '補帳', '', 0, 0),
+ (3, 4, '票券購買', '', 0, 0);
 
 -- A set meal (S1) and its parts (ItemNo >= 900, Remark = the set): a fixed side and a drink picked
 -- later (稍後...) among the parts of the same CtrlFlag; 組合套餐 makes the lines after a set its parts.
@@ -757,10 +759,16 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (119, 6, 'TB06', '墨攻票券抵用券面額10元',        '', '', 10,   'MG10/墨攻票券抵用券面額10元'),
  (119, 7, 'TB07', '墨攻票券抵用券面額1元',         '', '', 1,    'MG1/墨攻票券抵用券面額1元');
 -- TH點數抵扣: the share of each kitchen port's amount that points may pay, in percent (ProgCode; Remark
--- for a member number starting with 0); the stored-value card machine's folder.
+-- for a member number starting with 0); the stored-value card machine's folder and the CouponIDs
+-- bmVIP sends it (the card amount's with 儲值抵扣 and 加值, the points' with 點數抵扣, 兌換 and 積點);
+-- a TS / TU ticket item's line per ticket, its note the ticket that 取消銷售票券 / 取消使用票券 read.
 UPDATE xxCODE SET ProgCode = '10', Remark = '10' WHERE CodeType = 'KPType';
 INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
- ('SVC_DIR', 'C:\SVC', 'folder of the stored-value card machine (SVCTYPE)');
+ ('SVC_DIR', 'C:\SVC', 'folder of the stored-value card machine (SVCTYPE)'),
+ ('SVC_CardAmtID', 'SVCAMT', 'stored-value machine CouponID of the card amount'),
+ ('SVC_CouponID', 'SVCPT', 'stored-value machine CouponID of the points'),
+ ('TKSingleCount', 'Y', 'a sold ticket a line'),
+ ('TUSingleCount', 'Y', 'a used ticket a line');
 
 INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1,    1, '不要辣', ''),

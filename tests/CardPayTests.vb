@@ -282,7 +282,8 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
     End Sub
 
     ' Job 26: a TS item sells a ticket range on the BHQ ticket database (fmTK2: tk_i rows, tk_h
-    ' count); a TU item then uses them, and a used ticket is refused with the code's message.
+    ' count), a line a ticket (TKSingleCount); a TU item then uses them (TUSingleCount), and a used
+    ' ticket is refused with the code's message.
     <Fact>
     Public Sub TicketSaleAndUse()
         Dim lsPre As String = Harness.NewKey("G")
@@ -290,11 +291,11 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
         Dim lvForm = Harness.Checkout("牛肉麵")
         TicketRange(lsPre & "00001", lsPre & "00002")
         Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券")
-        Assert.Equal("Hi-Q健康禮券|1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
+        Assert.Equal("Hi-Q健康禮券|500|" & lsPre & "00002", LastRow(lvForm))
         Assert.Equal(2, CInt(lvBHQ.Execute("SELECT COUNT(*) FROM TK_I WHERE TKNo LIKE '" & lsPre & "%' AND TKType = 'H1' AND TKPrice = 500")(0)))
         TicketRange(lsPre & "00001", lsPre & "00002")
         Harness.ClickButton(lvForm.pnlPayItem, "Hi-Q健康禮券使用")
-        Assert.Equal("Hi-Q健康禮券使用|-1000|" & lsPre & "00001-" & lsPre & "00002", LastRow(lvForm))
+        Assert.Equal("Hi-Q健康禮券使用|-500|" & lsPre & "00002", LastRow(lvForm))
         Assert.Equal(2, CInt(lvBHQ.Execute("SELECT COUNT(*) FROM TK_I WHERE TKNo LIKE '" & lsPre & "%' AND UStoreID <> ''")(0)))
         TicketRange(lsPre & "00001", lsPre & "00001")
         Harness.Reply(Of frmMsg)("確定")

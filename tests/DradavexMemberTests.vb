@@ -134,6 +134,48 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
+    ' Job 39: coupon sales are rung up at table 票券購買 (floor map, area 發票); voiding such a bill gives
+    ' back each coupon sold there, of any kind (COUPVOID), not only the 褐藻 one the void knows by name.
+    <Fact>
+    Public Sub CouponTableBillVoided()
+        Dim lsVIP = Member(0)
+        Dim lsTS As String = gsTableService
+        gsTableService = "Y"
+        Harness.Undo("DELETE FROM ORDERI WHERE TblName = '票券購買'")
+        Harness.Undo("DELETE FROM ORDERH WHERE TblName = '票券購買'")
+        Dim lvForm = Harness.TableScreen("票券購買", "4", 0, "3")
+        lvForm.lblVipNo.Text = lsVIP
+        Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
+        For Each lsItem In {"Hi-Q健康禮物券面額500元", "墨攻票券抵用券面額100元"}
+            MemberBox()
+            Harness.Reply(Of frmSure)("是", "將發動連續發送票券")
+            Ok("購買成功")
+            Harness.ClickButton(lvForm.pnlMenu, lsItem)
+        Next
+        lvForm.cmdShowCheck.PerformClick()
+        Harness.Key("600")
+        Ok("現收:600")
+        Harness.Reply(Of frmMsg)("確定", "將以一般會員方式上傳交易明細", Sub(f) Harness.TaskkillDone())
+        Ok("CTK上傳會員交易明細成功")
+        lvForm.cmdCashCheck.PerformClick()
+        gsTableService = lsTS
+        Dim lsCheck = Harness.Scalar("select CheckNo from OCHECK where VIPNo = '" & lsVIP & "'") & ""
+        Dim lvQuery = Harness.QueryScreen()
+        Try
+            Harness.SelectRow(lvQuery.fg1, lsCheck, 3)
+            Harness.Reply(Of frmSure)("是", "即將發動自動沖正與作廢")
+            Ok("本帳單有票券購買", "沖正成功", "本帳單有票券購買", "沖正成功", "交易取消上傳成功")
+            lvQuery.cmdDelete.PerformClick()
+        Finally
+            lvQuery.Dispose()
+        End Try
+        Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & lsCheck & "'"))
+        Assert.Contains(",unsold,Hi-Q健康禮物券面額500元,," & lsVIP, Harness.CTKState("CTK.tickets"))
+        Assert.Contains(",unsold,墨攻票券抵用券面額100元,," & lsVIP, Harness.CTKState("CTK.tickets"))
+        Assert.Equal("票券購買:已沖正,票券購買:已沖正,上傳交易明細:已沖正,票券銷售發動沖正:" & gPOSID & ",票券銷售發動沖正:" & gPOSID & ",交易明細發動取消:" & gPOSID, CardLog(lsVIP))
+        Assert.Empty(Harness.Unexpected)
+    End Sub
+
     ' Job 45: 墨攻TK票券核銷 refuses a used ticket with the service's message, redeems another (ZALTEZA
     ' REDEEM) and logs it 墨攻票券核銷 with the service's transaction (CTK_TxnID) as RefCheckNo.
     <Fact>

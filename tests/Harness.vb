@@ -235,9 +235,9 @@ Friend Module Harness
         Return lvForm
     End Function
 
-    ''' <summary>A fresh order screen of table psTable at sitting piSeq, opened as the floor map opens it
-    ''' (POSOrder, modal; hidden at once and shown again modeless here).</summary>
-    Public Function TableScreen(ByVal psTable As String, ByVal psTblNo As String, ByVal piSeq As Integer) As fmAP03
+    ''' <summary>A fresh order screen of table psTable (of area psAreaNo) at sitting piSeq, opened as the
+    ''' floor map opens it (POSOrder, modal; hidden at once and shown again modeless here).</summary>
+    Public Function TableScreen(ByVal psTable As String, ByVal psTblNo As String, ByVal piSeq As Integer, Optional ByVal psAreaNo As String = "1") As fmAP03
         Forms.fmAP03.Dispose()
         Dim lvForm = Forms.fmAP03
         Answer(Function(f)
@@ -245,7 +245,7 @@ Friend Module Harness
                    f.Hide()
                    Return True
                End Function)
-        lvForm.POSOrder("1", psTblNo, psTable, piSeq)
+        lvForm.POSOrder(psAreaNo, psTblNo, psTable, piSeq)
         lvForm.Show()
         Application.DoEvents()
         Return lvForm

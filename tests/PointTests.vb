@@ -32,8 +32,6 @@ Public Class PointTests
     ' ("Balance,Points"); SwitchOnSVC starts it for one transaction.
     Private Sub SVCCard(ByVal psCard As String, ByVal psBalance As String)
         Harness.Param("SVCTYPE", "Y")
-        Harness.Param("SVC_CardAmtID", "SVCAMT")
-        Harness.Param("SVC_CouponID", "SVCPT")
         File.WriteAllText(FSPath("C:\SVC\SVC.cards"), psCard & "=" & psBalance & vbCrLf)
     End Sub
 
@@ -103,38 +101,43 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: with TKAPID OCBS, OCBS儲值折抵 (CASHDIST), OCBS儲值累點 (GETPOINT: 1 point per 100 of the
-    ' typed amount) and OCBS點數抵扣 (REDEEM of the scanned point code) work on the member; points
-    ' above the member's are refused.
+    ' Job 26: with TKAPID OCBS, OCBS儲值折抵 (CASHDIST ...,1) takes the member's stored amount and
+    ' leaves its points, OCBS儲值累點 (GETPOINT: 1 point per 100 of the typed amount) adds the amount
+    ' to it, and OCBS點數抵扣 (REDEEM of the scanned point code) takes points; an amount above the
+    ' stored one and points above the member's are refused.
     <Fact>
     Public Sub OCBSStoredValueAndPoints()
         Harness.Param("TKAPID", "OCBS")
         Dim lsVIP As String = Harness.NewKey("OC")
-        Harness.CTKMember(lsVIP, "會員OC", 100)
+        Harness.CTKMember(lsVIP, "會員OC", 100, ",,40")
         Dim lvForm = Harness.Checkout("牛肉麵")
         lvForm.lblVipNo.Text = lsVIP
         Harness.Key("30")
         Harness.Reply(Of frmMsg)("確定")
         Harness.PayItem(lvForm, "OCBS儲值折抵")
-        Assert.Contains("剩餘金額:70", Harness.Texts(0))
+        Assert.Contains("剩餘金額:10", Harness.Texts(0))
         Assert.Equal("OCBS儲值折抵|-30|", LastRow(lvForm))
+        Harness.Key("20")
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.PayItem(lvForm, "OCBS儲值折抵")
+        Assert.Equal("amount not enough: 10", Harness.Texts(1).Trim)
         Harness.Key("500")
         Harness.Reply(Of frmMsg)("確定")
         Harness.PayItem(lvForm, "OCBS儲值累點")
-        Assert.Contains("本次新增點數:5" & vbCrLf & "累計點數:75", Harness.Texts(1))
+        Assert.Contains("本次新增點數:5" & vbCrLf & "累計點數:105", Harness.Texts(2))
         Assert.Equal("OCBS儲值累點|500|", LastRow(lvForm))
         Harness.Key(lsVIP)
         Harness.Key("2")
         Harness.Reply(Of frmMsg)("確定")
         Harness.PayItem(lvForm, "OCBS點數抵扣")
-        Assert.Contains("剩餘點數:73", Harness.Texts(2))
+        Assert.Contains("剩餘點數:103", Harness.Texts(3))
         Assert.Equal("OCBS點數抵扣|-100|", LastRow(lvForm))
         Harness.Key(lsVIP)
-        Harness.Key("80")
+        Harness.Key("200")
         Harness.Reply(Of frmMsg)("確定")
         Harness.PayItem(lvForm, "OCBS點數抵扣")
-        Assert.Equal("points not enough: 73", Harness.Texts(3).Trim)
-        Assert.Contains(lsVIP & "=會員OC,73", Harness.CTKState("CTK.members"))
+        Assert.Equal("points not enough: 103", Harness.Texts(4).Trim)
+        Assert.Contains(lsVIP & "=會員OC,103,,510", Harness.CTKState("CTK.members"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 

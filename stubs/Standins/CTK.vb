@@ -24,14 +24,15 @@ Option Explicit On
 '   REFUND / CANCEL / VOID ...   reverse the payment CTK_TxnID (or TKNo, or the first field of
 '                                CTK_Request): RMSG "TxnID,-Amount"; its card log row is marked
 '                                reversed (POSID 已沖正)
-'   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount" (four fields: the amount is field 3):
-'                                1 point per 100 (MIXTRANS 0)
+'   GETPOINT / ADDPOINT / MIXTRANS  request "CheckNo,VIPNo,Amount" (four fields: the amount is field 3,
+'                                and OCBS adds it to the stored amount): 1 point per 100 (MIXTRANS 0)
 '                                added to the member: RMSG "Added,Total"; 12CM ADDPOINT request
 '                                "Mobile,Amount,Desc,Items": RMSG "Added,Ref", the accrual kept in
 '                                CTK.payments ("Ref=12CM,Points,VIPNo") so that a VOIDTXN of Ref
 '                                takes the points back
 '   CASHDIST                     request "Ref,VIPNo,Points": RMSG "Points,Remaining,Amount"
-'                                (one point pays 1)
+'                                (one point pays 1); "Ref,VIPNo,Amount,1" takes the stored amount
+'                                (refused when short): RMSG "Amount,Remaining,Amount"
 '   GETTOKEN (TAOD)              member (CTK_Request): RMSG "Token,SecretKey" made from its number
 '   REDEEM (OCBS) / DEDUCTPT     request "VIPNo,Points": RMSG "Ref,Points,Remaining,Ref,VIPNo"
 '   DEDUCT / VOID (TH)           member TKNo: DEDUCT takes the smaller of TxnAmt and its points: RMSG
@@ -168,6 +169,7 @@ Public Module bmCTK
                 ldPts = If(lsType = "MIXTRANS", 0, Math.Floor(ldAmt / 100))
                 lsM = Member(loVIP, lsVIP, True)
                 lsM(1) = (NumOf(lsM(1)) + ldPts).ToString("0")
+                If lsAPID = "OCBS" AndAlso lsR.Length > 3 Then lsM = StoredAmount(lsM, ldAmt)
                 loVIP(lsVIP) = String.Join(",", lsM)
                 SaveState("CTK.members", loVIP)
                 poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1)
@@ -196,11 +198,19 @@ Public Module bmCTK
                 End If
                 lsM = Member(loVIP, lsVIP, False)
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
-                If ldPts <= 0 OrElse ldPts > NumOf(lsM(1)) Then Refuse(poAns, "0001", "points not enough: " & lsM(1)) : Exit Sub
-                lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
+                If lsType = "CASHDIST" AndAlso Field(lsR, 3) = "1" Then
+                    If ldPts <= 0 OrElse ldPts > NumOf(Field(lsM, 3)) Then Refuse(poAns, "0001", "amount not enough: " & NumOf(Field(lsM, 3))) : Exit Sub
+                    lsM = StoredAmount(lsM, -ldPts)
+                ElseIf ldPts <= 0 OrElse ldPts > NumOf(lsM(1)) Then
+                    Refuse(poAns, "0001", "points not enough: " & lsM(1)) : Exit Sub
+                Else
+                    lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
+                End If
                 loVIP(lsVIP) = String.Join(",", lsM)
                 SaveState("CTK.members", loVIP)
-                If lsType = "CASHDIST" Then
+                If lsType = "CASHDIST" AndAlso Field(lsR, 3) = "1" Then
+                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(3) & "," & ldPts.ToString("0")
+                ElseIf lsType = "CASHDIST" Then
                     poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1) & "," & ldPts.ToString("0")
                 Else
                     lsID = "CP" & Now.ToString("yyMMddHHmmss")
@@ -392,6 +402,13 @@ Public Module bmCTK
         If psVIP <> "" AndAlso poVIP.TryGetValue(psVIP, lsValue) Then Return If(lsValue.Contains(","), lsValue, lsValue & ",0").Split(","c)
         If pbAdd Then Return {"Member " & psVIP, "0"}
         Return Nothing
+    End Function
+
+    ''' <summary>The member record psM with pdAdd added to its stored amount (field 3).</summary>
+    Private Function StoredAmount(ByVal psM() As String, ByVal pdAdd As Decimal) As String()
+        If psM.Length < 4 Then ReDim Preserve psM(3)
+        psM(3) = (NumOf(psM(3)) + pdAdd).ToString("0")
+        Return psM
     End Function
 
     ''' <summary>Field piIndex of a record ("" when it has fewer fields).</summary>
