@@ -43,7 +43,7 @@ Friend Module Harness
         Do While lvWatch.ElapsedMilliseconds < 5000 AndAlso IO.Directory.GetDirectories("/proc").Any(
                 Function(d)
                     Try
-                        Return IO.File.ReadAllText(d & "/cmdline").Contains("/taskkill")
+                        Return IO.File.ReadAllText(d & "/cmdline").Split(ChrW(0)).Any(Function(a) IO.Path.GetFileName(a) = "taskkill")
                     Catch
                         Return False    ' not a process, or ended meanwhile
                     End Try
