@@ -46,6 +46,37 @@ Public Class DradavexMemberTests
         Next
     End Sub
 
+    ' Queues the dialogs of a coupon sale to the member on screen: the member box, the sale confirmed, its answer.
+    Private Sub SaleDialogs()
+        MemberBox()
+        Harness.Reply(Of frmSure)("是", "將發動連續發送票券")
+        Ok("購買成功")
+    End Sub
+
+    ' Pays the rest of the bill, psCash, in cash (結帳 on the checkout panel, the member's sale uploaded);
+    ' the check's number.
+    Private Function CashCheck(ByVal pvForm As fmAP03, ByVal psVIP As String, ByVal psCash As String) As String
+        Harness.Key(psCash)
+        Ok("現收:" & psCash)
+        Harness.Reply(Of frmMsg)("確定", "將以一般會員方式上傳交易明細", Sub(f) Harness.TaskkillDone())
+        Ok("CTK上傳會員交易明細成功")
+        pvForm.cmdCashCheck.PerformClick()
+        Return Harness.Scalar("select CheckNo from OCHECK where VIPNo = '" & psVIP & "'") & ""
+    End Function
+
+    ' 帳單作廢 of the check on the after-sale screen, confirmed, with 確定 on the messages holding psTexts.
+    Private Sub VoidBill(ByVal psCheck As String, ParamArray psTexts() As String)
+        Dim lvQuery = Harness.QueryScreen()
+        Try
+            Harness.SelectRow(lvQuery.fg1, psCheck, 3)
+            Harness.Reply(Of frmSure)("是", "即將發動自動沖正與作廢")
+            Ok(psTexts)
+            lvQuery.cmdDelete.PerformClick()
+        Finally
+            lvQuery.Dispose()
+        End Try
+    End Sub
+
     ' Queues 健康幣抵扣 of piCoins (asked after the member box and the cap).
     Private Sub RedeemCoins(ByVal piCoins As Integer)
         MemberBox()
@@ -103,29 +134,14 @@ Public Class DradavexMemberTests
         lvForm.lblVipNo.Text = lsVIP
         Ok("請輸入要發送")
         Harness.Key("1")
-        MemberBox()
-        Harness.Reply(Of frmSure)("是", "將發動連續發送票券")
-        Ok("購買成功")
+        SaleDialogs()
         Harness.ClickButton(lvForm.pnlMenu, "褐藻生活館商品抵用券面額500元")
         lvForm.cmdShowCheck.PerformClick()
         RedeemCoins(30)
         Harness.PayItem(lvForm, "健康幣抵扣")
-        Harness.Key("650")
-        Ok("現收:650")
-        Harness.Reply(Of frmMsg)("確定", "將以一般會員方式上傳交易明細", Sub(f) Harness.TaskkillDone())
-        Ok("CTK上傳會員交易明細成功")
-        lvForm.cmdCashCheck.PerformClick()
-        Dim lsCheck = Harness.Scalar("select CheckNo from OCHECK where VIPNo = '" & lsVIP & "'") & ""
+        Dim lsCheck = CashCheck(lvForm, lsVIP, "650")
         Assert.Equal(10, Coins(lsVIP))
-        Dim lvQuery = Harness.QueryScreen()
-        Try
-            Harness.SelectRow(lvQuery.fg1, lsCheck, 3)
-            Harness.Reply(Of frmSure)("是", "即將發動自動沖正與作廢")
-            Ok("本帳單有票券購買", "沖正成功", "本帳單有健康幣抵扣", "健康幣沖正成功", "交易取消上傳成功")
-            lvQuery.cmdDelete.PerformClick()
-        Finally
-            lvQuery.Dispose()
-        End Try
+        VoidBill(lsCheck, "本帳單有票券購買", "沖正成功", "本帳單有健康幣抵扣", "健康幣沖正成功", "交易取消上傳成功")
         Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & lsCheck & "'"))
         Assert.Equal(40, Coins(lsVIP))
         Assert.Contains(",unsold,褐藻生活館商品抵用券面額500元,," & lsVIP, Harness.CTKState("CTK.tickets"))
@@ -147,28 +163,13 @@ Public Class DradavexMemberTests
         lvForm.lblVipNo.Text = lsVIP
         Harness.ClickButton(lvForm.pnlMenu, "票券銷售")
         For Each lsItem In {"Hi-Q健康禮物券面額500元", "墨攻票券抵用券面額100元"}
-            MemberBox()
-            Harness.Reply(Of frmSure)("是", "將發動連續發送票券")
-            Ok("購買成功")
+            SaleDialogs()
             Harness.ClickButton(lvForm.pnlMenu, lsItem)
         Next
         lvForm.cmdShowCheck.PerformClick()
-        Harness.Key("600")
-        Ok("現收:600")
-        Harness.Reply(Of frmMsg)("確定", "將以一般會員方式上傳交易明細", Sub(f) Harness.TaskkillDone())
-        Ok("CTK上傳會員交易明細成功")
-        lvForm.cmdCashCheck.PerformClick()
+        Dim lsCheck = CashCheck(lvForm, lsVIP, "600")
         gsTableService = lsTS
-        Dim lsCheck = Harness.Scalar("select CheckNo from OCHECK where VIPNo = '" & lsVIP & "'") & ""
-        Dim lvQuery = Harness.QueryScreen()
-        Try
-            Harness.SelectRow(lvQuery.fg1, lsCheck, 3)
-            Harness.Reply(Of frmSure)("是", "即將發動自動沖正與作廢")
-            Ok("本帳單有票券購買", "沖正成功", "本帳單有票券購買", "沖正成功", "交易取消上傳成功")
-            lvQuery.cmdDelete.PerformClick()
-        Finally
-            lvQuery.Dispose()
-        End Try
+        VoidBill(lsCheck, "本帳單有票券購買", "沖正成功", "本帳單有票券購買", "沖正成功", "交易取消上傳成功")
         Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & lsCheck & "'"))
         Assert.Contains(",unsold,Hi-Q健康禮物券面額500元,," & lsVIP, Harness.CTKState("CTK.tickets"))
         Assert.Contains(",unsold,墨攻票券抵用券面額100元,," & lsVIP, Harness.CTKState("CTK.tickets"))

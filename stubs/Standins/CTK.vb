@@ -198,20 +198,14 @@ Public Module bmCTK
                 End If
                 lsM = Member(loVIP, lsVIP, False)
                 If lsM Is Nothing Then Refuse(poAns, "0001", "member not found " & lsVIP) : Exit Sub
-                If lsType = "CASHDIST" AndAlso Field(lsR, 3) = "1" Then
-                    If ldPts <= 0 OrElse ldPts > NumOf(Field(lsM, 3)) Then Refuse(poAns, "0001", "amount not enough: " & NumOf(Field(lsM, 3))) : Exit Sub
-                    lsM = StoredAmount(lsM, -ldPts)
-                ElseIf ldPts <= 0 OrElse ldPts > NumOf(lsM(1)) Then
-                    Refuse(poAns, "0001", "points not enough: " & lsM(1)) : Exit Sub
-                Else
-                    lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
-                End If
+                ' what is taken: the stored amount (field 3) for a CASHDIST marked 1, else the points (field 1)
+                Dim liBal As Integer = If(lsType = "CASHDIST" AndAlso Field(lsR, 3) = "1", 3, 1)
+                If ldPts <= 0 OrElse ldPts > NumOf(Field(lsM, liBal)) Then Refuse(poAns, "0001", If(liBal = 3, "amount", "points") & " not enough: " & NumOf(Field(lsM, liBal))) : Exit Sub
+                If liBal = 3 Then lsM = StoredAmount(lsM, -ldPts) Else lsM(1) = (NumOf(lsM(1)) - ldPts).ToString("0")
                 loVIP(lsVIP) = String.Join(",", lsM)
                 SaveState("CTK.members", loVIP)
-                If lsType = "CASHDIST" AndAlso Field(lsR, 3) = "1" Then
-                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(3) & "," & ldPts.ToString("0")
-                ElseIf lsType = "CASHDIST" Then
-                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(1) & "," & ldPts.ToString("0")
+                If lsType = "CASHDIST" Then
+                    poAns("RMSG") = ldPts.ToString("0") & "," & lsM(liBal) & "," & ldPts.ToString("0")
                 Else
                     lsID = "CP" & Now.ToString("yyMMddHHmmss")
                     poAns("RMSG") = lsID & "," & ldPts.ToString("0") & "," & lsM(1) & "," & lsID & "," & lsVIP
