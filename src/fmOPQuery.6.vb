@@ -19,9 +19,9 @@ Partial Public Class fmOPQuery
         lvSQL = lvSQL & "  OPDate, CheckDate, ShiftID,"
         lvSQL = lvSQL & "  CheckNo, BillTime, CustTotal, OrderAmt,"
         lvSQL = lvSQL & "  Service, Tax, Discount, DelMark, CheckAmt,"
-        lvSQL = lvSQL & "  CashAmt, PayType, CustNo, "
+        lvSQL = lvSQL & "  CashAmt, PayType, VIPNo, "
         lvSQL = lvSQL & "  PayAmt1, PayAmt2, PayAmt3, PayAmt4, "
-        lvSQL = lvSQL & "  POSID, Remark, VIPNo, "
+        lvSQL = lvSQL & "  POSID, Remark, CustNo, "
         ' TblName is selected as an empty literal so the row loaded into fg1 has that field as
         ' well. The order of this field list is the order loaded into the row.
         lvSQL = lvSQL & "  UserID, FileDate, UpdDate, '' as TblName "

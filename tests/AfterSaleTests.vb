@@ -263,6 +263,7 @@ Public Class AfterSaleTests
     ' Job 40: 修改付款方式 moves the check's amount to the picked pay type.
     <Fact>
     Public Sub ChangePayType()
+        goFC.Execute("update OCHECK set VIPNo = 'M701' where CheckNo = '" & CHK & "'")
         Dim lvForm = Open()
         Harness.SelectRow(lvForm.fg1, CHK, 3)
         Harness.Answer(Function(f)
@@ -277,6 +278,8 @@ Public Class AfterSaleTests
         Assert.Equal("1/0.00/300.00", Harness.Scalar("select PayType || '/' || CashAmt || '/' || PayAmt1 from OCHECK where CheckNo = '" & CHK & "'"))
         Assert.Contains("修改付款方式OK", lvForm.lblMsg.Text)
         Assert.Equal("1", lvForm.fg1(lvForm.fg1.Row, 13) & "")
+        ' The refreshed row keeps the member in the member column (fg1_VipNo = 14).
+        Assert.Equal("M701", lvForm.fg1(lvForm.fg1.Row, 14) & "")
         Assert.Empty(Harness.Unexpected)
     End Sub
 
