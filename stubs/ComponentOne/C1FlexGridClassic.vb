@@ -1,8 +1,9 @@
 ' Stand-in for the ComponentOne C1FlexGridClassic grid control (namespace C1.Win.C1FlexGrid.Classic),
 ' which no package registry serves. Written from the calls that AP03 makes: it stores rows x cols of
 ' cell values with per-cell text, colours and alignment, paints them (fixed rows/cols shaded, the
-' current row highlighted, hidden rows/cols skipped, scrolled from TopRow), selects the row under a
-' mouse click, and loads/saves its cells as comma-separated text. Sizes are in pixels.
+' current row highlighted, hidden rows/cols skipped, scrolled from TopRow and across from the first
+' scrollable column shown), selects the row under a mouse click, and loads/saves its cells as
+' comma-separated text. Sizes are in pixels.
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Text
@@ -75,6 +76,9 @@ Namespace C1.Win.C1FlexGrid.Classic
         Private mScrollBars As ScrollBars = ScrollBars.Both
         Private mbInScroll As Boolean
         Private ReadOnly mVScroll As New VScrollBar()
+        Private ReadOnly mHScroll As New HScrollBar()
+        Private mbHBar As Boolean
+        Private miLeftCol As Integer
 
         Public Event AfterRowColChange(ByVal sender As Object, ByVal e As RangeEventArgs)
         ' Raised by the real grid when the user adds a row through its new-row template, which this
@@ -111,6 +115,10 @@ Namespace C1.Win.C1FlexGrid.Classic
             mVScroll.Visible = False
             AddHandler mVScroll.ValueChanged, AddressOf VScroll_ValueChanged
             Controls.Add(mVScroll)
+            mHScroll.Dock = DockStyle.Bottom
+            mHScroll.Visible = False
+            AddHandler mHScroll.ValueChanged, AddressOf HScroll_ValueChanged
+            Controls.Add(mHScroll)
             ' The real grid starts with 50 rows and 10 columns, one of each fixed.
             Cols = 10
             Rows = 50
@@ -248,7 +256,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             End Get
             Set(ByVal value As Integer)
                 mlCols(col).Width = value
-                Invalidate()
+                UpdateScroll()
             End Set
         End Property
 
@@ -258,7 +266,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             End Get
             Set(ByVal value As Boolean)
                 mlCols(col).Hidden = value
-                Invalidate()
+                UpdateScroll()
             End Set
         End Property
 
@@ -437,7 +445,7 @@ Namespace C1.Win.C1FlexGrid.Classic
                 Next
                 mlCols(liC).Width = liW + 8
             Next
-            Invalidate()
+            UpdateScroll()
         End Sub
 
         ' The scrollable cells (fixed rows and columns left out) as comma-separated text lines.
@@ -650,7 +658,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             For liR As Integer = 0 To miFixedRows - 1
                 If Not mlRows(liR).Hidden Then liFixedH += RowHeight()
             Next
-            Return Math.Max(1, (ClientSize.Height - liFixedH) \ RowHeight())
+            Return Math.Max(1, (ClientSize.Height - liFixedH - If(mbHBar, mHScroll.Height, 0)) \ RowHeight())
         End Function
 
         ' Last scrollable row shown, hidden rows not counted.
@@ -672,12 +680,25 @@ Namespace C1.Win.C1FlexGrid.Classic
             If mbInScroll Then Exit Sub
             mbInScroll = True
             Try
-                Dim liPage As Integer = PageRows()
+                Dim llCols As List(Of Integer) = ScrollCols()
+                Dim liFixedW As Integer = 0
+                For liC As Integer = 0 To miFixedCols - 1
+                    If Not mlCols(liC).Hidden Then liFixedW += ColWidth(liC)
+                Next
+                ' The horizontal bar takes room from the rows, so the vertical bar is weighed again once it shows.
+                Dim liPage, liMaxLeft As Integer
+                Dim lbNeed As Boolean
+                mbHBar = False
+                For liPass As Integer = 1 To 2
+                    liPage = PageRows()
+                    lbNeed = (mScrollBars And ScrollBars.Vertical) = ScrollBars.Vertical _
+                        AndAlso mlRows.Count - miFixedRows > liPage
+                    liMaxLeft = MaxLeft(llCols, ClientSize.Width - If(lbNeed, mVScroll.Width, 0) - liFixedW)
+                    mbHBar = (mScrollBars And ScrollBars.Horizontal) = ScrollBars.Horizontal AndAlso liMaxLeft > 0
+                Next
                 Dim liMaxTop As Integer = Math.Max(miFixedRows, mlRows.Count - liPage)
                 If miTopRow > liMaxTop Then miTopRow = liMaxTop
                 If miTopRow < miFixedRows Then miTopRow = miFixedRows
-                Dim lbNeed As Boolean = (mScrollBars And ScrollBars.Vertical) = ScrollBars.Vertical _
-                    AndAlso mlRows.Count - miFixedRows > liPage
                 If lbNeed Then
                     mVScroll.Minimum = miFixedRows
                     mVScroll.Maximum = mlRows.Count - 1
@@ -686,6 +707,21 @@ Namespace C1.Win.C1FlexGrid.Classic
                     mVScroll.Value = miTopRow
                 End If
                 mVScroll.Visible = lbNeed
+                Dim liLeft As Integer = llCols.FindIndex(Function(piCol) piCol >= miLeftCol)
+                If Not mbHBar Then
+                    liLeft = 0
+                ElseIf liLeft < 0 OrElse liLeft > liMaxLeft Then
+                    liLeft = liMaxLeft
+                End If
+                miLeftCol = If(llCols.Count > 0, llCols(liLeft), miFixedCols)
+                If mbHBar Then
+                    mHScroll.Minimum = 0
+                    mHScroll.Maximum = liMaxLeft
+                    mHScroll.LargeChange = 1
+                    mHScroll.SmallChange = 1
+                    mHScroll.Value = liLeft
+                End If
+                mHScroll.Visible = mbHBar
             Finally
                 mbInScroll = False
             End Try
@@ -695,6 +731,32 @@ Namespace C1.Win.C1FlexGrid.Classic
         Private Sub VScroll_ValueChanged(ByVal sender As Object, ByVal e As EventArgs)
             If mbInScroll Then Exit Sub
             miTopRow = mVScroll.Value
+            Invalidate()
+        End Sub
+
+        ' Shown scrollable columns; the horizontal bar's value is the index of the first one painted.
+        Private Function ScrollCols() As List(Of Integer)
+            Dim llCols As New List(Of Integer)
+            For liC As Integer = miFixedCols To mlCols.Count - 1
+                If Not mlCols(liC).Hidden Then llCols.Add(liC)
+            Next
+            Return llCols
+        End Function
+
+        ' Furthest index in plCols from which the remaining columns fit in piWidth (at least the last one shown).
+        Private Function MaxLeft(ByVal plCols As List(Of Integer), ByVal piWidth As Integer) As Integer
+            Dim liIx As Integer = plCols.Count
+            Dim liW As Integer = 0
+            While liIx > 0 AndAlso liW + ColWidth(plCols(liIx - 1)) <= piWidth
+                liIx -= 1
+                liW += ColWidth(plCols(liIx))
+            End While
+            Return Math.Max(0, Math.Min(liIx, plCols.Count - 1))
+        End Function
+
+        Private Sub HScroll_ValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+            If mbInScroll Then Exit Sub
+            miLeftCol = ScrollCols()(mHScroll.Value)
             Invalidate()
         End Sub
 
@@ -717,7 +779,7 @@ Namespace C1.Win.C1FlexGrid.Classic
 
 #Region "Painting and mouse"
 
-        ' Left edge and width of each column as painted (width 0: hidden).
+        ' Left edge and width of each column as painted (width 0: hidden or scrolled off to the left).
         Private Sub ColLayout(ByRef paLeft() As Integer, ByRef paWidth() As Integer)
             Dim liRight As Integer = ClientSize.Width - If(mVScroll.Visible, mVScroll.Width, 0)
             Dim liX As Integer = 0
@@ -726,7 +788,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             ReDim paWidth(mlCols.Count - 1)
             For liC As Integer = 0 To mlCols.Count - 1
                 paLeft(liC) = liX
-                If Not mlCols(liC).Hidden Then
+                If Not mlCols(liC).Hidden AndAlso (liC < miFixedCols OrElse liC >= miLeftCol) Then
                     paWidth(liC) = ColWidth(liC)
                     liX += paWidth(liC)
                     liLast = liC
@@ -744,7 +806,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             For liR As Integer = 0 To mlRows.Count - 1
                 If liR >= miFixedRows AndAlso liR < miTopRow Then Continue For
                 If mlRows(liR).Hidden Then Continue For
-                If liY >= ClientSize.Height Then Exit For
+                If liY >= ClientSize.Height - If(mbHBar, mHScroll.Height, 0) Then Exit For
                 llRows.Add(liR)
                 liY += RowHeight()
             Next
