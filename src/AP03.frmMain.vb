@@ -345,7 +345,7 @@ L1:
         vEstep = ".05"
 
         lblMsg.Text = ""
-        ' The timer is switched off during checkout and only turned back on here.
+        ' The timer is switched off during checkout and turned back on here and when checkout ends.
         Timer1.Enabled = True
 L0:
         On Error Resume Next
@@ -497,6 +497,7 @@ L0:
         pnlCheck.SendToBack()
         '2009.05.12
         cmdCashCheck.Visible = True
+        Timer1.Enabled = True
         Me.Enabled = True
         fgTmp.Focus()
         Exit Sub
@@ -560,6 +561,7 @@ L1:
         SetPayTypeCheck = True
 L0:
         On Error Resume Next
+        Timer1.Enabled = True
         Me.Enabled = True
         fgTmp.Focus()
         Exit Function
