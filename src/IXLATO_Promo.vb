@@ -154,7 +154,7 @@ Public Class IXLATO_Promo
 		Set(value As SortedList(Of Decimal, Decimal))
 			Dim r As String = ""
 			For Each key As Decimal In value.Keys
-				Dim tmp As Integer
+				Dim tmp As Decimal
 				tmp = key
 				If r <> "" Then r &= "@"
 				r &= tmp & "#" & value(tmp)
@@ -774,12 +774,14 @@ NextRecord:
 		If Not BulkRule Is Nothing Then
 			' The bulk rule is first calculated alone, for comparison with the combined result.
 			bulkDiscountAmt = BulkRule.CalcDiscount
+			Dim bulkRate As Decimal = BulkRule.DiscountRate
+			BulkRule.InitData()
 			For Each PRule As IXLATO_Promo In PriceRule
 				PRule.GetDiscountRate()   ''取得折數
 				' The rate is the percent charged, so a higher rate is a smaller discount. A price
 				' rule weaker than the bulk rule is disabled.
-				If PRule.DiscountRate > BulkRule.DiscountRate _
-				  And BulkRule.DiscountRate > 0 Then
+				If PRule.DiscountRate > bulkRate _
+				  And bulkRate > 0 Then
 					''全品項比例 小於優惠 價格比例
 					''關閉優惠
 					PRule.UseFlag = False
@@ -841,7 +843,7 @@ ExitFunction:
 		Exit Function
 ErrorHandler:
 		ErrorProc("IXLATO_Pormo_CalcPromo")
-		Resume Next
+		Resume ExitFunction
 	End Function
 	Private Shared Function writeDO(ByVal pvItemName As String, ByVal pvPrice As Decimal, ByVal pvQty As Integer) As Boolean
 		On Error GoTo ErrorHandler
