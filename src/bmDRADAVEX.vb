@@ -430,9 +430,7 @@ EH:
         goFC.SQL = "select * from orderi where opdate is null  and typeno = '989' and QTY <> '0' "
         rsOrderi = goFC.Execute("")
         If rsOrderi.EOF Then
-            MsgBox(1)
         Else
-            MsgBox(2)
             vMsg = "已經有全館折扣類的票券, 無法重複使用"
             frmMsg.ShowMsg(vMsg)
             Exit Function
@@ -558,7 +556,7 @@ EH:
                                 psRedeemUnit As String, psQuantity As String, psNote As String, ByRef psuCTK As UDT_CTK, ByRef psTxnID As String) As Boolean
 
         '留在外面的不會動
-        psTxnID = Format(Now, "yyMMddhhmmss")
+        psTxnID = Format(Now, "yyMMddHHmmss")
         DRADAVEX_PointRedeem = False
         On Error GoTo EH
         Dim vMsg As String, sRMSG As String()
@@ -1315,7 +1313,7 @@ EH:
                             vQty = rsVcardLog("TxnPoint")
                             vNewID = Format(Now, "yyMMddhhmmss")
                             vDept = rsVcardLog("TxnDept") & ""
-                            If HIQbm_PointADD(sCheck, vNewID, "DradaVexPoint001", vQty, "2025/12/31 23:59:59", vNewID, psuCTK, "-", "沖正", vDept) = False Then
+                            If HIQbm_PointADD(sCheck, vNewID, "DradaVexPoint001", vQty, DradaVex_PointDate, vNewID, psuCTK, "-", "沖正", vDept) = False Then
                                 bPoint = False
                                 rsOrderi.MoveNext()
                                 Continue Do
@@ -2060,7 +2058,6 @@ EH:
             bmBase.Pause(0.2)
             bmBase.DoEvents()
         Next
-        vBreakFlag = True
         Dim sPara() As String
         ErrorSaveFlag = "CheckCTKOUT 2"
         If vBreakFlag = False Then
