@@ -88,13 +88,13 @@ Module bmFitsCRM
 		If rs.EOF = True Then
 			s = _T("沒有找到符合條件的資料") & "(" & psCustNo & ")"
 			Call frmMsg.ShowMsg(s)
-			Exit Function
+			GoTo L0
 		End If
 
 		' If the user cancels the pick list, the function returns False and psCustNo keeps the
 		' search term.
 		If frmSelect.PickRST(rs, _T("編號|會員名稱|電話|手機|生日"), _T("請選擇會員資料.."), False, 0) = False Then
-			Exit Function
+			GoTo L0
 		End If
 
 		sCustNo = frmSelect.PickCode
@@ -123,7 +123,7 @@ Module bmFitsCRM
 			ElseIf sPayType = "贈送" Then
 				dBalAmtDO = Val(rs("sumamt") & "")
 			Else
-				dBalAmtB = Val(rs("sumamt") & "")
+				dBalAmtB = dBalAmtB + Val(rs("sumamt") & "")
 			End If
 			rs.MoveNext()
 		Loop
@@ -360,7 +360,7 @@ L1:
 			If goFC.GetCodeDscp("PayType", sPayType, sOtherPayTypeDscp) = False Then
 				sOtherPayTypeDscp = ""
 			End If
-			Call WritePayment(psCustNo, sPayType, dCheckAmt, sOtherPayTypeDscp, psCheckNo)
+			Call WritePayment(psCustNo, sPayType, dCheckAmt - dCashAmt - dPayAmt1 - dPayAmt2 - dPayAmt3 - dPayAmt4, sOtherPayTypeDscp, psCheckNo)
 		End If
 
 		' Rcheck holds one row per member, table and business date. The first upload inserts it,
@@ -389,6 +389,7 @@ L1:
 			vSQL += " , checkno = " & QuotStr(psCheckNo)
 			vSQL += " , checkamt = " & dCheckAmt
 			vSQL += " where custno = " & QuotStr(psCustNo)
+			vSQL += " and tblname = " & QuotStr(sTblName)
 			vSQL += " and opdate = " & QuotDate(gOPDate)
 			moCntVIP.Execute(vSQL)
 		End If
@@ -545,7 +546,7 @@ L1:
 			If sPayType = "已開發票" Then
 				dAmtA = Val(rs("sumamt") & "")
 			Else
-				dAmtB = Val(rs("sumamt") & "")
+				dAmtB = dAmtB + Val(rs("sumamt") & "")
 			End If
 			rs.MoveNext()
 		Loop
