@@ -158,12 +158,17 @@ PROC_ERR:
                     mPayItemList(i).Visible = True
                     i = i + 1
                     ' The last button becomes a next-page key, and its Tag holds the ItemNo of the
-                    ' record just shown. The next call filters ItemNo >= that value, so the next
-                    ' page starts from that item. For example, 15 buttons and 20 items put items
+                    ' record after the one just shown. The next call filters ItemNo >= that value,
+                    ' so the next page starts from that item. For example, 15 buttons and 20 items put items
                     ' on buttons 0 to 13 and the next-page key on button 14.
                     If i >= piUbnd - 1 Then '最後一頁按鈕 下一頁的itemNo
                         mPayItemList(i).Text = "下一頁"
-                        mPayItemList(i).Tag = lvRs("ItemNo")
+                        lvRs.MoveNext()
+                        If lvRs.EOF Then
+                            mPayItemList(i).Tag = ""
+                        Else
+                            mPayItemList(i).Tag = lvRs("ItemNo")
+                        End If
                         Exit Do
                     End If
                     lvRs.MoveNext()
