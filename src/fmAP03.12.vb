@@ -282,7 +282,7 @@ Go_Next:
                     sBuf = Replace(sBuf, vbLf, "")
                     sBuf = Replace(sBuf, vbCr, "")
                     sData = sBuf
-                    If sData = sData2 Then Exit For
+                    If sData <> "" And sData = sData2 Then Exit For
                     sData2 = sData
                 Next
                 PortClose(PortID)
@@ -348,6 +348,7 @@ Go_Next:
                 arr = Split(sData, vbCrLf)
 
                 If sPriceCap = "兩" Then
+                    dWeight = Int(Val(Mid(arr(0), 2)) / 0.6 * 16 * 100 + 0.5) / 100
                 ElseIf sPriceCap = "斤" Then
                     ' Skips the leading sign, divides by 0.6 and rounds to two decimals. For
                     ' example, 1.000 becomes 1.6667, which rounds to 1.67.
