@@ -408,9 +408,12 @@ GetError:
 
                     mItemButtonList(liItemPos).TextAlign = ContentAlignment.BottomCenter 'change text alignment
                     mItemButtonList(liItemPos).BackgroundImageLayout = ImageLayout.Stretch  ' set image size
+                    Dim loOldImage As Image = mItemButtonList(liItemPos).BackgroundImage
                     mItemButtonList(liItemPos).BackgroundImage = Image.FromFile(lsItemImage)
+                    If loOldImage IsNot Nothing Then loOldImage.Dispose()
                     lbIsExistItemImagefile = True
                 Else
+                    If mItemButtonList(liItemPos).BackgroundImage IsNot Nothing Then mItemButtonList(liItemPos).BackgroundImage.Dispose()
                     mItemButtonList(liItemPos).BackgroundImage = Nothing
                 End If
             End If
@@ -522,9 +525,12 @@ Errorhandler:
 
                     mItemButtonList(liItemPos).TextAlign = ContentAlignment.BottomCenter 'change text alignment
                     mItemButtonList(liItemPos).BackgroundImageLayout = ImageLayout.Stretch  ' set image size
+                    Dim loOldImage As Image = mItemButtonList(liItemPos).BackgroundImage
                     mItemButtonList(liItemPos).BackgroundImage = Image.FromFile(lsItemImage)
+                    If loOldImage IsNot Nothing Then loOldImage.Dispose()
                     lbIsExistItemImagefile = True
                 Else
+                    If mItemButtonList(liItemPos).BackgroundImage IsNot Nothing Then mItemButtonList(liItemPos).BackgroundImage.Dispose()
                     mItemButtonList(liItemPos).BackgroundImage = Nothing
                 End If
             End If
