@@ -35,12 +35,13 @@ Partial Public Class fmAP03
             ' RecCount counts every note of the type, ignoring psListNo, so later pages still take
             ' the paging branch.
             RecCount = loRs.Item("RecCount")
+            loRs.Close()
 
             vSQL = "SELECT * FROM MENUNote"
             vSQL = vSQL & " WHERE TypeNo = " & psTypeNo
 
             If Not psListNo = "" Then
-                vSQL = vSQL & " And ListNo >= " & psListNo
+                vSQL = vSQL & " And ListNo > " & psListNo
             End If
             vSQL = vSQL & " ORDER BY ListNo"
 
@@ -60,7 +61,7 @@ Partial Public Class fmAP03
                     If X >= MenuNoteCount - 1 Then
                         mNoteButtonList(X).Text = "下一頁"
                         ' The Tag holds the ListNo of the last note shown on this page, and the
-                        ' next page's query keeps rows with ListNo >= that value.
+                        ' next page's query keeps rows with ListNo > that value.
                         mNoteButtonList(X).Tag = loRs.Item("ListNo")
                         mNoteButtonList(X).Visible = True
                         Exit Do
@@ -99,6 +100,7 @@ Partial Public Class fmAP03
 
 Ex:
         On Error Resume Next
+        loRs.Close()
         Exit Sub
 EH:
         ErrorProc(gPOSID & "_DispMenuNote")
@@ -270,10 +272,10 @@ EH:
 
         Select Case gvCDPort
             Case "", "SCREEN", "SCREENFS", "SCREEN2"
+                If viTimer1Cnt > 5 Then viTimer1Cnt = 0
             Case Else
-                ' The customer display on a port is redrawn every 6 ticks. Screen displays never
-                ' reset viTimer1Cnt, so the kitchen-error check below sees the value 1 only on
-                ' their first tick.
+                ' The customer display on a port is redrawn every 6 ticks. Screen displays only
+                ' reset viTimer1Cnt, so the kitchen-error check below also runs every 6 ticks.
                 If viTimer1Cnt > 5 Then
                     DispCD(gvCDType, gvCDPort, mvInitCDtext, "", "")
                     viTimer1Cnt = 0
@@ -328,6 +330,7 @@ EH:
                         End If
                     Else
                         cmdPOQuery.Visible = False
+                        loRs.Close()
                         WriteLog("NO PO")
                         DoEvents()
                     End If
@@ -451,6 +454,9 @@ EH:
 
         ' The panel is cleared, but pList is only appended to, so callers must pass an empty list
         ' or older buttons stay in it.
+        Do While pPanel.Controls.Count > 0
+            pPanel.Controls(0).Dispose()
+        Loop
         pPanel.Controls.Clear()
 
         iBtnSpace = 2    '按鈕距離
