@@ -53,9 +53,8 @@ Partial Public Class fmAP03
     ' Input without a % is first tried as a sequence number in today's MP order number. Only when
     ' nothing matches does it fall through to the text search.
     If lsTmp <> "" And InStr(1, lsTmp, "%", CompareMethod.Text) < 1 Then
-      bmADODB.vSQL = bmADODB.vSQL & "   And OrderNo = " & _
-                     QuotStr("MP" & FormatFS(Now, "yyyyMMDD") & "-" & FormatFS(lsTmp, "0000"))
-      rc = goFC.Execute(bmADODB.vSQL)
+      rc = goFC.Execute(bmADODB.vSQL & "   And OrderNo = " & _
+                     QuotStr("MP" & FormatFS(Now, "yyyyMMDD") & "-" & FormatFS(lsTmp, "0000")))
       If Not rc.EOF Then
         lsOrderNo = rc("OrderNo") & ""
         GoTo L_doOrder
