@@ -58,6 +58,8 @@ Partial Public Class fmAP03
 
             vSQL = "Update PO_H Set Amt = " & lPO.Amt
             vSQL = vSQL & " Where orderno = " & QuotStr(psOrderNo)
+            goFC.BeginTrans()
+            lbTrans = True
             goFC.Execute(vSQL)
 
             vSQL = "Delete From PO_I Where OrderNo = " & QuotStr(psOrderNo)
@@ -120,7 +122,7 @@ Partial Public Class fmAP03
 
         ' All line inserts share one transaction; a failed AddNew jumps to ExitProc, which rolls
         ' back because lbTrans is still True.
-        goFC.BeginTrans()
+        If Not lbTrans Then goFC.BeginTrans()
         lbTrans = True
         ' One PO_I object is reused for every row, so each field must be set again on each pass.
         lPOI = New PO_I
@@ -199,7 +201,7 @@ ExitProc:
 ErrorHandler:
         ErrorProc(gPOSID & "_" & "HoldToPO")
 
-        Resume Next
+        Resume ExitProc
     End Function
     '--------------------------------------------------------------------
     Private Function HoldToPO_T2(psShipDate As String, psOrderNo As String) As Boolean
@@ -250,6 +252,8 @@ ErrorHandler:
 
             vSQL = "Update PO_H Set Amt = " & lPO.Amt
             vSQL = vSQL & " Where orderno = " & QuotStr(psOrderNo)
+            goFC.BeginTrans()
+            lbTrans = True
             goFC.Execute(vSQL)
 
             vSQL = "Delete From PO_I Where OrderNo = " & QuotStr(psOrderNo)
@@ -291,7 +295,7 @@ ErrorHandler:
             If Not lPO.AddNew(goFC) Then GoTo ExitProc
         End If
 
-        goFC.BeginTrans()
+        If Not lbTrans Then goFC.BeginTrans()
         lbTrans = True
         lPOI = New PO_I
         For liRow = 1 To fgTmp.Rows - 1
@@ -363,7 +367,7 @@ ExitProc:
 ErrorHandler:
         ErrorProc(gPOSID & "_" & "HoldToPO_T2")
 
-        Resume Next
+        Resume ExitProc
     End Function
     '--------------------------------------------------------------------
     Private Function PrePayToPO(piTypeNO As Integer, psItemName As String) As Boolean
@@ -489,7 +493,7 @@ ExitProc:
 ErrorHandler:
         ErrorProc(gPOSID & "_" & "PrePayToPO")
 
-        Resume Next
+        Resume ExitProc
     End Function
     '--------------------------------------------------------------------
 
