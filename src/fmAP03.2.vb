@@ -61,10 +61,10 @@ Partial Class fmAP03
             WriteAPLog("BKPOS02", _T("訂單訂金", ""), _T("單號", "") & ":" & psOrderNo & _T("無法對應", ""), Nothing)
             Call WriteLog(_T("訂單訂金", "") & _T("單號", "") & ":" & psOrderNo & _T("無法對應", ""))
         End If
-        rsDOItem.Close()
 
 EndProc:
         On Error Resume Next
+        rsDOItem.Close()
         Exit Sub
 Err_Handle:
         ' Any failure above lands here, so the update may already be saved when the order file was
