@@ -274,11 +274,9 @@ Err_Renamed:
 				' The note button toggles: if the text is already in the note it is removed and
 				' its surcharge taken off, otherwise added. E.g. qty 2, Tag 10, unit 50: unit
 				' becomes 60, amount rises by 20.
-				If InStr(1, WNote, Sitem) > 0 Then
-					' Remove ".item" first so the separator goes with it; the bare form covers a
-					' note at the start.
-					WNote = Replace(WNote, "." & Sitem, "")
-					WNote = Replace(WNote, Sitem, "")
+				If NoteHasItem(WNote, Sitem) Then
+					' The item is removed as a whole entry together with its separator.
+					WNote = RemoveNoteItem(WNote, Sitem)
 					If WAddPrice <> 0 Then
 						Total = Total - Qty * WAddPrice
 						fgTmp(fgTmp.Row, 5) = lPrice - WAddPrice
@@ -289,6 +287,7 @@ Err_Renamed:
 						
 					End If
 				Else
+					If Len(CStr(WNote)) + Len(CStr(Sitem)) + IIf(CStr(WNote) = "" Or CStr(Sitem) = "-", 0, 1) > 30 Then GoTo ErrHandler
 					If WAddPrice <> 0 Then
 						Total = Total + Qty * WAddPrice
 						fgTmp(fgTmp.Row, 5) = lPrice + WAddPrice
@@ -308,8 +307,8 @@ Err_Renamed:
 							WNote = WNote & "." & Sitem
 						End If
 					End If
-					' The note is cut to 30 characters, but any surcharge has already been
-					' applied.
+					' The note is cut to 30 characters; an option that would not fit is not
+					' applied above.
 					WNote = Mid(WNote, 1, 30)
 				End If
 				fgTmp(fgTmp.Row, FGTMP_ItemNote) = WNote
@@ -335,4 +334,22 @@ Err_Renamed:
 		GoTo ErrHandler
 		Resume Next
 	End Sub
+	
+	Private Function NoteHasItem(ByVal sNote As String, ByVal sItem As String) As Boolean
+		If sItem = "-" Then Return LeftFS(sNote, 1) = "-"
+		If LeftFS(sNote, 1) = "-" Then sNote = Mid(sNote, 2)
+		Return InStr(1, "." & sNote & ".", "." & sItem & ".") > 0
+	End Function
+	
+	Private Function RemoveNoteItem(ByVal sNote As String, ByVal sItem As String) As String
+		Dim sHead As String = ""
+		If sItem = "-" Then Return Mid(sNote, 2)
+		If LeftFS(sNote, 1) = "-" Then
+			sHead = "-"
+			sNote = Mid(sNote, 2)
+		End If
+		sNote = Replace("." & sNote & ".", "." & sItem & ".", ".", 1, 1)
+		If Len(sNote) <= 2 Then Return sHead
+		Return sHead & Mid(sNote, 2, Len(sNote) - 2)
+	End Function
 End Class
