@@ -123,9 +123,10 @@ Partial Public Class fmAP03
                 Call bmBase.DispCD(bmBK3.gvCDType, bmBK3.gvCDPort, vMsg, vMsg1, "")
             End If
             If bmBK3.gvCDType = "SCREEN" Then
-                ' Takes the newest two rows, newest first. The newest fills vMsg1 only while it is
-                ' still empty, which is when no port branch above filled it. The older row then
-                ' fills vMsg.
+                ' Takes the newest two rows, newest first. The newest fills vMsg1 and the older
+                ' row then fills vMsg.
+                vMsg = ""
+                vMsg1 = ""
                 For iRow = fgTmp.Rows - 1 To fgTmp.Rows - 2 Step -1
                     vQty = fgTmp.Item(iRow, 3)
                     vPrice = fgTmp.Item(iRow, 4)
@@ -230,11 +231,24 @@ ErrProc:
         sMsg = ""
         vAns = ""
         If bmBase.LeftFS(psAvailTime, 4) = "[DC]" Then
-            vOpDay = VB.Mid(psAvailTime, 5)
+            vTimes = Split(Trim(VB.Mid(psAvailTime, 5)), " ")
+            vOpDay = vTimes(0)
             ' Monday counts as 1 through Sunday as 7, taken from the business date gOPDate rather
-            ' than the clock. The day passes if its digit appears anywhere after the prefix.
+            ' than the clock. The day passes if its digit appears in the day list.
             vWeekDay = VB.Weekday(CDate(bmBK3.gOPDate), FirstDayOfWeek.Monday)
-            If InStr(1, vOpDay, vWeekDay) < 1 Then
+            bTemp = (InStr(1, vOpDay, vWeekDay) > 0)
+            If bTemp And UBound(vTimes) >= 1 Then
+                vNowTime = bmBase.FormatFS(Now(), "hhmm")
+                vTimes = Split(Replace(vTimes(1), ":", ""), "~")
+                vFr = vTimes(0)
+                vTo = vTimes(UBound(vTimes))
+                If vFr < vTo Then
+                    bTemp = Not (vNowTime < vFr Or vNowTime > vTo)
+                Else
+                    bTemp = Not (vNowTime < vFr And vNowTime > vTo)
+                End If
+            End If
+            If bTemp = False Then
                 ' For this customer staff may override after confirming; declining leaves the
                 ' result False.
                 If bmBK3.gvCustApp = "RENRAZO" Then        '20110923 P1.1 暫時慢初期階段給, 要求讓行政可加點
