@@ -333,10 +333,10 @@ Partial Public Class fmAP03
         lsDDCustFile = ls1 & lsFN & "_" & gStoreID & ".TXT"
 
         ' The registry value holds the date of the last successful customer export. When it is
-        ' empty or a valid date, the cutoff becomes the closing date if CUST has rows. If CUST is
+        ' empty or not a valid date, the cutoff becomes the closing date if CUST has rows. If CUST is
         ' empty, the cutoff is empty and the export is skipped.
         lsAppendDate = GetSetting("AP7", "AP209", "DDCustLastDate")
-        If lsAppendDate = "" Or IsDate(lsAppendDate) Then
+        If lsAppendDate = "" Or Not IsDate(lsAppendDate) Then
             vSQL = "Select Count(*) as cc From Cust"
             Dim rsCnt As FitsRS
             rsCnt = goFC.Execute(vSQL, 0)
