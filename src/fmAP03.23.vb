@@ -125,8 +125,6 @@ Partial Public Class fmAP03
                                 ' unit price. Example: qty 3 at 20, swap 1: the row becomes qty 2,
                                 ' amount 40, and the new item is inserted as a separate row.
                                 If vQty < vOldQty Then
-                                    fgTmp(fgTmp.Row, 3) = vOldQty - vQty
-                                    fgTmp(fgTmp.Row, 4) = dOldPrice * (vOldQty - vQty)
                                     bReplaceAll = False
                                 End If
                             End If
@@ -240,6 +238,8 @@ Partial Public Class fmAP03
                                     fgTmp.Row = fgTmp.Rows - 1
                                 End If
                             Else
+                                fgTmp(iRow, 3) = vOldQty - vQty
+                                fgTmp(iRow, 4) = dOldPrice * (vOldQty - vQty)
                                 AddFgTmp(oItem, iRow)
                                 ' Inserting shifted the rows below down by one, so the running
                                 ' numbers in column 0 are rewritten.
