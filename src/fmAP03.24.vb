@@ -167,18 +167,18 @@ Partial Public Class fmAP03
         End If
 
         ' This runs after open-price entry. For takeout or delivery, a configured tier 2 or 3
-        ' price replaces whatever price was chosen above.
+        ' price replaces the tier price chosen above. A price typed for an open-price item is kept.
         Select Case mvTblGroup
             Case _T("外帶"), _T("外送")
                 Select Case msTakeOutPriceType
                     Case "2"
-                        If loFGRow.Price2Cap <> "" And loFGRow.Price2 <> 0.01D Then
+                        If lsOpenCode <> "Y" And loFGRow.Price2Cap <> "" And loFGRow.Price2 <> 0.01D Then
                             loFGRow.Price = loFGRow.Price2
                             loFGRow.PriceType = "2"
                             loFGRow.PriceCap = loFGRow.Price2Cap
                         End If
                     Case "3"
-                        If loFGRow.Price3Cap <> "" And loFGRow.Price3 <> 0.01D Then
+                        If lsOpenCode <> "Y" And loFGRow.Price3Cap <> "" And loFGRow.Price3 <> 0.01D Then
                             loFGRow.Price = loFGRow.Price3
                             loFGRow.PriceType = "3"
                             loFGRow.PriceCap = loFGRow.Price3Cap
@@ -710,9 +710,9 @@ Partial Public Class fmAP03
         ' Exiting here keeps normal flow from falling into the handler.
         Exit Sub
 ErrorHandler:
-        ' Resume Next continues at the statement after the one that failed, so after ErrorProc
-        ' logs an error the method goes on with whatever partial state loFGRow holds.
-        ErrorProc(gPOSID & "_AddOrderTmp") : Resume Next
+        ' After ErrorProc logs an error the method stops, so no row is added from the partial
+        ' state loFGRow holds.
+        ErrorProc(gPOSID & "_AddOrderTmp") : Exit Sub
     End Sub
 
 End Class
