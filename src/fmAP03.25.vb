@@ -123,7 +123,7 @@ ErrorRtn:
             Case Is < 0
             Case 0
                 '固定金額折扣
-            Case Is > 0 And puItem.Price < 1
+            Case Is < 1
                 ' 百分比折扣
                 If i < 1 Then
                     lvItemCode = _T("請先在左邊品項區選擇要折扣的商品!", "")
@@ -378,7 +378,7 @@ ErrorRtn:
     ''' points on the IC card, and any other flag deducts them. "P+5" with quantity 3 handles 15
     ''' points.
     ''' </summary>
-    Private Function IC_PointProc(ByVal puOrderItem As OrderItem) As Boolean
+    Private Function IC_PointProc(ByRef puOrderItem As OrderItem) As Boolean
         '888操作
         '累積
         ' -----功能說明------
