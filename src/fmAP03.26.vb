@@ -133,8 +133,8 @@ Partial Public Class fmAP03
 
         End If
 
-        ' This reads the last grid row, which is the appended row when piRow is 0.
-        liNextRow = fgTmp.Rows - 1
+        ' This reads the added row: piRow when inserting, otherwise the last grid row.
+        If piRow > 0 Then liNextRow = piRow Else liNextRow = fgTmp.Rows - 1
         Select Case gvCustApp
             Case "TALBEMEX"
                 lsItem = fgTmp(liNextRow, 1)
@@ -179,6 +179,7 @@ errHandler2:
 
         ' A negative amount is shown as change owed, without asking for cash.
         If pdCashAmt < 0 Then
+            ldCashChange = Abs(pdCashAmt)
             psChangeMsg = _T("找零", "") & ":" & Abs(pdCashAmt)
             DisplblMsg(lblMsg, psChangeMsg, 1)
 
