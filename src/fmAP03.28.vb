@@ -310,7 +310,7 @@ Err_Renamed:
         If Not bmCTK.ProcCTK(lrCTK, False) Then
             lsMsg = lrCTK.ErrorMsg
             Call frmMsg.ShowMsg(lsMsg, "", False)
-            Call WriteLog(vMsg)
+            Call WriteLog(lsMsg)
             GoTo Err_Exit
         End If
         ' The second reply field is the service's own reference. It replaces lsCheckNo for the
