@@ -25,6 +25,8 @@ Partial Public Class fmAP03
 		Dim lvItemDelay As Boolean
 		Dim lvpoNo As String
 		Dim lvpoNo2 As String
+		Dim lvSavedRows As New System.Collections.Generic.List(Of Integer)
+		Dim lvSeqTaken As Boolean = False
 
 
 		On Error GoTo AddErr2
@@ -98,6 +100,7 @@ Partial Public Class fmAP03
 						GoTo AddErr
 					End If
 					miTblSeq = lvRow
+					lvSeqTaken = True
 					.OrderPID = msTblName & "-" & CStr(miTblSeq)
 					.TblSeq = miTblSeq
 					lvNewHD = True
@@ -313,6 +316,7 @@ ProcItem:
 							fgTmp(lvRow, FGTMP_RNo) = -1
 						End If
 						fgTmp.Cell(C1.Win.C1FlexGrid.Classic.CellPropertySettings.flexcpBackColor, lvRow, 0, lvRow, fgTmp.Cols - 1) = Color.LightGray
+						lvSavedRows.Add(lvRow)
 					End If
 
 					If Mid(.ItemName, 1, 4) = _T("訂單提貨") Or Mid(.ItemName, 1, 3) = _T("訂金單") Or Mid(.ItemName, 1, 4) = _T("訂單提領") Then
@@ -449,6 +453,7 @@ ProcItem:
 					If Not lvRs.EOF Then
 						aTblType = lvRs("TblType") & ""
 					End If
+					lvRs.Close()
 					vSQL = "select code , Dscp  , Remark from xxcode "
 					vSQL = vSQL & " where codetype = 'AreaPrinter' "
 					vSQL = vSQL & "   And Code = " & QuotStr(aTblType)
@@ -456,6 +461,7 @@ ProcItem:
 					If Not lvRs.EOF Then
 						lvPrinter = lvRs("Dscp") & ""
 					End If
+					lvRs.Close()
 					' "X" as the area printer skips only the main slip. The copy below still runs.
 					If lvPrinter = "X" Then
 						GoTo Next1
@@ -576,6 +582,11 @@ UpdateOrderTime:
 
 		If lvCommited Then
 			FitsDB.goFC.RollbackTrans()
+			For Each lvSavedRow As Integer In lvSavedRows
+				fgTmp(lvSavedRow, FGTMP_RNo) = 0
+			Next
+			' The new header went with the rollback, so a retry takes a new table sequence.
+			If lvSeqTaken Then miTblSeq = 0
 		End If
 
 		Exit Function
