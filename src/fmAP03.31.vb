@@ -429,7 +429,7 @@ Partial Public Class fmAP03
                                 s &= vbCrLf & _T("電 話:", "") & oRs.Item("Tel1")
                                 If (oRs.Item("Mobile") & "") <> "" Then s &= vbCrLf & _T("手 機:", "") & oRs.Item("Mobile")
                                 If (oRs.Item("CustSName") & "") <> "" Then s &= vbCrLf & _T("簡 稱:", "") & oRs.Item("CustSName")
-                                If (oRs.Item("GoodThru") & "") <> "" Then s &= vbCrLf & _T("有效期限:", "") & oRs.Item("GoodThru")
+                                If (oRs.Item("GoodThru") & "") <> "" Then s &= vbCrLf & _T("有效期限:", "") & oRs.Item("GoodThru") & v
                                 If (oRs.Item("Dept") & "") <> "" Then s &= vbCrLf & _T("部 門", "") & oRs.Item("Dept")
                                 If (oRs.Item("Title") & "") <> "" Then s &= vbCrLf & _T("職 稱:", "") & oRs.Item("Title")
                                 If (oRs.Item("BNo") & "") <> "" Then
