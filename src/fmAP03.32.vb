@@ -104,7 +104,7 @@ ErrHand:
 
             '餐廳分類商品不可手動增減數量之判斷 2007.08.28
             If gvCustApp = "MILK" Or gvCustApp = "LY9Y" Or gvCustApp = "LY9T" Or gvCustApp = "LYST" Or gvCustApp = "LYSD" Or gvCustApp = "LYSG" Then
-                If fgTmp(vRow, 8) = "988" Then
+                If fgTmp(vRow, 8) = "988" Or fgTmp(vRow, 8) = "998" Then
                     Exit Sub
                 End If
             End If
@@ -165,8 +165,8 @@ ErrHand:
             End If
 
             '餐廳分類商品不可手動增減數量之判斷 2007.08.28
-            If gvCustApp = "LY9Y" Or gvCustApp = "LY9T" Or gvCustApp = "LYST" Or gvCustApp = "LYSD" Or gvCustApp = "LYSG" Then
-                If fgTmp(vRow, 8) = "998" Then
+            If gvCustApp = "MILK" Or gvCustApp = "LY9Y" Or gvCustApp = "LY9T" Or gvCustApp = "LYST" Or gvCustApp = "LYSD" Or gvCustApp = "LYSG" Then
+                If fgTmp(vRow, 8) = "988" Or fgTmp(vRow, 8) = "998" Then
                     Exit Sub
                 End If
             End If
