@@ -19,6 +19,7 @@ Partial Public Class fmAP03
         Dim liCtr3 As Integer
         Dim lsCostName As String
         Dim lsRMSG() As String
+        Dim lbSaved As Boolean = False
 
         lvCheckAmt = CDec(Me.lblCheckAmt.Tag)
         ' A positive mvCheckAlertAmtA is a hard limit: non-ADMIN users above it need a login, and
@@ -181,6 +182,7 @@ Partial Public Class fmAP03
         ' be checked out again.
         If SaveOrderCheck(True, False, "") = False Then
         Else
+            lbSaved = True
             If gsTableService = "Y" Then
                 fmTblInfo.ClearTblStatus(Me.msTblName)
             End If
@@ -228,8 +230,10 @@ L1:     '2018/03/15 2.1 故意放著, 作為手動設定使用 on error resume n
         Exit Sub
 L2:     '
         ErrorProc(gPOSID & "_cmdCheck_Click")
-        ' Execution continues at the statement after the one that failed, not at L1.
-        Resume Next
+        ' Before the bill is saved, execution continues at L1, so the remaining checkout steps are
+        ' not run. Once it is saved, the clean-up after the failed statement still runs.
+        If lbSaved Then Resume Next
+        Resume L1
     End Sub
 
 
