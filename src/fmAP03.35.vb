@@ -51,7 +51,7 @@ Partial Public Class fmAP03
             ' This runs after lblDiscount.Tag is set, and lblCheckAmt.Tag is read below as the
             ' amount due, so keep this order.
             CalcCheckAmt()
-            lvDiscount = CDec(lblDiscount.Text)
+            lvDiscount = lvPromoAmt
         End If
         Dim lvBNo As String : lvBNo = ""
         lvSure = "是否輸入統編?"
@@ -61,12 +61,12 @@ GetBNo:
             ' A tax ID must be exactly 8 characters.
             If lvKeyIn.Length <> 8 Then
                 lvSure = _T("必需輸入8碼數字,是否重新輸入?", "")
-                If frmSure.ShowMsg(lvSure, "", True) Then GoTo GetBNo
+                If frmSure.ShowMsg(lvSure, "", True) Then GoTo GetBNo Else GoTo SkipBNo
             End If
             ' Eight zeros is rejected separately from the CheckBNo check.
             If lvKeyIn = "00000000" Then
                 lvSure = _T("統編號檢查錯誤:" & lvKeyIn & "是否重新輸入?", "")
-                If frmSure.ShowMsg(lvSure, "", True) Then GoTo GetBNo
+                If frmSure.ShowMsg(lvSure, "", True) Then GoTo GetBNo Else GoTo SkipBNo
             End If
             If Not CheckBNo(lvKeyIn) Then
                 lvSure = _T("統編號檢查錯誤:" & lvKeyIn & "是否重新輸入?", "")
@@ -96,6 +96,7 @@ GetBNo:
                     Call DispCD(gvCDType, gvCDPort, vL1, vL2, vL3)
             End Select
         End If
+SkipBNo:
 
         Dim lvCarrierCode As String : lvCarrierCode = ""
         lvSure = "是否輸入載具號碼?"
