@@ -23,7 +23,9 @@ Partial Public Class fmAP03
         rs = goFC.Execute(vSQL, 0)
         If Not rs.EOF Then
             vFileDate = rs("FileDate") & ""
-            If CVDate(vFileDate) > CVDate(pvCheckLastUpdate) Then
+            If vFileDate = "" Then
+                IsOCheckDataOK = True
+            ElseIf CVDate(vFileDate) > CVDate(pvCheckLastUpdate) Then
                 Exit Function
             Else
                 IsOCheckDataOK = True
@@ -391,12 +393,14 @@ ErrorHandler:
         Dim vPriceType As String
         Dim vNewQty As Decimal
         Dim vDelQty As Decimal
+        Dim vOrgPrice As Decimal
 
         vRow = piRow
         vTypeNo = fgTmp.Item(vRow, 8)
         vItemName = fgTmp.Item(vRow, 1)
         vQty = Val(fgTmp.Item(vRow, 3))
         vItemPrice = Val(fgTmp.Item(vRow, 5))
+        vOrgPrice = vItemPrice
         vPriceType = fgTmp.Item(vRow, 6)
         vDiscountDataCap = fgTmp.Item(vRow, 2)
         vDelQty = bmBase.ValFS(fgTmp.Item(vRow, FGTMP_DelMark))
@@ -504,13 +508,13 @@ ErrorHandler:
         If vCode = "S" Then
             If Not frmNumKey.ShowInput(vValue, _T("輸入要設定的單價", ""), "") Then Exit Sub
             vPrice = ValFS(vValue)
+        Else
+            ' A code such as "80%" becomes rate 80, so a 150 price becomes 150 * 80 / 100 = 120 before
+            ' rounding.
+            vCode = Replace(vCode, "%", "")
+            vDiscountRate = CInt(Val(vCode))
+            vPrice = vItemPrice * vDiscountRate / 100
         End If
-
-        ' A code such as "80%" becomes rate 80, so a 150 price becomes 150 * 80 / 100 = 120 before
-        ' rounding.
-        vCode = Replace(vCode, "%", "")
-        vDiscountRate = CInt(Val(vCode))
-        vPrice = vItemPrice * vDiscountRate / 100
 
         vPrice = RoundDiscount(vPrice, mvDiscountRound)
         vDiscountDataType = "D"
@@ -585,13 +589,13 @@ ErrorHandler:
 
                 ' The original line is reduced only after AddNew succeeds, so a failed insert
                 ' leaves that line's quantity and amount untouched.
-                vSQL = "Update OrderI set Amt = Amt - " & vItemPrice * vNewQty
+                vSQL = "Update OrderI set Amt = Amt - " & vOrgPrice * vNewQty
                 vSQL = vSQL & " , Qty = Qty - " & vNewQty
                 vSQL = vSQL & " , UpdDate = " & goFC.GetDateString
                 vSQL = vSQL & " Where RNo = " & piRNo
                 goFC.Execute(vSQL, 0)
 
-                fgTmp.Item(vRow, 4) = Val(fgTmp.Item(vRow, 4)) - CDbl(vItemPrice * vNewQty)
+                fgTmp.Item(vRow, 4) = Val(fgTmp.Item(vRow, 4)) - CDbl(vOrgPrice * vNewQty)
                 fgTmp.Item(vRow, 3) = vQty - vNewQty
 
                 Dim rst As New OrderItem
