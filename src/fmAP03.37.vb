@@ -125,14 +125,15 @@ Partial Public Class fmAP03
                 'if result is set price(code=S)then get new price
                 If frmNumKey.ShowInput(vPassword, _T("輸入要設定的單價", ""), "") = False Then GoTo L2
                 vNewPrice = ValFS(vPassword)
+            Else
+                vResult = Replace(vResult, "%", "")
+                vDiscount = Val(vResult)
+                ' The chosen code is read as the percentage of the price kept once "%" is removed. For
+                ' example, "80%" on a unit price of 120 gives 96, which is then rounded by the
+                ' discount-round setting. With quantity 2 the line amount becomes 192.
+                vNewPrice = vPrice * vDiscount / 100
+                vNewPrice = RoundDiscount(vNewPrice, mvDiscountRound)
             End If
-            vResult = Replace(vResult, "%", "")
-            vDiscount = Val(vResult)
-            ' The chosen code is read as the percentage of the price kept once "%" is removed. For
-            ' example, "80%" on a unit price of 120 gives 96, which is then rounded by the
-            ' discount-round setting. With quantity 2 the line amount becomes 192.
-            vNewPrice = vPrice * vDiscount / 100
-            vNewPrice = RoundDiscount(vNewPrice, mvDiscountRound)
             Price = vNewPrice * vQty
             fgTmp.Item(vRow, 5) = vNewPrice
             ' Marking the line "D" and adding the percentage to its name is what the checks above
