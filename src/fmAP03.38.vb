@@ -104,6 +104,7 @@ Partial Public Class fmAP03
          Amt1 = CDec(lblPayAmt1.Tag)
          mvCashTypeAmt = Amt1
       End If
+      Amt1 = CDec(lblPayAmt1.Tag)
 
       ' mvCashTypeAmt keeps its value between clicks, so once any cash amount is above zero, every
       ' later slot edit also recomputes the balance. Example: total 1000, slot 2 holds 300, and
@@ -207,6 +208,7 @@ ErrHand:
          Amt2 = CDec(lblPayAmt2.Tag)
          mvCashTypeAmt = Amt2
       End If
+      Amt2 = CDec(lblPayAmt2.Tag)
 
       If mvCashTypeAmt > 0 Then
          showBalance = orgCheckAmt - (Amt1 + Amt2 + Amt3 + Amt4)
@@ -306,6 +308,7 @@ ErrHand:
          Amt3 = CDec(lblPayAmt3.Tag)
          mvCashTypeAmt = Amt3
       End If
+      Amt3 = CDec(lblPayAmt3.Tag)
 
       If mvCashTypeAmt > 0 Then
          showBalance = orgCheckAmt - (Amt1 + Amt2 + Amt3 + Amt4)
@@ -410,6 +413,7 @@ ErrHand:
          Amt4 = CDec(lblPayAmt4.Tag)
          mvCashTypeAmt = Amt4
       End If
+      Amt4 = CDec(lblPayAmt4.Tag)
 
       If mvCashTypeAmt > 0 Then
          showBalance = orgCheckAmt - (Amt1 + Amt2 + Amt3 + Amt4)
