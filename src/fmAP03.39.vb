@@ -36,10 +36,10 @@ Partial Public Class fmAP03
         vSQL = vSQL & " From PO_H"
         If msTblName = "補帳" Then
             ' For the 補帳 table, the search runs from seven days ago up to, but not including, the
-            ' remembered order date. Other tables see only today's and the operating date's
+            ' operating date. Other tables see only today's and the operating date's
             ' orders.
             vSQL = vSQL & " Where ( OrderDate >= " & goFC.QuotDate(Format(DateAdd(DateInterval.Day, -7, Date.Now), "yyyy/MM/dd"))
-            vSQL = vSQL & "    And  OrderDate < " & goFC.QuotDate(vOrderDate) & " )"
+            vSQL = vSQL & "    And  OrderDate < " & goFC.QuotDate(gOPDate) & " )"
         Else
             vSQL = vSQL & " Where ( OrderDate = " & goFC.QuotDate(Date.Now)
             vSQL = vSQL & "    OR  OrderDate = " & goFC.QuotDate(gOPDate) & " )"
@@ -410,7 +410,7 @@ ERR_PROC:
         vSQL = vSQL & " Order by ListNo "
         oRs = goFC.Execute(vSQL, 0)
         If oRs.EOF Then
-            GoTo EXE_EXIT
+            GoTo EXE_CALC
         End If
         vPriceCap = ""
         vItemType = ""
@@ -458,6 +458,7 @@ ERR_PROC:
 
             oRs.MoveNext()
         Loop
+EXE_CALC:
         CalcTotal()
 
         If vNote <> "" Then
