@@ -226,6 +226,7 @@ ExitSub:
 
             vSQL = "Update OrderI set Amt = " & larAmt
             vSQL = vSQL & " , Remark = '' "
+            vSQL = vSQL & " , Delmark = '' "
             vSQL = vSQL & " , UpdDate = " & goFC.GetDateString
             vSQL = vSQL & " Where RNo = " & piRNo
 
@@ -395,7 +396,7 @@ ExitSub:
             vSQL = vSQL & " Where RNo = " & piRNo
             goFC.Execute(vSQL, iRtn)
 
-            lsRemark = lOrderI.ItemName & _T("=> 招待修改數量: ", "") & larQty & "=>" & (larQty = larNewQty)
+            lsRemark = lOrderI.ItemName & _T("=> 招待修改數量: ", "") & larQty & "=>" & (larQty - larNewQty)
             WriteLog(lsRemark)
 
 
