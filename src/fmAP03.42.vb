@@ -75,9 +75,12 @@ Partial Public Class fmAP03
                     ' toggle.
                     ldBillCnt = ldItemQty_Add * ldKitchenPrice
                     fgTmp.Item(liRow, 4) = ldBillCnt
-                    ' Clears the whole note, not only the reason that was appended when the row
+                    ' Removes only the reason that was appended after the last "." when the row
                     ' was made complimentary.
-                    fgTmp.Item(liRow, FGTMP_ItemNote) = ""
+                    lcDscp = fgTmp.Item(liRow, FGTMP_ItemNote) & ""
+                    If InStrRev(lcDscp, ".") > 0 Then
+                        fgTmp.Item(liRow, FGTMP_ItemNote) = lcDscp.Substring(0, InStrRev(lcDscp, ".") - 1)
+                    End If
                     CalcTotal()
                 Else
                     '尚未設定招待
