@@ -62,9 +62,9 @@ Partial Public Class fmAP03
                             GoTo ExitSub
                         End If
                         If gvCustApp = "T2" Then
-                            HoldToPO_T2(sDate, "")
+                            If HoldToPO_T2(sDate, "") = False Then GoTo ExitSub
                         Else
-                            HoldToPO(sDate, "")
+                            If HoldToPO(sDate, "") = False Then GoTo ExitSub
                         End If
                         LoadHPCount()
                     Else
@@ -212,6 +212,7 @@ ERROR_Renamed:
                     WriteLog("HoldTableService" & sMsg)
                 End If
             End If
+            If oOH1.OrderPID = "" Then oOH1.OrderPID = msTblName & "-" & CStr(miTblSeq)
             WriteLog("HoldTableService:PrintPreOrder")
             PrintPreOrder(oOH1.OrderPID, "")
         Else
