@@ -223,12 +223,13 @@ ErrHand:
 
         Dim lvRow As Integer
         lvRow = fgTmp.Row
-        mvRcNo = ValFS(fgTmp(lvRow, FGTMP_RNo))
         If lvRow < 1 Then
             lvMsg = _T("請選品項退單", "")
             frmMsg.ShowMsg(lvMsg, "", False)
             Exit Sub
-        ElseIf mvRcNo < 1 Then
+        End If
+        mvRcNo = ValFS(fgTmp(lvRow, FGTMP_RNo))
+        If mvRcNo < 1 Then
             lvMsg = _T("新點品項無法退單", "")
             DisplblMsg(lblMsg, lvMsg, 0)
             Exit Sub
