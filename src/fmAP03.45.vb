@@ -369,7 +369,7 @@ ErrorHandler:
             frmMsg.ShowMsg(sTmp)
             GoTo ExitHandler
         End If
-        If Not IsNumeric(sKeyValue) Then
+        If Not System.Text.RegularExpressions.Regex.IsMatch(sKeyValue, "^[0-9]{8}$") Then
             sTmp = _T("必需輸入8碼數字")
             frmMsg.ShowMsg(sTmp)
 
