@@ -403,6 +403,14 @@ ErrHandler:
         vsItemCode = fgTmp.Item(vRow, Fgtmp_ItemCode)
         vsFgDiscCap = fgTmp(vRow, 7)
 
+        vInStr = InStr(1, vsItemName, "*", CompareMethod.Binary)
+        Select Case vsFgDiscCap
+            Case "S1", "SN", "SD"
+                If vInStr > 1 And vlOrgPrice = 0 Then
+                    vlOrgPrice = Val(Mid(vsItemName, vInStr + 1))
+                End If
+        End Select
+
         '過濾非法金額項目
         If vlOrgPrice <= 0 Then
             vsMsg = bmBase._T("單價為負, 無法折價", "")
@@ -422,13 +430,6 @@ ErrHandler:
         End If
 
         'Ok, select Discount 
-        vInStr = InStr(1, vsItemName, "*", CompareMethod.Binary)
-        Select Case vsFgDiscCap
-            Case "S1", "SN", "SD"
-                If vInStr > 1 And vlOrgPrice = 0 Then
-                    vlOrgPrice = Val(Mid(vsItemName, vInStr + 1))
-                End If
-        End Select
         ' Base items, meaning those with type 100 or above or with the ND discount cap, are
         ' refused unless discounting ND items is enabled.
         If Val(vsTypeNo) >= 100 Or vsFgDiscCap = "ND" Then
