@@ -126,6 +126,7 @@ Partial Public Class fmAP03
                 If frmNumKey.ShowInput(vPassword, _T("輸入要折價的金額(每份)", ""), "") = False Then GoTo ExitHandler
 
                 vDiscount = ValFS(vPassword)
+                If vDiscount <= 0 Or vDiscount > vPrice Then GoTo ExitHandler
             Else
                 vNewDscp = Replace(vNewDscp, "%", "")
                 vDiscountRate = Val(vNewDscp)
@@ -308,6 +309,7 @@ errhand:
         vCurRow = fgTmp.Row
         ' The last row has nothing below it to swap with.
         If vCurRow >= fgTmp.Rows - 1 Then Exit Sub
+        If ValFS(fgTmp.Tag) >= vCurRow Then Exit Sub
 
         Dim vItemOrder, vItemName, vRowData, vTmpRowData1 As Object
         vItemOrder = fgTmp.Cell(CellPropertySettings.flexcpAlignment, fgTmp.Row, 1)
