@@ -220,7 +220,7 @@ CONTINUED:
                 loRS = goFC.Execute(vSQL, 0)
 
                 If loRS.EOF = False Then
-                    lsMNo = loRS.Item("Remark")
+                    lsMNo = loRS.Item("Remark") & ""
                     ' Remark is only used as a type name when it starts with "&H"; for
                     ' "&HFF0000=>note" the name is "&HFF0000".
                     If Mid(lsMNo, 1, 2) = "&H" Then
