@@ -88,7 +88,7 @@ exitProc:
         Exit Function
 errHandle:
         ErrorProc(gPOSID & "_getMenuItem")
-        Resume Next
+        Resume exitProc
     End Function
 
 
