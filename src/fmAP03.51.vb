@@ -505,12 +505,13 @@ SubErr:
             ' transactions.
             .UserID = "MANNUL"
 
-            ' A failed insert is only logged and the function still returns True. mvLogRno is
+            ' A failed insert is logged and the function returns False. mvLogRno is
             ' filled only when the insert succeeds and no earlier number exists.
             If Not .AddNew(FitsDB.goFC) Then
                 '記錄
                 sMsg = gPOSID & " : 寫入VCardLog失敗"
                 WriteLog(sMsg)
+                GoTo SubExit
             Else
                 sMsg = "ADD VCardLog.RNo=" & .RNo
                 WriteLog(sMsg)
