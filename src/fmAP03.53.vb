@@ -496,7 +496,7 @@ TH_CalcCanDeduct_Err:
         Dim liRow As Integer
 
         loOH = New FitsGrid(fgTmp)
-        If loOH.Rows = 0 Then GoTo DRADAVEX_TK_Exists_Exit
+        If loOH.Rows = 0 Then GoTo DRADAVEX_TK_Exists_Table
         For liRow = 0 To loOH.LastRow
             lcItemName = loOH.Item(liRow, FGTMP_ItemNote)
             If lcItemName = "" Then Continue For
@@ -514,6 +514,7 @@ TH_CalcCanDeduct_Err:
             End If
         Next liRow
 
+DRADAVEX_TK_Exists_Table:
         goFC.SQL = "Select * from orderi " & _
                     " where opdate is null " & _
                     "   and remark like " & QuotStr(psTKNo & "%")
