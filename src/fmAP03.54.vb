@@ -58,8 +58,9 @@ ErrHandle:
             If Not SaveNewOrder(gOPDate, miTblSeq, "", "") Then
                 vItemNote = _T("寫入調整點單資料錯誤", "")
                 frmMsg.ShowMsg(vItemNote, "", False)
-                ' A failed save returns before CalcTotal and before the check amount changes,
-                ' though the row is already in fgTmp.
+                ' A failed save takes the added row back out of fgTmp and returns before CalcTotal
+                ' and before the check amount changes.
+                fgTmp.Rows = fgTmp.Rows - 1
                 Exit Sub
             End If
         End If
