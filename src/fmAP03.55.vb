@@ -163,7 +163,7 @@ ErrorHand:
             vvPoint = pbrs("TxnPoint")
             ' A new reference from the current time is used as both reference arguments of the
             ' reversal.
-            vvRefCheckNo = Format(Now, "yyMMddhhmmss")
+            vvRefCheckNo = Format(Now, "yyMMddHHmmss")
             vvTxnDept = pbrs("TxnDept") & ""
         Else
             vpsErr = _T("無對應沖正健康幣交易資料: VCardLog, 請與資訊部門聯繫 : ", "") & vvCardNo
@@ -275,7 +275,7 @@ ErrorHand:
             vvRMM_STR = pbrs("Remark") & ""
             vvCardNo = pbrs("Cardno") & ""
             vvPoint = pbrs("TxnPoint")
-            vvRefCheckNo = Format(Now(), "yyMMddhhmmss")
+            vvRefCheckNo = Format(Now(), "yyMMddHHmmss")
 
             ' On failure the function exits before OrderI or the grid change.
             If Not DRADAVEX_CouponProcess(vvRMM_STR, vvCardNo, vvPoint, vvRefCheckNo, "cancel", CTGC, vvTxnDept) Then
@@ -404,12 +404,16 @@ ErrorHand:
                     aa = aa & _T("並未輸入數量, 請重新操作", "")
                     frmMsg.ShowMsg(aa, "", False)
                 Else
-                    If ValFS(vRedemQty) > ValFS(vvMaxQty) Then
+                    If ValFS(vRedemQty) <= 0 Then
+                        aa = vbCrLf
+                        aa = aa & _T("並未輸入數量, 請重新操作", "")
+                        frmMsg.ShowMsg(aa, "", False)
+                    ElseIf ValFS(vRedemQty) > ValFS(vvMaxQty) Then
                         aa = vbCrLf
                         aa = aa & _T("數量輸入超過可抵扣數量, 請重新操作", "")
                         frmMsg.ShowMsg(aa, "", False)
                     Else
-                        Dim vSiclCodeAt As String = Format(Now(), "yyMMddhhmmss")
+                        Dim vSiclCodeAt As String = Format(Now(), "yyMMddHHmmss")
                         If Not DRADAVEX_CouponProcess(RMM_STR, RMM_TID, vRedemQty, vSiclCodeAt, "normal", udtCTK, "") Then
                             WriteAPLog(App.EXEName, "核銷票券發動CTK錯誤", "SaveNewOrder Error", Nothing)
                         Else
