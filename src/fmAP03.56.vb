@@ -16,12 +16,12 @@ Partial Public Class fmAP03
         Dim liRNO As Integer
         Dim lsMsg As String
         Dim liRow As Integer = fgTmp.Row
-        liRNO = CInt(ValFS(fgTmp(liRow, FGTMP_RNo)))
         If liRow < 1 Then
             lsMsg = bmBase._T("請選擇購買票券沖正")
             frmMsg.ShowMsg(lsMsg)
             GoTo L1
         End If
+        liRNO = CInt(ValFS(fgTmp(liRow, FGTMP_RNo)))
 
         If liRNO < 1 Then
             lsMsg = bmBase._T("新點品項無法沖正")
