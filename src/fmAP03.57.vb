@@ -236,7 +236,7 @@ Partial Public Class fmAP03
             Exit Function
         End If
         ' A quantity above the number of matching coupons is rejected before anything is redeemed.
-        If ValFS(liQTY) > ValFS(liTmp) Then
+        If ValFS(liQTY) > ValFS(liTmp) Or ValFS(liQTY) < 1 Then
             lsMsg = vbCrLf
             lsMsg &= _T("數量輸入超過可抵扣數量, 請重新操作")
             frmMsg.ShowMsg(lsMsg, "")
@@ -269,7 +269,7 @@ Partial Public Class fmAP03
             .Quantity = 0
             ' The same time string goes into LINE_PayInfo and into every log entry of this
             ' redemption.
-            lsOPTime = Format(Now, "yyMMddhhmmss")
+            lsOPTime = Format(Now, "yyMMddHHmmss")
             .LINE_PayInfo = lsOPTime & "," & "normal" & "," & lsOPTime & "," & "cardno" & "," _
            & lblVipNo.Text & "," & lsNewItem
         End With
