@@ -11,13 +11,13 @@ Partial Public Class fmAP03
         On Error GoTo Err_Renamed
         Dim llRNo As Integer
         Dim liRow As Integer = fgTmp.Row
-        llRNo = CInt(ValFS(fgTmp.Item(liRow, FGTMP_RNo)))
         Dim lsMsg As String
         If liRow < 1 Then
             lsMsg = _T("請選擇票券沖正", "")
             frmMsg.ShowMsg(lsMsg, "", False)
             Exit Sub
         End If
+        llRNo = CInt(ValFS(fgTmp.Item(liRow, FGTMP_RNo)))
 
         Select Case CStr(fgTmp.Item(liRow, 8))
             Case "988"
@@ -251,6 +251,7 @@ Err_Renamed:
         Dim lsNewRow As String
         Dim llQty As Decimal
         Dim llPrice As Decimal
+        Dim liCol As Integer
         On Error GoTo Err_Renamed
 
         Dim liRow As Integer = fgTmp.Row
@@ -275,7 +276,10 @@ Err_Renamed:
         ' index.
         lsNewRow = CStr(fgTmp.Rows)
         fgTmp.AddItem(lsNewRow)
-        fgTmp.Cell(CellPropertySettings.flexcpText, fgTmp.Rows - 1, 1, fgTmp.Rows - 1, fgTmp.Cols - 1) = lsItemCode
+        For liCol = 1 To fgTmp.Cols - 1
+            lsItemCode = CStr(fgTmp.Cell(CellPropertySettings.flexcpText, liRow, liCol, liRow, liCol))
+            fgTmp.Cell(CellPropertySettings.flexcpText, fgTmp.Rows - 1, liCol, fgTmp.Rows - 1, liCol) = lsItemCode
+        Next
         fgTmp.RowData(fgTmp.Rows - 1) = loUDT
 
         ' Amount in column 4 is recomputed as quantity times the price in column 5.
