@@ -201,6 +201,7 @@ ExitSub:
         Return vRtn
 MyErrorHandler:
         Call ErrorProc("DRADAVEX_MGAddRemain")
+        Me.Enabled = True
         GoTo ExitSub
         Resume Next
 
