@@ -545,6 +545,12 @@ Partial Public Class fmAP03
 				If WriteInvE(vTmp, vItems, AddBackslash(mvInvE_Dir, "\") & "ADD\" & moInvPrn.InvNO & ".txt") = False Then    '增加add資料夾 2012/10/05
 					Str = "發票文字檔寫入錯誤"
 					Call frmMsg.ShowMsg(Str, "", False)
+					Call WriteLog("ProcInvoice:" & Str)
+					vSQL = "delete from invoice where invno = " & QuotStr(vInvoiceNo, False)
+					FitsDB.goFC.Execute(vSQL, 0)
+					vSQL = "delete from inve where invno = " & QuotStr(vInvoiceNo, False)
+					FitsDB.goFC.Execute(vSQL, 0)
+					GoTo ExitProc
 				End If
 				
 				DspStr = "WriteInvE.OK"
