@@ -85,15 +85,14 @@ Partial Public Class fmAP03
         DALDATO_CancelT = False
         lRow = fgTmp.Row
 
-        '取得RNo
-        lngRNo = ValFS(fgTmp(lRow, FGTMP_RNo))
-
         '傳入Row小於1，判斷為沒有選擇要沖正的票券內容
         If lRow < 1 Then
             sItemName = _T("請選擇票券沖正", "")
             frmMsg.ShowMsg(sItemName, "", False)
             Exit Function
         End If
+        '取得RNo
+        lngRNo = ValFS(fgTmp(lRow, FGTMP_RNo))
         If lngRNo < 1 Then
             sItemName = _T("新點品項無法沖正", "")
             frmMsg.ShowMsg(sItemName, "", False)
@@ -152,9 +151,9 @@ Partial Public Class fmAP03
         Exit Function
 ErrHand:
         ErrorProc("DALDATO_CancelT")
-        ' After ErrorProc logs the error, execution continues with the statement after the one
-        ' that failed.
-        Resume Next
+        ' After ErrorProc logs the error, the function returns False without running the
+        ' remaining statements.
+        Exit Function
     End Function
 
 End Class
