@@ -35,6 +35,7 @@ Partial Public Class fmAP03
             vlLookup = _T("應退款項:") & vlRefuncAmt
             frmMsg.ShowMsg(vlLookup, "")
         End If
+        pdRefuncAmt = vlRefuncAmt
 
         Dim vlOrderH As ORDERH
         Dim vlOrderI As ORDERI
