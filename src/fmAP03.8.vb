@@ -85,7 +85,7 @@ ErrHandle:
                 Case bmBase._T("補單不送廚", "")
                     chkNoPrintKB.Visible = bRight
                 Case bmBase._T("查詢", "") : cmdQuery.Enabled = bRight
-                Case bmBase._T("招待", "") : cmdFree.Visible = bRight
+                Case bmBase._T("招待", "") : cmdFree.Enabled = bRight
                 Case bmBase._T("錢箱", "") : cmdCashDrawer.Enabled = bRight
                 Case bmBase._T("退單", "") : cmdItemReturn.Enabled = bRight
                 Case bmBase._T("單項折扣", "") : cmdItemDiscount.Enabled = bRight
