@@ -89,6 +89,7 @@ L1:     ErrorProc("fmCheck_cmdOK_Click")
     Public Function ShowForm(ByVal psPayTypeDscp As String, ByVal pdCheckAmt As Decimal, Optional ByVal pdDiscoumtAmt As Decimal = 0, Optional ByVal psBNo As String = "", Optional ByVal psInvCarrierCode As String = "") As Boolean
         On Error GoTo L1
         ShowForm = False
+        mbOK = False
         CCenterForm(Me)
         txtBno.Text = psBNo
         txtDiscountAmt.Text = CStr(pdDiscoumtAmt)
