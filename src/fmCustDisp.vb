@@ -6,9 +6,10 @@ Public Class fmCustDisp
         Dim lsSql As String = ""
         Dim lsSql2 As String = ""
         bmBase.WriteLog("fmCustDisp.ShowForm")
-        ' Stops a pending hide or reset so it cannot blank the new lines; m is not reset, so a
-        ' later countdown continues from its count.
+        ' Stops a pending hide or reset so it cannot blank the new lines; m is reset, so a
+        ' later countdown starts again from zero.
         Timer1.Enabled = False
+        m = 0
         Me.Show()
         fmCustDisp2L.Show()
 
