@@ -44,10 +44,10 @@ Public Class fmCustDisp2L
                 End If
             End If
         End With
-        ' Rows are only hidden here, never shown again, and only for T2 setups.
+        ' Each row's hidden flag follows the register grid, and only for T2 setups.
         If gvCustApp = "T2" Then
 L10:        For ii = 1 To fmAP03.fgTmp.Rows - 1
-                If fmAP03.fgTmp.RowHidden(ii) Then Me.fgTmp.RowHidden(ii) = True
+                Me.fgTmp.RowHidden(ii) = fmAP03.fgTmp.RowHidden(ii)
             Next
         End If
 Exit_Sub:
