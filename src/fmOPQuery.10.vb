@@ -8,8 +8,8 @@ Partial Public Class fmOPQuery
     ''' <summary>
     ''' Builds the daily collections check report for gOPDate, for one terminal when chkPOSview is
     ''' checked and otherwise for the whole store, and shows it in a print preview. Any error goes
-    ''' to ErrorProc, and Resume Next carries on with the next statement, so a partial report can
-    ''' still be shown.
+    ''' to ErrorProc, and the procedure then leaves through ExitProc, which releases the print
+    ''' form.
     ''' </summary>
     Private Sub PrintCurDayRpt()
         '當日收款檢查表
@@ -23,7 +23,7 @@ Partial Public Class fmOPQuery
         Dim OrderAmt, PayTypeAmt1, PayTypeAmt2, PayTypeAmt3, PayTypeAmt4, UnChkAmt As Decimal
         Dim PayTypeQty1, PayTypeQty2, PayTypeQty3, PayTypeQty4 As Decimal
         Dim ServiceAmt, DiscountAmt, TaxAmt As Decimal
-        Dim SumCustCount, SumOrderAmt, SumCheckAmt, SumCashAmt, SumServiceAmt, SumDiscountAmt, SumTaxAmt As Decimal
+        Dim SumCustCount, SumOrderAmt, SumCheckAmt, SumCashAmt, SumServiceAmt, SumDiscountAmt, SumTaxAmt, SumDeductAmt As Decimal
         Dim OrderCust, BillCustom, BillCustomQty As Decimal
         Dim BillTime, PayType, CheckNo, DelMark As Object
         Dim CheckDate As String
@@ -131,6 +131,7 @@ Partial Public Class fmOPQuery
                 SumServiceAmt = SumServiceAmt + ServiceAmt
                 SumDiscountAmt = SumDiscountAmt + DiscountAmt
                 SumTaxAmt = SumTaxAmt + TaxAmt
+                SumDeductAmt = SumDeductAmt + DeductAmt
                 OrderCustCount = OrderCustCount + OrderCust
                 BillCustomQty = BillCustomQty + BillCustom
                 If DelMark = "X" Then VoidOrderQTY = VoidOrderQTY + 1
@@ -185,7 +186,7 @@ Partial Public Class fmOPQuery
             TableData = TableData & _T("作廢") & VoidOrderQTY & _T("筆") & "#"
             TableData = TableData & FormatFS(SumCustCount, gAmtFmt) & "#"
             TableData = TableData & FormatFS(SumOrderAmt, gAmtFmt) & "#"
-            TableData = TableData & FormatFS(OrderCustCount, gAmtFmt) & "#"
+            TableData = TableData & FormatFS(SumDeductAmt, gAmtFmt) & "#"
             TableData = TableData & FormatFS(SumServiceAmt, gAmtFmt) & "#"
             TableData = TableData & FormatFS(SumDiscountAmt, gAmtFmt) & "#"
             TableData = TableData & FormatFS(SumTaxAmt, gAmtFmt) & "#"
@@ -375,6 +376,9 @@ Partial Public Class fmOPQuery
                         vSQL = vSQL & " and orderi.itemtype = 'IA'"
                         vSQL = vSQL & " and invoice.invamt <> 0 "
                         vSQL = vSQL & " and invoice.cardtype = " & QuotStr(InvCardType)
+                        If Me.chkPOSview.Checked = True Then
+                            vSQL = vSQL & "  AND invoice.POSID = " & QuotStr(gPOSID)
+                        End If
                         CardRS = goFC.Execute(vSQL)
 
                         If DayEndRS.EOF Then
@@ -447,6 +451,9 @@ Partial Public Class fmOPQuery
                         vSQL = vSQL & " and orderi.itemtype = 'IA'"
                         vSQL = vSQL & " and invoice.invamt <> 0 "
                         vSQL = vSQL & " and invoice.cardtype = " & QuotStr(ServID)
+                        If Me.chkPOSview.Checked = True Then
+                            vSQL = vSQL & "  AND invoice.POSID = " & QuotStr(gPOSID)
+                        End If
                         CardRS = goFC.Execute(vSQL)
 
                         If DayEndRS.EOF Then
@@ -472,10 +479,11 @@ Partial Public Class fmOPQuery
         frm.ShowDialog()
 ExitProc:
         On Error Resume Next
+        If Not frm Is Nothing Then frm.Dispose()
         Exit Sub
 ErrHandle:
         ErrorProc("PrintCurDayRpt")
-        Resume Next
+        Resume ExitProc
     End Sub
 
 End Class
