@@ -290,6 +290,7 @@ Partial Public Class fmOPQuery
             vSQL &= "   and PayType <> '4'"
             vSQL &= "   and PayType <> 'X'"
             vSQL &= "   and DelMark <> 'X'"
+            vSQL &= "   and BillTime <> ''"
             vSQL &= " group by paytype "
             vSQL &= " order by PayType"
 
