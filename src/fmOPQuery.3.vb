@@ -75,7 +75,7 @@ ExitHere:
         'end of payment void..
 ErrHand:
         bmBase.ErrorSave("fmOPQuery_Void_LinePayment", "")
-        Resume Next
+        Resume ExitHere
     End Function
 
     Private Function Proc_NidiStatus(ByVal psTxnType As String, ByVal psOrderID As String, Optional ByVal psOrderNo As String = "") As Boolean
