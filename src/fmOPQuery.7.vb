@@ -81,18 +81,6 @@ Partial Public Class fmOPQuery
             ' All payment voids run before any table or data change. A LinePay, online or ticket
             ' failure stops the cancel with nothing changed. A stored-value failure lets the user
             ' choose to go on, and DeleteSales still runs.
-            If gvCustCheckType = "FM" Then
-                If vAmt <> "" Then
-                    WriteLog("start voidDwnpay:" & vCheckNo)
-                    If Not VIPDwnPay_VoidByCheck(vCheckNo, gOPDate) Then
-                        WriteLog("voidDwnpay fail:" & vCheckNo)
-                        vMsg = "總部儲值金沖正錯誤, 是否要繼續?"
-                        If Not frmSure.ShowMsg(vMsg, , True) Then GoTo cmdCancelCheck_Click_Exit
-                        WriteLog("voidDwnpay fail continue")
-                    End If
-                    DeleteSales(vAmt, vCheckNo)
-                End If
-            End If
 
             ' The three-character prefix matches every gvCustApp that starts with "LY9", such as
             ' LY9Y and LY9T.
@@ -121,6 +109,19 @@ Partial Public Class fmOPQuery
                 End If
             End If
 
+            If gvCustCheckType = "FM" Then
+                If vAmt <> "" Then
+                    WriteLog("start voidDwnpay:" & vCheckNo)
+                    If Not VIPDwnPay_VoidByCheck(vCheckNo, gOPDate) Then
+                        WriteLog("voidDwnpay fail:" & vCheckNo)
+                        vMsg = "總部儲值金沖正錯誤, 是否要繼續?"
+                        If Not frmSure.ShowMsg(vMsg, , True) Then GoTo cmdCancelCheck_Click_Exit
+                        WriteLog("voidDwnpay fail continue")
+                    End If
+                    DeleteSales(vAmt, vCheckNo)
+                End If
+            End If
+
             Me.Enabled = False
             Me.Cursor = Cursors.WaitCursor
 
@@ -142,15 +143,16 @@ Partial Public Class fmOPQuery
                 ' its own table.
                 While Not rsK.EOF     '20170918 for 複桌
                     vTblName = rsK("TblName") & ""
-                    ' "/" is put in front of the whole text each time. Orders A then B give "/A"
-                    ' and then "//AB", which ends up in the OCHECK remark.
-                    vTmpMsg = "/" & vTmpMsg & rsK("OrderPID")
+                    ' Each OrderPID is added after a "/". Orders A then B give "/A/B", which
+                    ' ends up in the OCHECK remark.
+                    vTmpMsg = vTmpMsg & "/" & rsK("OrderPID")
                     vSQL = "Select * From TBLINFO "
                     vSQL = vSQL & " Where TblName = " & QuotStr(vTblName)
 
                     rsTINFO = goFC.Execute(vSQL)
                     If rsTINFO.EOF Then
                         vMsg = _T("找不到這個桌號") & ":" & vTblName
+                        frmMsg.ShowMsg(vMsg)
                         GoTo cmdCancelCheck_Click_Exit
                     End If
 
