@@ -448,7 +448,7 @@ Err_Renamed:
 
         ' True only once a line has been read. An empty file leaves stMsg empty and the polling
         ' goes on.
-        If stMsg = "" Then Exit Function
+        If stMsg = "" Then GoTo Exit_Sub
 
         CheckGoOrderOUT = True
 
@@ -492,7 +492,7 @@ Err_Renamed:
         If stMsg = "" Then
             vMsg = gPOSID & " : 讀不到資料"
             Call WriteLog(vMsg)
-            Exit Function
+            GoTo Exit_Sub
         Else
             ' Only the first four characters are returned as the result code. psRes is left
             ' unchanged when no data is read.
