@@ -74,6 +74,7 @@ L1:     Call bmBase.ErrorProc("ShowPick") : GoTo L0 : Resume Next
                         cmdNextPage.Visible = True
                         Exit For
                     Else
+                        cmdNextPage.Tag = -1
                         Exit For                       '所有資料顯示完畢
                     End If
                 End If
