@@ -183,7 +183,7 @@ ErrHand:
         vSQL = "Select RNo, CheckNo, CustTotal, Remark, OrderAmt, FileDate, UpdDate From ORDERH"
         vSQL = vSQL & " WHERE OPDate is NULL"
         vSQL = vSQL & "   AND TblName = " & QuotStr(psTblName)
-        vSQL = vSQL & "   AND BillTime = '' "
+        vSQL = vSQL & "   AND (BillTime = '' or BillTime is NULL) "
         vSQL = vSQL & " Order By RNo"
         Dim vQTable As FitsRS = goFC.Execute(vSQL)
         If vQTable.EOF Then
