@@ -466,6 +466,16 @@ ErrorHandler:
         Dim loBtn As Button
         Dim lvTblInfo As TBLINFO
 
+        Dim loOldCtls(Me.tabPage.SelectedTab.Controls.Count - 1) As Control
+        Me.tabPage.SelectedTab.Controls.CopyTo(loOldCtls, 0)
+        For Each loOldCtl As Control In loOldCtls
+            ' A font inherited from the tab is shared and must stay alive; only a button's own font is released.
+            Dim loOldFont As Font = Nothing
+            If loOldCtl.Font IsNot Me.tabPage.SelectedTab.Font Then loOldFont = loOldCtl.Font
+            Me.tabPage.SelectedTab.Controls.Remove(loOldCtl)
+            loOldCtl.Dispose()
+            If loOldFont IsNot Nothing Then loOldFont.Dispose()
+        Next
         Me.tabPage.SelectedTab.Controls.Clear()
 
         DoEvents()
