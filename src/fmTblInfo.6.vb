@@ -112,7 +112,7 @@ Partial Public Class fmTblInfo
                             If InStr(lvVIPNoI, "%") < 1 Then
                                 lvVIPNo = lvVIPNoI
                             End If
-                            If lvVIPNo = "" Then
+                            If lvVIPNoI = "" Then
                                 GoTo MustLoop
                             Else
                                 If mvTKAPID = "OCBS2" Then
