@@ -23,7 +23,7 @@ Partial Public Class fmTblInfo
         Dim lcKPTypeP As String, liTypeNo As Integer, lcCustName As Object, lcOrderNote As Object, lcTel1 As Object, lcTel2 As Object, lcShipTel As Object, lcShipAddr As Object, lcRefCheckNo As Object
         Dim liKPType As Integer, lcStr() As String, lcStr2() As String, lcPayTypeYN As String
         Dim i As Integer, j As Integer
-        Dim lbTakeOut As Boolean, lvListNo As Object
+        Dim lbTakeOut As Boolean, lvListNo As Object, lvKeep() As Object
 
         On Error GoTo PROC_ERR
 
@@ -235,8 +235,6 @@ Partial Public Class fmTblInfo
             '//備註自動帶入 註記小菜.... 
             If LeftFS(gvCustApp, 3) = "LY9" Then
                 If InStr(loOI.Remark, "$") > 0 Then
-                    loOI.Remark = Replace(loOI.Remark, "$" & "5", "")
-                    loOI.Remark = Replace(loOI.Remark, "$" & "10", "")
                     loOI.Remark = Replace(loOI.Remark, "$" & "15", "")
                     loOI.Remark = Replace(loOI.Remark, "$" & "20", "")
                     loOI.Remark = Replace(loOI.Remark, "$" & "25", "")
@@ -255,6 +253,8 @@ Partial Public Class fmTblInfo
                     loOI.Remark = Replace(loOI.Remark, "$" & "90", "")
                     loOI.Remark = Replace(loOI.Remark, "$" & "95", "")
                     loOI.Remark = Replace(loOI.Remark, "$" & "100", "")
+                    loOI.Remark = Replace(loOI.Remark, "$" & "10", "")
+                    loOI.Remark = Replace(loOI.Remark, "$" & "5", "")
                 End If
             End If
 
@@ -310,6 +310,7 @@ Partial Public Class fmTblInfo
                 ' The second department gets a copy of the same line with TypeNo 999, zero price
                 ' and amount, and ".." appended to the name. Only its print port differs, so the
                 ' check total is unaffected.
+                lvKeep = New Object() {loOI.TypeNo, loOI.Price, loOI.Amt, loOI.ItemName, loOI.KPort, loOI.RefKPType, loOI.ItemCode, loOI.RNo}
                 loOI.TypeNo = 999
                 loOI.Price = 0
                 loOI.Amt = 0
@@ -318,6 +319,14 @@ Partial Public Class fmTblInfo
                 loOI.RefKPType = lcKPort
                 loOI.ItemCode = ""
                 If loOI.AddNew(goFC) = False Then WriteLog(_T("新增多部門出單明細失敗."))
+                loOI.TypeNo = lvKeep(0)
+                loOI.Price = lvKeep(1)
+                loOI.Amt = lvKeep(2)
+                loOI.ItemName = lvKeep(3)
+                loOI.KPort = lvKeep(4)
+                loOI.RefKPType = lvKeep(5)
+                loOI.ItemCode = lvKeep(6)
+                loOI.RNo = lvKeep(7)
             End If '//end 多部門處理
             '//自動轉入小菜
             If loPO_H.OrderType = "ND" Then
@@ -377,7 +386,8 @@ Partial Public Class fmTblInfo
 
                             loOI3.AddNew(goFC)
 
-                            loOI.Remark = Replace(loOI.Remark, lcStr(i) & ".", "")
+                            loOI.Remark = Replace(loOI.Remark & ".", lcStr(i) & ".", "")
+                            If loOI.Remark.EndsWith(".") Then loOI.Remark = Mid(loOI.Remark, 1, Len(loOI.Remark) - 1)
                             ' The side dish's price is moved out of the main item, so the item row
                             ' is rewritten with the reduced price, its new amount and the trimmed
                             ' remark.
@@ -387,7 +397,7 @@ Partial Public Class fmTblInfo
                             vSQL = "UPDATE ORDERI SET REMARK = " & QuotStr(loOI.Remark)
                             vSQL = vSQL & " , price = " & loOI.Price
                             vSQL = vSQL & ", amt = " & loOI.Amt
-                            vSQL = vSQL & "WHERE RNO = " & QuotStr(loOI.RNo)
+                            vSQL = vSQL & " WHERE RNO = " & QuotStr(loOI.RNo)
                             goFC.Execute(vSQL)
                         End If
                         'end 判斷有無小菜產生
@@ -409,7 +419,7 @@ Partial Public Class fmTblInfo
         loOI.CtrlFlag = ""
         loOI.DelMark = ""
         loOI.ItemCode = ""
-        loOI.ItemName = "顧客:" & lcCustName
+        loOI.ItemName = "顧客:" & loRec("CustName")
         loOI.ItemRemark = ""
         loOI.ItemType = ""
         loOI.KPMark = ""
@@ -418,7 +428,7 @@ Partial Public Class fmTblInfo
         loOI.ServType = ""
         loOI.StoreID = ""
         loOI.TblName = pTbl.TblName
-        loOI.TblSeq = lcSF
+        loOI.TblSeq = liSeqNo
         loOI.TypeNo = 999
         loOI.UserID = gUserID
 
@@ -430,41 +440,41 @@ Partial Public Class fmTblInfo
         loOI.POSID = gPOSID
         loOI.OrderUserID = gUserID
         loOI.OrderTime = lcShipTime
-        loOI.OrderPID = lcOrderNo
+        loOI.OrderPID = lcOrderPID
         loOI.OrderDate = gOPDate
         loOI.ListNo = lvListNo
         loOI.KSMark = ""
-        loOI.RefCheckNo = lcRefCheckNo
+        loOI.RefCheckNo = lcCheckNo
 
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "載具:" & lcTel2
+        loOI.ItemName = "載具:" & loRec("TEL2")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "電話:" & lcTel1
+        loOI.ItemName = "電話:" & loRec("TEL1")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "收貨地址:" & lcShipAddr
+        loOI.ItemName = "收貨地址:" & loRec("ShipAddr")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "收貨電話:" & lcShipTel
+        loOI.ItemName = "收貨電話:" & loRec("ShipTEL1")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "備註:" & lcOrderNote
+        loOI.ItemName = "備註:" & loRec("remark")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
         lvListNo = lvListNo + 1
-        loOI.ItemName = "取餐時間:" & lcSVRShipTime
+        loOI.ItemName = "取餐時間:" & loRec("shiptime")
         loOI.ListNo = lvListNo
         loOI.AddNew(goFC)
 
@@ -474,7 +484,7 @@ Partial Public Class fmTblInfo
         liPrice = loPO_H.Amt - liAmtTotal
         If liPrice <> 0 Then
             loOI2 = New ORDERI
-            lnTotal = lnTotal + 1
+            lnTotal = lvListNo + 1
             loOI2.Amt = liPrice
             loOI2.CtrlFlag = ""
             loOI2.DelMark = ""
