@@ -317,6 +317,7 @@ L1:
             frmX.fgCode.AddItem(STR)
             rs.MoveNext()
         Loop
+        rs.Close()
 
         If Not frmX.PickList(sTGStreet, sValue) = True Then GoTo L0
 
@@ -578,17 +579,18 @@ L1:
         vSQL = vSQL & " Where custno = " & QuotStr(Me.txtTel.Text)
         rs = goFC.Execute(vSQL)
         ' With no matching customer, the fields keep whatever the caller cleared them to.
-        If rs.EOF Then Exit Sub
+        If rs.EOF Then GoTo L0
         txtCustName.Text = rs("CustName") & ""
         txtAddr1.Text = rs("BillAddr1") & ""
         ' Only the county/town box is filled from the record. The street-part boxes stay empty, so
         ' any later address button or edit rebuilds txtBillAddr2 from the parts and replaces this
         ' loaded text.
-        txtBillAddr2.Text = txtAddr1.Text & " " & rs("BillAddr2") & ""
-        txtRemark.Text = rs("Remark1")
+        txtBillAddr2.Text = rs("BillAddr2") & ""
+        txtRemark.Text = rs("Remark1") & ""
 
 L0:
         On Error Resume Next
+        rs.Close()
         Exit Sub
 L1:
         ErrorProc("fmTelCust_GetCustData")
@@ -738,6 +740,7 @@ L1:
             GoTo L0
         End If
         If Not frmCombo.PickRST(rs, Code, Dscp) = True Then Exit Sub
+        sOver20 = Dscp
 
         If Me.txtRemark.Text <> "" Then
             Me.txtRemark.Text = Me.txtRemark.Text & "." & sOver20
@@ -897,6 +900,7 @@ L1:
             frmX.fgCode.AddItem(STR)
             rs.MoveNext()
         Loop
+        rs.Close()
 
         If Not frmX.PickList(sTGArea, sValue) = True Then GoTo L0
 
