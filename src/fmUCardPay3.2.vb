@@ -261,7 +261,7 @@ Partial Public Class fmUCardPay3
         bmBase.WriteLog(pvErrType & ":" & puOut.ErrCode & "-" & puOut.ErrMsg, bmBase.AddBackslash(mPath, "\") & bmBase.FormatFS(Now, "YYYYMMDDHHmmss") & ".err")
         bmBase.WriteLog(bmBK3.gPOSID & ":" & pvErrType & ":" & puOut.ErrCode & "-" & puOut.ErrMsg)
 
-        If puOut.ErrMsg = "錯誤" Then
+        If puOut.ErrMsg = "錯誤(" & puOut.ErrCode & ")" Then
             puOut.ErrMsg = pvErrType & "錯誤" & puOut.ErrCode
         End If
 
