@@ -76,7 +76,7 @@ ErrHand:
             If goFC.GetNextXXNo("UCARD", sTmp, sFltNo, sUseNo) = False Then
                 sErrMsg = "悠遊卡批次號碼取號錯誤!"
                 frmMsg.ShowMsg(sErrMsg, "", False)
-                Call WriteAPLog("UCard", "取批次號", vMsg, Nothing)
+                Call WriteAPLog("UCard", "取批次號", sErrMsg, Nothing)
                 Exit Function
             End If
             ' The six-digit date plus a two-digit sequence, so sequence 3 gives the date followed
