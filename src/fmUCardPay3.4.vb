@@ -561,6 +561,8 @@ ErrorHandler:
 
 ExitSub:
         On Error Resume Next
+        Me.Cursor = Cursors.Default
+        C1SizerLight1.Enabled = True
         Exit Sub
 
 ErrorHandler:
