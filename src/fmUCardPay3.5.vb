@@ -279,8 +279,6 @@ ErrorHandler:
             Exit Sub
         End If
 
-        ' 刪除原檔存檔
-        If FileExists(lsICER_INIFile) Then Kill(lsICER_INIFile)
         If txtPort.Text = "" Then
             lsErrMsg = "請輸入" & cmdPortNo.Text
             frmMsg.ShowMsg(lsErrMsg)
@@ -301,6 +299,8 @@ ErrorHandler:
             frmMsg.ShowMsg(lsErrMsg)
             Exit Sub
         End If
+        ' 刪除原檔存檔
+        If FileExists(lsICER_INIFile) Then Kill(lsICER_INIFile)
         ' The form is disabled only after validation has passed, so the early exits above leave it
         ' usable.
         Me.Enabled = False
@@ -313,12 +313,12 @@ ErrorHandler:
             lsICER_INIData = lsICER_INIData & sr.ReadLine() & vbCrLf
         Loop
         sr.Close()
-        ' USB maps to port 0. Any other choice keeps only its last character, so "COM3" becomes
+        ' USB maps to port 0. Any other choice drops its COM prefix, so "COM3" becomes
         ' "3".
         If txtPort.Text = "USB" Then
             lsICER_INIData = Replace(lsICER_INIData, "[UCardPort]", "0")
         Else
-            lsICER_INIData = Replace(lsICER_INIData, "[UCardPort]", RightFS(txtPort.Text, 1))
+            lsICER_INIData = Replace(lsICER_INIData, "[UCardPort]", Replace(UCase(txtPort.Text), "COM", ""))
         End If
         ' These placeholder names must match those written by GenICERINIxml. A token with no
         ' matching Replace stays in the output as literal bracketed text.
@@ -345,6 +345,7 @@ ErrorHandler:
     Private Sub cmdReturnTxn_Click(sender As Object, e As EventArgs) Handles cmdReturnTxn.Click
         Dim vAmt As Object, lbLocked As Boolean, vDefAmt As Object
 
+        On Error GoTo ErrorHandler
         cmdReturnTxn.Enabled = False
         Me.Enabled = False
         lbLocked = False
@@ -394,7 +395,7 @@ ExitProc:
         Exit Sub
 ErrorHandler:
         ErrorProc("fmUCardPay2_cmdReturnTxn_Click")
-        Resume Next
+        Resume ExitProc
     End Sub
     ''' <summary>
     ''' Runs one refund through the external reader program by exchanging XML files, then logs the
@@ -418,7 +419,7 @@ ErrorHandler:
 
         ' Set once before the loop, so every retry sends the same TxnSeq. Only TxnTime and TxnDate
         ' are refreshed on each pass.
-        lsTransSeq = Format(Now, "hhmmss")
+        lsTransSeq = Format(Now, "HHmmss")
         lvRetryCnt = 0
         Do
             '*** 開始設定 UCard_InData
