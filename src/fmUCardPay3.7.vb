@@ -404,8 +404,8 @@ PROC_ERROR:
             vSQL = vSQL & Val(vUCardOneData.TxnSeq) & ", "
             vSQL = vSQL & Val(vUCardOneData.TxnAmt) & ", "
             vSQL = vSQL & Val(vUCardOneData.Balance) & ", "
-            vSQL = vSQL & QuotStr("XX", False) & ", "
-            vSQL = vSQL & QuotStr(gPOSID, False) & ", "
+            vSQL = vSQL & QuotStr(Format(Now(), "yyyy/MM/dd HH:mm:ss"), False) & ", "
+            vSQL = vSQL & QuotStr(vRefNo, False) & ", "
             vSQL = vSQL & QuotStr(vUCardOneData.CardLog, False) & ", "
             vSQL = vSQL & QuotStr(vUCardOneData.CArdLog2, False) & ", "
             vSQL = vSQL & QuotStr(gPOSID, False) & ", "
@@ -555,6 +555,7 @@ PROC_ERROR:
 
         ReadXMLFile(vUCardOneData)
         If vUCardOneData.ErrCode <> "0" Then
+            pvRTCode = vUCardOneData.ErrCode
             frmMsg.ShowMsg(vUCardOneData.ErrMsg, "", False)
             GoTo PROC_EXIT
         End If
