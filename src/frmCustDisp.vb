@@ -29,10 +29,11 @@ ErrHandle:
         C1SizerLight1.Enabled = False
         StartPosition = FormStartPosition.Manual
         Dim oScreen As Screen
-        ' Screen index 1 is taken as the external display; there only Left and Width are set.
+        ' Screen index 1 is taken as the external display; there Left, Top and Width are set.
         If Screen.AllScreens.Length > 1 Then '有外面的顯示器
             oScreen = Screen.AllScreens(1)
             Me.Left = oScreen.Bounds.Left
+            Me.Top = oScreen.Bounds.Top
             Me.Width = oScreen.Bounds.Width
         Else
             oScreen = Screen.AllScreens(0)
