@@ -125,7 +125,7 @@ ErrHandle:
             .ColHidden(FGTMP_Price2) = True
             .ColHidden(FGTMP_Price2Cap) = True
             .ColHidden(FGTMP_Price3) = True
-            .ColHidden(FGTMP_PriceCap) = True
+            .ColHidden(FGTMP_Price3Cap) = True
             .ColHidden(FGTMP_ListNo) = True
 
             .ColWidth(FGTMP_ItemName) = 150
