@@ -1078,7 +1078,7 @@ EH:
             Exit Function
         End If
 
-        Dim txnID As String = Format(Now, "yyMMddhhmmss")
+        Dim txnID As String = Format(Now, "yyMMddHHmmss")
         With CTK
             .TKAPID = "DRADAVEX2" : .TxnType = "COUPSEND"
             .LINE_PayInfo = "C," & fmAP03.lblVipNo.Text & "," & txnID & "," & posCode & "," & psCoupQty
@@ -1131,7 +1131,7 @@ EH:
         Dim CTK As UDT_CTK
         Dim vMsg As String
         Dim sPara As String()
-        Dim txnID As String = Format(Now, "yyMMddhhmmss")
+        Dim txnID As String = Format(Now, "yyMMddHHmmss")
         With CTK
             .TKAPID = "DRADAVEX2" : .TxnType = "COUPVOID"
             .LINE_PayInfo = "C," & psCardNo & "," & txnID & "," & psCoupon_NO
@@ -1207,7 +1207,7 @@ EH:
                     If rsVcardLog.EOF = False Then
                         sCheck = rsVcardLog("Remark") & ""
                         vQty = rsVcardLog("TxnPoint")
-                        vNewID = Format(Now, "yyMMddhhmmss")
+                        vNewID = Format(Now, "yyMMddHHmmss")
                         vDept = rsVcardLog("TxnDept") & ""
                         If HIQbm_CouponSendCancel(sCheck, vBuyTxnID, vDept) = False Then
                             vMsg = vbCrLf & _T("作廢帳單, 票券購買沖正發動失敗, 請重新作廢")
@@ -1260,7 +1260,7 @@ EH:
                     End If
                     If rsVcardLog.EOF = False Then
                         sCheck = rsVcardLog("Remark") & "" : vSvcCheckNo = rsVcardLog("Cardno") & ""
-                        vQty = rsVcardLog("TxnPoint") : vNewID = Format(Now, "yyMMddhhmmss") : vDept = sSplit(1)
+                        vQty = rsVcardLog("TxnPoint") : vNewID = Format(Now, "yyMMddHHmmss") : vDept = sSplit(1)
                         ' A failed used-coupon reversal stops the whole void at once and returns
                         ' False, leaving every later row untouched.
                         If DRADAVEX_CouponProcess(sCheck, vSvcCheckNo, vQty, vNewID, "cancel", psuCTK, vDept) = False Then
@@ -1311,7 +1311,7 @@ EH:
                         If rsVcardLog.EOF = False Then
                             sCheck = rsVcardLog("Remark") & ""
                             vQty = rsVcardLog("TxnPoint")
-                            vNewID = Format(Now, "yyMMddhhmmss")
+                            vNewID = Format(Now, "yyMMddHHmmss")
                             vDept = rsVcardLog("TxnDept") & ""
                             If HIQbm_PointADD(sCheck, vNewID, "DradaVexPoint001", vQty, DradaVex_PointDate, vNewID, psuCTK, "-", "沖正", vDept) = False Then
                                 bPoint = False
@@ -1354,13 +1354,13 @@ EH:
             frmMsg.ShowMsg(vMsg)
             iExchPoint = iExchPoint * -1
 
-            vNewID = Format(Now, "yyMMddhhmmss")
+            vNewID = Format(Now, "yyMMddHHmmss")
             vSQL = "Select * FROM OCHECK "
             vSQL &= "WHERE CheckNo = " & QuotStr(checkNo)
             rsOrderi = goFC.Execute(vSQL)
             If rsOrderi.EOF = False Then
                 sCheck = rsOrderi("vipno")
-                If HIQbm_PointADD(sCheck, vNewID, "DradaVexPoint001", iExchPoint, "2025/12/31 23:59:59", vNewID, psuCTK, "-", "沖正", vDept) = False Then
+                If HIQbm_PointADD(sCheck, vNewID, "DradaVexPoint001", iExchPoint, DradaVex_PointDate, vNewID, psuCTK, "-", "沖正", vDept) = False Then
                     bPoint = False
                 End If
             End If
@@ -1423,7 +1423,7 @@ EH:
             vRemark = rsVcardLog("Remark") & ""
             vDept = rsVcardLog("TxnDept") & ""
             vRefCheckNo = rsVcardLog("refcheckno") & ""
-            Dim vNewID As String = Format(Now, "yyMMddhhmmss")
+            Dim vNewID As String = Format(Now, "yyMMddHHmmss")
             With APICTK
                 .TKAPID = "DRADAVEX2" : .TxnType = "UPLOADCA"
                 ' Payload: "C", the stored remark, a new time-based id, "cancel", the check number
@@ -1545,8 +1545,8 @@ EH:
         End If
         vStoreID = UCase(vStoreID)
         Dim vTxnID As String
-        vTxnID = Format(Now, "yyMMddhhmmss")
-        ' The transaction id is the upper-cased store code followed by yyMMddhhmmss, so two stores
+        vTxnID = Format(Now, "yyMMddHHmmss")
+        ' The transaction id is the upper-cased store code followed by yyMMddHHmmss, so two stores
         ' calling in the same second still get different ids.
         vTxnID = vStoreID & vTxnID
 
@@ -1773,7 +1773,7 @@ EH:
         With APICTK
             .TKAPID = "MILK" : .TxnType = "ORDERSED"
             .CALL_TIME_OUT = 30
-            vTxnID = vStoreID & Format(Now, "yyMMddhhmmss")
+            vTxnID = vStoreID & Format(Now, "yyMMddHHmmss")
             ' The payload ends with a comma so the item detail can be appended directly. The
             ' transaction amount appears in it twice.
             .LINE_PayInfo = yCardNo & "," & vTxnID & "," & vStoreID & "," & psTxnAmt & "," & psTxnAmt & ","
@@ -1965,7 +1965,7 @@ EH:
             Exit Function
         End If
 
-        Dim txnID As String = Format(Now, "yyMMddhhmmss")
+        Dim txnID As String = Format(Now, "yyMMddHHmmss")
         With CTK
             .TKAPID = "DRADAVEX2" : .TxnType = "COUPSEND"
             .LINE_PayInfo = "C," & fmAP03.lblVipNo.Text & "," & txnID & "," & posCode & "," & psCoupQty

@@ -173,7 +173,7 @@ ErrorHand:
         End If
         ' If the reversal fails the function exits before any local change, so OrderI and the grid
         ' stay as they were.
-        If Not HIQbm_PointADD(vvRMM_STR, vvRefCheckNo, "DradaVexPoint001", vvPoint, "2025/12/31 23:59:59", vvRefCheckNo, CTPO, "-", "沖正", vvTxnDept) Then Exit Function
+        If Not HIQbm_PointADD(vvRMM_STR, vvRefCheckNo, "DradaVexPoint001", vvPoint, "2026/12/31 23:59:59", vvRefCheckNo, CTPO, "-", "沖正", vvTxnDept) Then Exit Function
 
         WriteAPLog(App.EXEName, _T("票券沖正完成", ""), vvRefCheck_Old & "\" & vvRMM_STR, Nothing)
         '寫入orderI數量改為0
