@@ -106,7 +106,7 @@ Module bmFitsCRM
 		If rs.EOF = True Then
 			s = _T("無此會員編號:" & sCustNo)
 			Call frmMsg.ShowMsg(s)
-			Exit Function
+			GoTo L0
 		End If
 
 		sCustName = rs("CustName") & ""
@@ -175,7 +175,7 @@ L1:
 		If rs.EOF = True Then
 			s = _T("無此會員編號:" & psCustNo)
 			Call frmMsg.ShowMsg(s)
-			Exit Function
+			GoTo L0
 		End If
 
 		' Only checks that the member exists and returns the name. The balance is not read here.
@@ -470,7 +470,7 @@ L1:
 			ElseIf sPayType = "贈送" Then
 				dBalAmtDO = Val(rs("sumamt") & "")
 			Else
-				dBalAmtB = Val(rs("sumamt") & "")
+				dBalAmtB = dBalAmtB + Val(rs("sumamt") & "")
 			End If
 			rs.MoveNext()
 		Loop
@@ -585,7 +585,7 @@ L1:
 		If rs.EOF = True Then
 			s = "無此會員編號:" & psCustNo
 			frmMsg.ShowMsg(s)
-			Exit Function
+			GoTo L0
 		End If
 
 		oDwnpay.Custno = psCustNo
