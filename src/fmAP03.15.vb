@@ -228,7 +228,7 @@ ErrorHandler:
 
             ButtonTemp.Tag = lrsTMP("TypeNo")
             ButtonTemp.Text = lrsTMP("TypeName")
-            lsRemark = lrsTMP("Remark")
+            lsRemark = lrsTMP("Remark") & ""
 
             ' A remark starting "&H" is a colour, optionally followed by "=>" and more text. Only
             ' the part before "=>" is parsed, and Yellow is the fallback.
@@ -312,7 +312,7 @@ GetError:
 
         If lrsTMP.EOF Then
         Else
-            lsRemark = lrsTMP("Remark")
+            lsRemark = lrsTMP("Remark") & ""
             ' Same colour rule as the type buttons: an "&H" remark, cut at "=>".
             If Mid(lsRemark, 1, 2) = "&H" Then
                 lsColor = lsRemark

@@ -567,7 +567,7 @@ EH:
         vSQL = vSQL & " WHERE TypeNo = " & miTypeNo
         loRs = goFC.Execute(vSQL, 0)
         If Not loRs.EOF Then
-            Dim tvRemark As String = loRs("Remark")
+            Dim tvRemark As String = loRs("Remark") & ""
             ' Only a Remark starting with "&H" is passed as the item filter, cut at the first "=>"
             ' if one is present.
             If Mid(tvRemark, 1, 2) = "&H" Then

@@ -256,7 +256,7 @@ ErrHandle:
             bmADODB.vSQL = bmADODB.vSQL & " WHERE TypeNo = " & miTypeNo
             rs = FitsDB.goFC.Execute(bmADODB.vSQL, 0)
             If rs.EOF = False Then
-                vRemark = rs("Remark")
+                vRemark = rs("Remark") & ""
                 ' A remark starting with "&H" carries a style; text before "=>" is kept, e.g.
                 ' "&H8080FF=>Hot" gives "&H8080FF".
                 If Mid(vRemark, 1, 2) = "&H" Then
