@@ -15,13 +15,13 @@ Partial Public Class fmAP03
         Dim vRow As Integer, vRow_RNO As Integer
 
         vRow = fgTmp.Row
-        vRow_RNO = bmBase.ValFS(fgTmp(vRow, FGTMP_RNo))
         Dim vMsg As String
         If vRow < 1 Then
             vMsg = bmBase._T("請選擇 [Hi-Q禮券餘額券] 或是 [Hi-Q禮券銷售] 退單", "")
             frmMsg.ShowMsg(vMsg, "", False)
             Exit Sub
         End If
+        vRow_RNO = bmBase.ValFS(fgTmp(vRow, FGTMP_RNo))
         ' The UPDATE below is keyed by RNO, so a line not yet stored has nothing to cancel.
         If vRow_RNO < 1 Then
             vMsg = bmBase._T("新輸入墨攻券尚未按下[確認] , 無法退單", "")
@@ -352,13 +352,13 @@ ERR1:
         Dim vRow As Integer, vRow_RNO As Integer
 
         vRow = fgTmp.Row
-        vRow_RNO = bmBase.ValFS(fgTmp(vRow, FGTMP_RNo))
         Dim vMsg As String
         If vRow < 1 Then
             vMsg = bmBase._T("請選擇墨攻禮券退單", "")
             frmMsg.ShowMsg(vMsg, "", False)
             Exit Sub
         End If
+        vRow_RNO = bmBase.ValFS(fgTmp(vRow, FGTMP_RNo))
         ' The UPDATE below is keyed by RNO, so a line not yet stored has nothing to cancel.
         If vRow_RNO < 1 Then
             vMsg = bmBase._T("新輸入墨攻票券尚未按下[確認]完成抵扣, 無法退單", "")
@@ -432,8 +432,6 @@ Err_Control:
         Dim vRow As Integer
         Dim vRNo As Integer
         vRow = fgTmp.Row
-        '取出選取行列的orderI rec no
-        vRNo = bmBase.ValFS((fgTmp.Item(vRow, FGTMP_RNo)))
         Dim vRS As FitsRS
         Dim vMsg As String
         If vRow < 1 Then
@@ -441,7 +439,10 @@ Err_Control:
             vMsg = bmBase._T("請選擇票券品項", "")
             frmMsg.ShowMsg(vMsg, "", False)
             Exit Sub
-        ElseIf vRNo < 1 Then
+        End If
+        '取出選取行列的orderI rec no
+        vRNo = bmBase.ValFS((fgTmp.Item(vRow, FGTMP_RNo)))
+        If vRNo < 1 Then
             '新增票券尚未輸入完畢
             vMsg = bmBase._T("新輸票券尚未按下[確認],無法取消", "")
             frmMsg.ShowMsg(vMsg, "", False)

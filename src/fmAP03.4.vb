@@ -25,13 +25,14 @@ Partial Public Class fmAP03
 
         On Error GoTo ErrorHandler
         n = fgTmp.Row
-        Dim vRNo As Integer = ValFS(fgTmp(n, FGTMP_RNo))
 
         If n < 1 Then
             vMsg = _T("請選擇票券品項", "")
             frmMsg.ShowMsg(vMsg, "", False)
             GoTo ExitHere
-        ElseIf vRNo < 1 Then
+        End If
+        Dim vRNo As Integer = ValFS(fgTmp(n, FGTMP_RNo))
+        If vRNo < 1 Then
             vMsg = _T("新輸票券尚未按下[確認],無法取消", "")
             frmMsg.ShowMsg(vMsg, "", False)
             GoTo ExitHere
