@@ -408,7 +408,7 @@ L1:
             .TextAlign = 7
             .FontBold = True
 
-            sValue = "IC卡交易憑據"
+            sValue = "IC卡交易憑據" : .Paragraph = sValue
             .FontBold = False
             .FontSize = 12 : .TextAlign = 6
             .CurrentY += 200
@@ -460,7 +460,7 @@ L1:
             .TextAlign = 7
             .FontBold = True
 
-            sValue = "IC卡交易憑據"
+            sValue = "IC卡交易憑據" : .Paragraph = sValue
             .FontBold = False
             .FontSize = 12 : .TextAlign = 6
             .CurrentY += 200
