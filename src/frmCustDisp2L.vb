@@ -61,7 +61,7 @@ Public Class frmCustDisp2L
         If bmBK3.gvCustApp = "T2" Then
             ' For T2, rows hidden in the source grid are hidden here at the same index.
             For liIdx As Object = 1 To liRow - 1
-                If fmAP03.fgTmp.RowHidden(liIdx) Then Me.fgTmp.RowHidden(liIdx) = True
+                Me.fgTmp.RowHidden(liIdx) = fmAP03.fgTmp.RowHidden(liIdx)
             Next
         End If
 NormExit:
