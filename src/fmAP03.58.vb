@@ -162,7 +162,7 @@ Err_Renamed:
                     frmMsg.ShowMsg(lsMsg, "", False)
                     Exit Sub
                 End If
-                If Not IsNumeric(lsNum) Then
+                If Not System.Text.RegularExpressions.Regex.IsMatch(lsNum, "^[0-9]{8}$") Then
                     lsMsg = _T("必需輸入8碼數字", "")
                     frmMsg.ShowMsg(lsMsg, "", False)
                     Exit Sub
