@@ -481,6 +481,7 @@ ErrHandler:
             'by price
             If frmNumKey.ShowInput(vsTmp, bmBase._T("輸入要折價的金額(每份)", ""), "") = False Then GoTo ExitSub
             vlDiscount = bmBase.ValFS(vsTmp)
+            If vlDiscount <= 0 Or vlDiscount > vlOrgPrice Then GoTo ExitSub
         Else
             vsDiscountStr = Replace(vsDiscountStr, "%", "")
             vDisc = Val(vsDiscountStr)
