@@ -229,7 +229,7 @@ Err_Hand:
         bmADODB.vSQL = "Select RNo, CheckNo, CustTotal, Remark, OrderAmt, FileDate, UpdDate From ORDERH"
         bmADODB.vSQL = bmADODB.vSQL & " WHERE OPDate is NULL"
         bmADODB.vSQL = bmADODB.vSQL & "   AND TblName = " & QuotStr(psTblName, False)
-        bmADODB.vSQL = bmADODB.vSQL & "   AND BillTime = '' "
+        bmADODB.vSQL = bmADODB.vSQL & "   AND (BillTime = '' or BillTime is NULL) "
         ' Only the newest open order is shown if several are open.
         bmADODB.vSQL = bmADODB.vSQL & " Order By filedate desc "
         vRS = goFC.Execute(bmADODB.vSQL, 0)

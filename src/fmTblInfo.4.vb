@@ -308,7 +308,7 @@ ErrorHandler:
                 vSQL = vSQL + " FROM OrderH "
                 vSQL = vSQL + " Where OPDate is NULL "
                 vSQL = vSQL + " And TblName = " & QuotStr(mSelectedTbl.TblName, False)
-                vSQL = vSQL + " And (BillTime = '' or CheckNo = '' ) "
+                vSQL = vSQL + " And (BillTime = '' or BillTime is NULL or CheckNo = '' ) "
                 vSQL = vSQL + " And Remark <> " & QuotStr(_T("點單作廢", ""), False)
                 vSQL = vSQL + " And Remark <> " & QuotStr(_T("作廢點單", ""), False)
                 vSQL = vSQL + " ORDER BY TblSeq "
@@ -325,7 +325,7 @@ ErrorHandler:
                 vSQL = vSQL + " FROM OrderH "
                 vSQL = vSQL + " Where OPDate is NULL "
                 vSQL = vSQL + " And TblName = " & QuotStr(mSelectedTbl.TblName, False)
-                vSQL = vSQL + " And (BillTime = '' or CheckNo = '' ) "
+                vSQL = vSQL + " And (BillTime = '' or BillTime is NULL or CheckNo = '' ) "
                 vSQL = vSQL + " And Remark <> " & QuotStr(_T("點單作廢", ""), False)
                 vSQL = vSQL + " And Remark <> " & QuotStr(_T("作廢點單", ""), False)
                 vSQL = vSQL + " ORDER BY TblSeq "
