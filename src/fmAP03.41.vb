@@ -221,11 +221,14 @@ ExitSub:
 
             If Not frmSure.ShowMsg(lsTextCode, "", True) Then GoTo UNITEND
 
-            ' Cancelling restores the full amount as qty × price and clears the remark.
+            ' Cancelling restores the full amount as qty × price and removes the reason that was
+            ' appended after the last "." (the whole remark when there is no ".").
             larAmt = larQty * larPrice
+            lsItemNote = lsItemNote & ""
+            If InStrRev(lsItemNote, ".") > 0 Then lsItemNote = lsItemNote.Substring(0, InStrRev(lsItemNote, ".") - 1) Else lsItemNote = ""
 
             vSQL = "Update OrderI set Amt = " & larAmt
-            vSQL = vSQL & " , Remark = '' "
+            vSQL = vSQL & " , Remark = " & QuotStr(lsItemNote, False)
             vSQL = vSQL & " , Delmark = '' "
             vSQL = vSQL & " , UpdDate = " & goFC.GetDateString
             vSQL = vSQL & " Where RNo = " & piRNo
@@ -234,7 +237,7 @@ ExitSub:
             goFC.Execute(vSQL, iRtn) '取消招待, 回復原狀
 
             fgTmp.Item(row, 4) = larAmt
-            fgTmp.Item(row, FGTMP_ItemNote) = ""
+            fgTmp.Item(row, FGTMP_ItemNote) = lsItemNote
             fgTmp.Item(row, FGTMP_DelMark) = ""
 
             Call CalcTotal()
