@@ -47,6 +47,20 @@ Public Class CheckoutTests
         Assert.Contains("180", Harness.Texts(4))
         Dim lsCheckNo = Harness.LastCheck("CheckNo")
         Assert.Equal(lsCheckNo & "|180.00|180.00", Harness.LastCheck("CheckNo, CheckAmt, CashAmt"))
+        ' The discount taken with nothing picked (取消折扣) leaves no discount, and the bill is paid.
+        lvForm = Harness.OrderScreen("排骨飯")
+        Harness.Reply(Of frmSure)("是")
+        Harness.Reply(Of fmDiscountType)("取消折扣")
+        Harness.Reply(Of frmSure)("否")
+        Harness.Reply(Of frmMsg)("確定")
+        Harness.Reply(Of frmCombo)("OK")
+        Harness.Reply(Of fmCheck)("確認")
+        Harness.Reply(Of frmSure)("是")
+        Harness.Key("")
+        Harness.Reply(Of frmMsg)("確定")
+        lvForm.cmdShowCheck.PerformClick()
+        Assert.NotEqual(lsCheckNo, Harness.LastCheck("CheckNo"))
+        Assert.Equal("150.00|150.00", Harness.LastCheck("CheckAmt, CashAmt"))
         Assert.Empty(Harness.Unexpected)
     End Sub
 

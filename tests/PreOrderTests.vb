@@ -347,6 +347,17 @@ Public Class PreOrderTests
         Assert.Equal("紅茶", lvForm.fgTmp(2, 1) & "")
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
+        ' A phone number typed without % signs is searched as text once no order number matches.
+        AddPO("G6POE", "MP", "")
+        goFC.Execute("update PO_H set Tel1 = '0911222333' where OrderNo = 'G6POE'")
+        lvForm = Harness.OrderScreen("訂單")
+        Harness.Key("0911222333")
+        Harness.Reply(Of fmSelect_MPO)("確認")
+        Harness.Click(Of frmMsg)("確定")
+        Harness.ClickButton(lvForm.pnlMenu, "預點單")
+        Assert.Equal("已取貨", Status("G6POE"))
+        Assert.Empty(Harness.Unexpected)
+        lvForm.Dispose()
     End Sub
 
     ' Job 35, 訂單訂金 for IXLATO (AddOrderPayedAmt_IXLATO): part of an order's total, typed in, is
