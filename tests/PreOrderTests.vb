@@ -113,6 +113,10 @@ Public Class PreOrderTests
     <Fact>
     Public Sub OnlineOrderTakenOntoTable()
         AddPO("G6PO2", "ND", "", "2")
+        ' The remark names a side dish (a type 999 item), which is split off the noodles.
+        goFC.Execute("update PO_I set Remark = '滷蛋' where OrderNo = 'G6PO2' and ItemCode = 'A01'")
+        goFC.Execute("insert into MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, Price1) values (999, 96, 'G6S1', '滷蛋', 10)")
+        Harness.Undo("delete from MENUITEM where ItemCode = 'G6S1'")
         goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (96, 1, 'G6T1', 0)")
         goFC.Execute("insert into xxPARAM (ParamID, ParamValue) values ('PO_Area', '96')")
         Harness.Forms.fmPOControl.Dispose()     ' reads PO_Area when made
@@ -128,6 +132,8 @@ Public Class PreOrderTests
             Assert.Equal(150D, CDec(Harness.Scalar("select CheckAmt from OCHECK where CheckNo = " & QuotStr(lsCheckNo))))
             Assert.Equal(2, CInt(Harness.Scalar("select count(*) from ORDERI where TblName = 'G6T1' and ItemCode in ('A01', 'B01')")))
             Assert.Equal("G6T1-1", Harness.Scalar("select OrderPID from ORDERH where TblName = 'G6T1'") & "")
+            Assert.Equal("50|", Harness.Scalar("select round(Price) || '|' || Remark from ORDERI where TblName = 'G6T1' and ItemCode = 'A01'") & "")
+            Assert.Equal(20D, CDec(Harness.Scalar("select Amt from ORDERI where TblName = 'G6T1' and ItemName = '滷蛋'")))
             Assert.Equal("已取貨", Status("G6PO2"))
             Assert.Empty(Harness.Unexpected)
         Finally
