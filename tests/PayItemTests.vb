@@ -37,6 +37,18 @@ Public Class PayItemTests
         Assert.Equal(lsTK, LastRow(lvForm, ITEMNOTE))
         Assert.Equal(-100D, CDec(ValFS(LastRow(lvForm, 4))))
         Assert.Equal(1, CInt(Harness.Scalar("SELECT COUNT(*) FROM VCARDLOG WHERE TxnType = '票券核銷' AND CardNo = '" & lsTK & "'")))
+        ' A ticket priced 1 or more keeps its price; it is not read as a rate on the selected line.
+        goFC.Execute("UPDATE MENUITEM SET Price1 = 100 WHERE ItemCode = 'P003'")
+        Try
+            lsTK = Harness.NewKey("G5")
+            Harness.CTKTicket(lsTK, "P003,100,sold,禮券")
+            lvForm.fgTmp.Row = 1
+            Harness.Key(lsTK)
+            Harness.ClickButton(lvForm.pnlPayItem, "票券")
+            Assert.Equal(100D, CDec(ValFS(LastRow(lvForm, 4))))
+        Finally
+            goFC.Execute("UPDATE MENUITEM SET Price1 = -100 WHERE ItemCode = 'P003'")
+        End Try
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
