@@ -621,14 +621,14 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (8, 1, 'F001', '悠遊卡設定', '', '', 0, 0, 0),
  (8, 2, 'F002', '會員系統', '', '', 0, 0, 0);
 
--- Pay items of jobs 26-28: CtrlFlag TK = ticket redeemed through CTK, VD = member balance
+-- Pay items: CtrlFlag TK = ticket redeemed through CTK, VD = member balance
 -- deduction (fmDeductVIP); 儲值抵扣 = the stored-value card machine (when xxPARAM SVCTYPE is set).
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, CtrlFlag, Price1) VALUES
  (901, 3, 'P003', '票券',     'TK', -100),
  (901, 4, 'P004', '會員抵扣', 'VD', 0),
  (901, 5, 'P005', '儲值抵扣', '',   0);
 
--- More pay items of job 26: P-10 = 10 member points (CUST.TPoint) a piece; OCBS/TAOD/12CM/LNTK/HIQ
+-- More pay items: P-10 = 10 member points (CUST.TPoint) a piece; OCBS/TAOD/12CM/LNTK/HIQ
 -- coupons through CTK (OCBS and TAOD when xxPARAM TKAPID names them); TS/TU = ticket sale/use on
 -- the BHQ ticket database (TKTYPE Dscp = the item name; TU without its last two characters);
 -- VA = member top-up on FITSCRM, taken on the order screen (typed code P014), refused here.
@@ -657,7 +657,7 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (35, 6, 'PO06', '客訂單提領', '', '', 0, 0, 0),
  (35, 7, 'PO07', '轉訂單',     '', '', 0, 0, 0);
 
--- Invoice menu items and tables (jobs 30-32): 載具輸入/統編輸入 Do_InputInvInfo, 發票重開 InvVoidSet,
+-- Invoice menu items and tables: 載具輸入/統編輸入 Do_InputInvInfo, 發票重開 InvVoidSet,
 -- 問卷網址 the questionnaire QR slip; tables 預開發票 genInvoiceTxnS, 補開發票 GenInvoiceNoTxn, 補帳;
 -- 票券購買, where the DRADAVEX coupon sales are rung up (a member's bill void gives its coupons back).
 INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
@@ -684,14 +684,14 @@ INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, ItemType, KPType, Pric
  (1, 903, 'A903', '套餐紅茶',   '',   'B', 0,   'D', '牛肉麵套餐'),
  (1, 904, 'A904', '套餐綠茶',   '',   'B', 0,   'D', '牛肉麵套餐');
 
--- A weighed item of job 8: CtrlFlag WS reads the scale (fmAP03.getWeightScale); Price1 is the price
+-- A weighed item: CtrlFlag WS reads the scale (fmAP03.getWeightScale); Price1 is the price
 -- of a kilogram, the unit is taken from the name's last two characters (公斤).
 INSERT INTO MENUITEM (TypeNo, ItemNo, ItemCode, ItemName, KPType, Price1, CtrlFlag) VALUES
  (1, 7, 'A007', '滷味每公斤', 'A', 300, 'WS');
 -- The tiers these two don't offer: 0.01 (fmAP03's C_ITEMPRICEOFF), as in the menu above.
 UPDATE MENUITEM SET Price2 = 0.01, Price3 = 0.01 WHERE ItemName IN ('牛肉麵套餐', '滷味每公斤');
 
--- Customer coupons and tickets (job 45), menu items cmdMenuItem_Click runs by name: HIQ票券抵扣 /
+-- Customer coupons and tickets, menu items cmdMenuItem_Click runs by name: HIQ票券抵扣 /
 -- HIQ票券沖正 (DRADAVEX coupons through CTK; the coupon item is the type 988 row whose Remark starts
 -- with the coupon's name and "/"), 總公司禮券核銷 / 取消票券 (DALDATO vouchers through APICTK).
 INSERT INTO MENUTYPE (TypeNo, TypeName, Remark, Price1Cap, Price2Cap, Price3Cap) VALUES
@@ -780,14 +780,14 @@ INSERT INTO MENUNOTE (TypeNo, ListNo, ItemNote, Remark) VALUES
  (1001, 1, '加蛋',   '牛肉麵'),
  (1001, 2, '不要蔥', '牛肉麵');
 
--- Bill discount and promotions (job 18): a double click on the discount types an amount off; the
+-- Bill discount and promotions: a double click on the discount types an amount off; the
 -- promotion applies when xxPARAM CalcPromo = Y (two 牛肉麵 or more at 90%).
 INSERT INTO xxPARAM (ParamID, ParamValue, Remark) VALUES
  ('InputDiscountFree', 'Y', 'Y: double click on the discount to type it');
 INSERT INTO PROMOL2 (PromoName, PromoType, PDateB, PDateE, MatchItem, PriceCode, Remark) VALUES
  ('牛肉麵兩碗9折', '數量', '2000-01-01', '2099-12-31', '牛肉麵', '折扣', '2#90');
 
--- Delivery customer (job 20, fmTelCust_T2): the address pickers' towns and streets.
+-- Delivery customer (fmTelCust_T2): the address pickers' towns and streets.
 INSERT INTO xxCODE (CodeType, Code, Dscp, Remark) VALUES
  ('TGArea',   '1', '台北市', ''),
  ('TGStreet', '1', '中山路', '');

@@ -1,7 +1,7 @@
 Imports Xunit
 
-' The after-sale screen fmOPQuery (counter service, opened as the order screen's 查詢 does):
-' JOBS.md part E. Each test writes its own day's rows (check numbers G7...) and removes them.
+' The after-sale screen fmOPQuery (counter service, opened as the order screen's 查詢 does).
+' Each test writes its own day's rows (check numbers G7...) and removes them.
 Public Class AfterSaleTests
     Implements IDisposable
 
@@ -50,7 +50,7 @@ Public Class AfterSaleTests
         goFC.Execute("update VCARDLOG set CardNo = '" & Paid & "', TxnType = '" & psTxnType & "' where RefCheckNo = '" & CHK & "'")
     End Function
 
-    ' Job 36: the day's checks, orders, items, invoices and card log, and an order's lines.
+    ' The day's checks, orders, items, invoices and card log, and an order's lines.
     <Fact>
     Public Sub BrowseTheDay()
         Dim lvForm = Open()
@@ -79,7 +79,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 37: the check, the order slip, the kitchen and drink lists (each its station's lines) and
+    ' The check, the order slip, the kitchen and drink lists (each its station's lines) and
     ' the packing list again.
     <Fact>
     Public Sub ReprintsGoToTheirPrinters()
@@ -106,7 +106,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 37: an invoice reprint of another print type goes to BKPrintInv.exe with the invoice number;
+    ' An invoice reprint of another print type goes to BKPrintInv.exe with the invoice number;
     ' the detail list prints for T70E2.
     <Fact>
     Public Sub InvoiceReprintThroughBKPrintInv()
@@ -130,7 +130,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 38: the day's collection report (收款表) counts and sums the day's paid checks.
+    ' The day's collection report (收款表) counts and sums the day's paid checks.
     <Fact>
     Public Sub DayReportMatchesTheChecks()
         Dim lsDay As String = " from OCHECK where (OPDate is null or OPDate = " & goFC.QuotDate(gOPDate) & ") and BillTime <> ''"
@@ -150,7 +150,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 38: the item summary printed on A4 and on the 8 cm printer lists the day's items.
+    ' The item summary printed on A4 and on the 8 cm printer lists the day's items.
     <Fact>
     Public Sub ItemSummaryPrints()
         Harness.Setting("AP7", "KP", "CPrinter", "G7SLIP")
@@ -172,7 +172,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: 帳單作廢 voids the check and, when asked, its invoice; a second void is refused.
+    ' 帳單作廢 voids the check and, when asked, its invoice; a second void is refused.
     <Fact>
     Public Sub VoidCheckAndItsInvoice()
         Dim lvForm = Open()
@@ -187,7 +187,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: 作廢重開 from the order screen's 查詢 voids the check and loads its lines into the register.
+    ' 作廢重開 from the order screen's 查詢 voids the check and loads its lines into the register.
     <Fact>
     Public Sub RedoReloadsTheLines()
         Dim lvOrder = Harness.Forms.fmAP03
@@ -217,7 +217,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39 (table service): 取消帳單 reopens the check's orders for payment and zeroes the check.
+    ' Table service: 取消帳單 reopens the check's orders for payment and zeroes the check.
     <Fact>
     Public Sub CancelCheckReopensTheOrder()
         Dim lsOld = gsTableService
@@ -242,7 +242,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: 發票作廢 voids the invoice; 設定作廢記號 sets and clears the mark.
+    ' 發票作廢 voids the invoice; 設定作廢記號 sets and clears the mark.
     <Fact>
     Public Sub InvoiceVoidAndMark()
         Dim lvForm = Open()
@@ -260,7 +260,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 40: 修改付款方式 moves the check's amount to the picked pay type.
+    ' 修改付款方式 moves the check's amount to the picked pay type.
     <Fact>
     Public Sub ChangePayType()
         goFC.Execute("update OCHECK set VIPNo = 'M701' where CheckNo = '" & CHK & "'")
@@ -283,7 +283,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 40: 外送回款 turns the picked delivery checks into cash.
+    ' 外送回款 turns the picked delivery checks into cash.
     <Fact>
     Public Sub DeliveryPaymentBecomesCash()
         goFC.Execute("insert into xxCODE (CodeType, Code, Dscp) values ('PayType', 'W7', '外送G7')")
@@ -299,7 +299,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 41: LinePay退款 refunds the LINE Pay payment through CTK; a second refund gets CTK's refusal.
+    ' LinePay退款 refunds the LINE Pay payment through CTK; a second refund gets CTK's refusal.
     <Fact>
     Public Sub RefundLinePay()
         Dim lsTxnID = Paid("LPAY", "PAYMENT")
@@ -314,7 +314,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 41: 悠遊付退款 refunds the payment through CTK and marks the log row voided.
+    ' 悠遊付退款 refunds the payment through CTK and marks the log row voided.
     <Fact>
     Public Sub RefundUPay()
         Harness.Param("UPayType", "Y")
@@ -329,7 +329,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 41 (TAOD members): 會員沖正 of a coupon used at checkout gives it back (REFUNDGIFT), so that it
+    ' TAOD members: 會員沖正 of a coupon used at checkout gives it back (REFUNDGIFT), so that it
     ' can be used again, and marks the row.
     <Fact>
     Public Sub RefundTAODCoupon()
@@ -347,7 +347,7 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 41 (TAOD members): 會員沖正 cancels the point accrual (CancelTransaction) once.
+    ' TAOD members: 會員沖正 cancels the point accrual (CancelTransaction) once.
     <Fact>
     Public Sub ReverseMemberPoints()
         Harness.Param("TKAPID", "TAOD")

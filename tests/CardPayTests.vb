@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Pay items and card / e-payments at checkout, the parts of JOBS.md jobs 26-27 that PayItemTests
+' Pay items and card / e-payments at checkout, the parts that PayItemTests
 ' leaves: 全部招待, points, CRM top-up, OCBS/TAOD/12CM/LNTK, HIQ coupons, TS/TU tickets, credit card
 ' (fmEDC), EasyCard (fmUCardPay3), JKO, UPay, IPASS.
 Public Class CardPayTests
@@ -27,7 +27,7 @@ Public Class CardPayTests
         File.WriteAllText(lsFile, msCardState & "CardNo=1000000000000G10" & vbCrLf & "Balance=" & piBalance & vbCrLf)
     End Sub
 
-    ' Job 27: with an EDC terminal (AP7\IP\EDC_Type), paying by 信用卡 charges the card on the
+    ' With an EDC terminal (AP7\IP\EDC_Type), paying by 信用卡 charges the card on the
     ' terminal (fmEDC.ProcEDC_EXT), logs it in VCARDLOG and saves the check with PayAmt1.
     <Fact>
     Public Sub CreditCardThroughEDC()
@@ -50,7 +50,7 @@ Public Class CardPayTests
         Application.DoEvents()
     End Sub
 
-    ' Job 27: 街口支付 (JKO) charges the scanned code through CTK (JKOS/PAYMENT, store code JKOSID).
+    ' 街口支付 (JKO) charges the scanned code through CTK (JKOS/PAYMENT, store code JKOSID).
     <Fact>
     Public Sub JKOPayThroughCTK()
         Dim lsBar As String = Harness.NewKey("JK")
@@ -61,7 +61,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 27: 悠遊付 (UPayType Y) charges the scanned code through CTK (UPAY/ORDERPAY).
+    ' 悠遊付 (UPayType Y) charges the scanned code through CTK (UPAY/ORDERPAY).
     <Fact>
     Public Sub UPayThroughCTK()
         Dim lsBar As String = Harness.NewKey("UP")
@@ -72,7 +72,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 27: IPASS MONEY charges the scanned code through CTK (PASS/PAYMENT, store IPASS_StoreID).
+    ' IPASS MONEY charges the scanned code through CTK (PASS/PAYMENT, store IPASS_StoreID).
     <Fact>
     Public Sub IPassThroughCTK()
         Dim lsBar As String = Harness.NewKey("IP")
@@ -83,7 +83,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 27: 悠遊卡3 deducts the bill from the EasyCard on the reader (fmUCardPay3.UCard_Deduct,
+    ' 悠遊卡3 deducts the bill from the EasyCard on the reader (fmUCardPay3.UCard_Deduct,
     ' ICERAPI) and logs the deduction in UCARDLOG2; 悠遊卡設定 then works on the same form.
     <Fact>
     Public Sub EasyCardDeduct()
@@ -104,7 +104,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 27: a card whose balance is below the bill is refused with the reader's answer 餘額不足
+    ' A card whose balance is below the bill is refused with the reader's answer 餘額不足
     ' and the check is not saved.
     <Fact>
     Public Sub EasyCardBalanceTooLow()
@@ -124,7 +124,7 @@ Public Class CardPayTests
         Return pvForm.fgTmp(liRow, 1) & "|" & ValFS(pvForm.fgTmp(liRow, 4) & "") & "|" & pvForm.fgTmp(liRow, 10)
     End Function
 
-    ' Job 26: 全部招待 comps every sent line of the bill with the picked reason (OrderI Amt 0, F).
+    ' 全部招待 comps every sent line of the bill with the picked reason (OrderI Amt 0, F).
     <Fact>
     Public Sub AllFree()
         goFC.Execute("DELETE FROM ORDERI WHERE OrderPID = 'G10A-1'")
@@ -141,7 +141,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: a P- item takes 10 member points a piece from CUST.TPoint (VIP_PointProc), logs them in
+    ' A P- item takes 10 member points a piece from CUST.TPoint (VIP_PointProc), logs them in
     ' VIPPOINTI and adds the line; more points than the member has get the code's message.
     <Fact>
     Public Sub MemberPoints()
@@ -162,7 +162,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: a VA item typed on the order screen tops the member up on FITSCRM (VIP_AddSendAmtProc:
+    ' A VA item typed on the order screen tops the member up on FITSCRM (VIP_AddSendAmtProc:
     ' DWNPAY, VCARDLOG 會員加值); on the checkout panel the code refuses it with its message.
     <Fact>
     Public Sub MemberTopUp()
@@ -183,7 +183,7 @@ Public Class CardPayTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: with TKAPID OCBS, OCBS點數折抵 spends the member's points on CTK (CASHDIST) for the typed
+    ' With TKAPID OCBS, OCBS點數折抵 spends the member's points on CTK (CASHDIST) for the typed
     ' amount; without a member the code asks for the member lookup first.
     <Fact>
     Public Sub OCBSPoints()
@@ -203,7 +203,7 @@ Dim lsVIP As String = Harness.NewKey("OC")
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: with TKAPID TAOD, 優惠券抵用 gets the member's token and redeems the coupon on CTK
+    ' With TKAPID TAOD, 優惠券抵用 gets the member's token and redeems the coupon on CTK
     ' (USEGIFT); the coupon's product becomes the line.
     <Fact>
     Public Sub TAODCoupon()
@@ -220,7 +220,7 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 12CM票券 looks the coupon up and redeems its batch on CTK; its product and count
+    ' 12CM票券 looks the coupon up and redeems its batch on CTK; its product and count
     ' become the line.
     <Fact>
     Public Sub TwelveCMCoupon()
@@ -235,7 +235,7 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: Line購好券 redeems the typed coupon on CTK (LNTK/TKREDEEM); a coupon already used gets
+    ' Line購好券 redeems the typed coupon on CTK (LNTK/TKREDEEM); a coupon already used gets
     ' the service's refusal.
     <Fact>
     Public Sub LineCoupon()
@@ -253,7 +253,7 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 墨攻禮券抵扣 looks each scanned voucher up on CTK (HIQT/QUERYTK) and adds it as a
+    ' 墨攻禮券抵扣 looks each scanned voucher up on CTK (HIQT/QUERYTK) and adds it as a
     ' negative line; the same voucher scanned again gets 本票券重複入帳.
     <Fact>
     Public Sub HIQVoucher()
@@ -281,7 +281,7 @@ Dim lsVIP As String = Harness.NewKey("TA"), lsTK As String = Harness.NewKey("TC"
                        End Function)
     End Sub
 
-    ' Job 26: a TS item sells a ticket range on the BHQ ticket database (fmTK2: tk_i rows, tk_h
+    ' A TS item sells a ticket range on the BHQ ticket database (fmTK2: tk_i rows, tk_h
     ' count), a line a ticket (TKSingleCount); a TU item then uses them (TUSingleCount), and a used
     ' ticket is refused with the code's message.
     <Fact>

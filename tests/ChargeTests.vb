@@ -1,6 +1,6 @@
 Imports Xunit
 
-' The bill's charges on the order screen fmAP03: JOBS.md part B, jobs 18 (rest) to 21.
+' The bill's charges on the order screen fmAP03.
 Public Class ChargeTests
     Implements IDisposable
 
@@ -12,7 +12,7 @@ Public Class ChargeTests
         Harness.Restore()
     End Sub
 
-    ' Job 18: 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
+    ' 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
     <Fact>
     Public Sub TotalDiscountLine()
         Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
@@ -30,7 +30,7 @@ Public Class ChargeTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 18: a double click on the discount (InputDiscountFree = Y) takes a typed amount off.
+    ' A double click on the discount (InputDiscountFree = Y) takes a typed amount off.
     <Fact>
     Public Sub TypedDiscount()
         Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
@@ -43,7 +43,7 @@ Public Class ChargeTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 18: with CalcPromo = Y, 結帳 applies the PROMOL2 rule (two 牛肉麵 at 90%) and says so;
+    ' With CalcPromo = Y, 結帳 applies the PROMOL2 rule (two 牛肉麵 at 90%) and says so;
     ' with 不計算促銷 ticked it does not.
     <Fact>
     Public Sub PromotionOnAndOff()
@@ -63,7 +63,7 @@ Public Class ChargeTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 19: with CalcService = Y, 結帳 charges 10% service (ServiceRate); 服務費 types another.
+    ' With CalcService = Y, 結帳 charges 10% service (ServiceRate); 服務費 types another.
     <Fact>
     Public Sub ServiceCharge()
         Harness.Param("CalcService", "Y")
@@ -78,7 +78,7 @@ Public Class ChargeTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 19: a table with a minimum charge (TBLINFO RoomPrice 500) asks at 結帳 to add the
+    ' A table with a minimum charge (TBLINFO RoomPrice 500) asks at 結帳 to add the
     ' difference as a line.
     <Fact>
     Public Sub MinimumCharge()
@@ -99,7 +99,7 @@ Public Class ChargeTests
         End Try
     End Sub
 
-    ' Job 20: table 外送+ (app T2) asks for the delivery customer; the caller-ID box is absent, so
+    ' Table 外送+ (app T2) asks for the delivery customer; the caller-ID box is absent, so
     ' its message shows and the number is typed; OK saves the customer (CUST) and the order
     ' takes the number as its member number.
     <Fact>
@@ -127,7 +127,7 @@ Public Class ChargeTests
         End Try
     End Sub
 
-    ' Job 20: the buttons of the customer dialog: 來電 (re-read the box, absent), phone, town and
+    ' The buttons of the customer dialog: 來電 (re-read the box, absent), phone, town and
     ' street pickers, number and floor, send time (too long refused), OK.
     <Fact>
     Public Sub CustomerDialogButtons()
@@ -154,7 +154,7 @@ Public Class ChargeTests
         lvForm.Close()
     End Sub
 
-    ' Job 21: a SCREEN customer display shows fmCustDisp and fmCustDisp2L at start, and each new
+    ' A SCREEN customer display shows fmCustDisp and fmCustDisp2L at start, and each new
     ' line with the total.
     <Fact>
     Public Sub ScreenCustomerDisplay()
@@ -173,7 +173,7 @@ Public Class ChargeTests
         End Try
     End Sub
 
-    ' Job 21: a serial display (here PD7220 on one end of a pseudo-terminal pair) gets the welcome
+    ' A serial display (here PD7220 on one end of a pseudo-terminal pair) gets the welcome
     ' text at start, the total on each new line and the change after a cash checkout.
     <Fact>
     Public Sub SerialCustomerDisplay()

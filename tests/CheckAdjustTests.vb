@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Adjusting the order and the bill on the order screen fmAP03: JOBS.md part B, jobs 14-21.
+' Adjusting the order and the bill on the order screen fmAP03.
 Public Class CheckAdjustTests
     Implements IDisposable
 
@@ -28,7 +28,7 @@ Public Class CheckAdjustTests
         Next
     End Sub
 
-    ' Job 14: 退單 returns part of a sent line with a reason from xxCODE RETURNCODE.
+    ' 退單 returns part of a sent line with a reason from xxCODE RETURNCODE.
     <Fact>
     Public Sub ItemReturnLowersSentLine()
         SentOrder("G3B-1", "牛肉麵", 3, 180)
@@ -46,7 +46,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 15: 招待 makes a sent line free with a reason from xxCODE FREETYPE/FreeTypeCode.
+    ' 招待 makes a sent line free with a reason from xxCODE FREETYPE/FreeTypeCode.
     <Fact>
     Public Sub FreeMakesSentLineFree()
         SentOrder("G3B-2", "紅茶", 1, 50)
@@ -61,7 +61,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 16: 多項折扣 prices all new lines down, 單項折價 adds a discount line, and a line
+    ' 多項折扣 prices all new lines down, 單項折價 adds a discount line, and a line
     ' already discounted refuses 單項折扣 with the code's message.
     <Fact>
     Public Sub LineDiscounts()
@@ -84,7 +84,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17: 會員 finds the member in CUST, shows it and gives its 10% discount; a double click
+    ' 會員 finds the member in CUST, shows it and gives its 10% discount; a double click
     ' on the member number clears it.
     <Fact>
     Public Sub MemberLookupAndClear()
@@ -101,7 +101,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17 with TKAPID 12CM: 會員 asks CTK for the member of a mobile and shows its name, card type,
+    ' With TKAPID 12CM: 會員 asks CTK for the member of a mobile and shows its name, card type,
     ' points, amount and status.
     <Fact>
     Public Sub MemberLookup12CM()
@@ -118,7 +118,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17 with TKAPID OCBS: 會員 reads the member card on the reader (OCBS USERDATA); with no card on
+    ' With TKAPID OCBS: 會員 reads the member card on the reader (OCBS USERDATA); with no card on
     ' the reader the cashier is told and types the number.
     <Fact>
     Public Sub MemberLookupOCBSReader()
@@ -143,7 +143,7 @@ Public Class CheckAdjustTests
         End Try
     End Sub
 
-    ' Job 17 with TKAPID OCBS2 and OCARDTYPE 2: 會員 asks CTK (OCBS VIPQUERY) for the typed member and
+    ' With TKAPID OCBS2 and OCARDTYPE 2: 會員 asks CTK (OCBS VIPQUERY) for the typed member and
     ' shows its name, points and the amount it can pay (可扣抵金額).
     <Fact>
     Public Sub MemberLookupOCBS2()
@@ -161,7 +161,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17 with TKAPID TAOD: 會員 asks CTK (TAOD QUERYVIP) for the member of a mobile; the screen takes
+    ' With TKAPID TAOD: 會員 asks CTK (TAOD QUERYVIP) for the member of a mobile; the screen takes
     ' its member number, and the box shows its name, card type and points.
     <Fact>
     Public Sub MemberLookupTAOD()
@@ -178,7 +178,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17 with CustApp and CustCheckType DRADAVEX: 會員 (fmHIQVIP) asks CTK (DRADAVEX2 VIPQUERY) for the member of a
+    ' With CustApp and CustCheckType DRADAVEX: 會員 (fmHIQVIP) asks CTK (DRADAVEX2 VIPQUERY) for the member of a
     ' mobile, shows its tiers and points, and the bill takes its card number.
     <Fact>
     Public Sub MemberLookupDRADAVEX()
@@ -200,7 +200,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Jobs 17 and 45 (DRADAVEX): paying a member's check asks CTK for the member's type (a tag that is
+    ' DRADAVEX: paying a member's check asks CTK for the member's type (a tag that is
     ' a DRADAVEXCustType code) and uploads the sale (UPLOADTX), logged with the upload's reference.
     <Fact>
     Public Sub MemberCheckoutDRADAVEX()
@@ -220,7 +220,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 17 on the floor map: a number that is no CustNo is searched in names and phones, and
+    ' On the floor map: a number that is no CustNo is searched in names and phones, and
     ' the member picked from the list is shown.
     <Fact>
     Public Sub TableScreenMemberSearch()
@@ -236,7 +236,7 @@ Public Class CheckAdjustTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 18: 折扣 takes 10% off the bill (fmDiscountType), 應收 lowers the amount due with a
+    ' 折扣 takes 10% off the bill (fmDiscountType), 應收 lowers the amount due with a
     ' DiscTrim reason, and a double click on the amount due cuts it down to tens.
     <Fact>
     Public Sub BillDiscountAndAmountDue()

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Checkout on the order screen fmAP03 (counter service): JOBS.md part C, jobs 22-25 and 30-32.
+' Checkout on the order screen fmAP03 (counter service).
 Public Class CheckoutTests
     Implements IDisposable
 
@@ -14,7 +14,7 @@ Public Class CheckoutTests
         Harness.Forms.fmAP03 = Nothing
     End Sub
 
-    ' Job 22: 結帳 opens the checkout panel with the amounts; 續點 goes back to ordering.
+    ' 結帳 opens the checkout panel with the amounts; 續點 goes back to ordering.
     <Fact>
     Public Sub ShowCheckAndBackToOrder()
         Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
@@ -27,7 +27,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 22: with CheckMode 2 the bill is confirmed in fmCheck (tax ID, pay type, amount) and paid at once.
+    ' With CheckMode 2 the bill is confirmed in fmCheck (tax ID, pay type, amount) and paid at once.
     <Fact>
     Public Sub CheckMode2ConfirmsInFmCheck()
         Harness.Param("CheckMode", "2")
@@ -64,7 +64,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 23: 快速收款 saves the bill in one step, cash with change.
+    ' 快速收款 saves the bill in one step, cash with change.
     <Fact>
     Public Sub FastCashCheckout()
         Dim lvForm = Harness.OrderScreen("雞腿飯")
@@ -78,7 +78,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: cash 130 and voucher (pay type 4) 200 on a bill of 330; the cash takes 200, change 70.
+    ' Cash 130 and voucher (pay type 4) 200 on a bill of 330; the cash takes 200, change 70.
     <Fact>
     Public Sub SplitTenders()
         Dim lvForm = Harness.Checkout("牛肉麵", "排骨飯")
@@ -96,7 +96,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: a bill paid by card 130 and voucher 200 (PayType X) prints each tender by name.
+    ' A bill paid by card 130 and voucher 200 (PayType X) prints each tender by name.
     <Fact>
     Public Sub SplitTenderBill()
         Harness.Setting("AP7", "KP", "BillPrinter", "G2Bill")
@@ -112,7 +112,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: cash above the amount due gets the code's message and is not taken.
+    ' Cash above the amount due gets the code's message and is not taken.
     <Fact>
     Public Sub CashOverAmountRefused()
         Dim lvForm = Harness.Checkout("炒青菜")
@@ -124,7 +124,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: an area with a pay type (xxCODE AreaPayType) moves the amount from cash to that pay type.
+    ' An area with a pay type (xxCODE AreaPayType) moves the amount from cash to that pay type.
     <Fact>
     Public Sub AreaPayTypeMovesAmount()
         goFC.Execute("INSERT INTO xxCODE (CodeType, Code, Dscp) VALUES ('AreaPayType', '4', '1')")
@@ -148,7 +148,7 @@ Public Class CheckoutTests
         Harness.ClearPrinted("INV_LPT8_ZZ*")
     End Sub
 
-    ' Jobs 30 and 25: 統編 takes a tax ID; 收款 issues the invoice with it and moves the next number on.
+    ' 統編 takes a tax ID; 收款 issues the invoice with it and moves the next number on.
     <Fact>
     Public Sub TaxIdGoesOnTheInvoice()
         InvoiceSettings()
@@ -170,7 +170,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 30: a tax ID that is not 8 digits gets the code's message and is not kept.
+    ' A tax ID that is not 8 digits gets the code's message and is not kept.
     <Fact>
     Public Sub ShortTaxIdRefused()
         InvoiceSettings()
@@ -183,7 +183,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 25: 收款 in cash with 200 for 180: OCHECK paid, the order stamped, the change shown, the bill printed.
+    ' 收款 in cash with 200 for 180: OCHECK paid, the order stamped, the change shown, the bill printed.
     <Fact>
     Public Sub CashPaymentSavesCheckAndPrintsBill()
         Harness.Setting("AP7", "KP", "BillPrinter", "TM88")
@@ -204,7 +204,7 @@ Public Class CheckoutTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 25: cash short of the amount due gets the code's message and saves nothing.
+    ' Cash short of the amount due gets the code's message and saves nothing.
     <Fact>
     Public Sub ShortCashIsRefused()
         Dim lvForm = Harness.Checkout("排骨飯")

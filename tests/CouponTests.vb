@@ -1,8 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Customer-specific coupons and tickets of the order screen's menu items (fmAP03.18.vb:58-233):
-' JOBS.md part F, job 45.
+' Customer-specific coupons and tickets of the order screen's menu items (cmdMenuItem_Click).
 Public Class CouponTests
     Implements IDisposable
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Devices and tools: JOBS.md part F. The serial drawer test needs a pseudo-terminal pair:
+' Devices and tools. The serial drawer test needs a pseudo-terminal pair:
 ' socat -d -d pty,raw,echo=0,link=/tmp/ap03-drawer0 pty,raw,echo=0,link=/tmp/ap03-drawer1
 Public Class DeviceTests
 
@@ -39,7 +39,7 @@ Public Class DeviceTests
         Return lsBuf
     End Function
 
-    ' Job 42: the drawer button asks the user's password and sends the drawer pulse to the port.
+    ' The drawer button asks the user's password and sends the drawer pulse to the port.
     <Fact>
     Public Sub CashDrawerKicks()
         Assert.Equal("1B 70 00 19 FA", HexDump(KickDrawer("1234"), 5))
@@ -98,7 +98,7 @@ Public Class DeviceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 43: 連線 SignOn exchanges the sign-on with the card reader program and keeps the date.
+    ' 連線 SignOn exchanges the sign-on with the card reader program and keeps the date.
     <Fact>
     Public Sub UCardSignOn()
         SaveSetting("BK35", "UDongle", "SignOn", "")
@@ -153,7 +153,7 @@ Public Class DeviceTests
         Assert.Contains("<CMAS_Port>7000</CMAS_Port>", lsFile)
     End Sub
 
-    ' Job 44: 出勤打卡 on the floor map starts the time clock, which punches the user logged in.
+    ' 出勤打卡 on the floor map starts the time clock, which punches the user logged in.
     <Fact>
     Public Sub BKPunchPunches()
         Dim lsFile = IO.Path.Combine(App.Path, "..", "DAT", "BKPunch" & Format(Now, "yyyyMM") & ".Log")
@@ -200,7 +200,7 @@ Public Class DeviceTests
         Assert.Contains("StartDoc: http://127.0.0.1:3233", IO.File.ReadAllText(IO.Path.Combine(LogDir(), "AP03_" & Format(Now, "yyyyMMdd") & ".log")))
     End Sub
 
-    ' Job 45: the HR connections of bmDRADAVEX (OLEDB to a fixed SQL Server address) read the Switch
+    ' The HR connections of bmDRADAVEX (OLEDB to a fixed SQL Server address) read the Switch
     ' database of the settings: the affiliated company picked is its VAT number.
     <Fact>
     Public Sub SwitchCompanyPick()

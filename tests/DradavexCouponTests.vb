@@ -1,7 +1,7 @@
 Imports Xunit
 
 ' DRADAVEX (HIQ) coupons of the order screen (CustApp and CustCheckType DRADAVEX), through the CTK
-' stand-in's DRADAVEX2 COUPSEND, COUPVOID, COUPONQY and COUPMULT: JOBS.md job 45.
+' stand-in's DRADAVEX2 COUPSEND, COUPVOID, COUPONQY and COUPMULT.
 Public Class DradavexCouponTests
     Implements IDisposable
 
@@ -78,7 +78,7 @@ Public Class DradavexCouponTests
         Return CInt(Harness.Scalar(psSQL))
     End Function
 
-    ' Job 45: 厚道消費抵用券(500面額)10張 sells ten coupons to the member (COUPSEND): ten lines of 500
+    ' 厚道消費抵用券(500面額)10張 sells ten coupons to the member (COUPSEND): ten lines of 500
     ' noted "coupon~purchase", the ten coupons kept for the member, a 票券購買 log row each.
     <Fact>
     Public Sub TenCouponSale()
@@ -100,7 +100,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 褐藻生活館商品抵用券面額500元 sells the quantity typed; the keypad left without one sells
+    ' 褐藻生活館商品抵用券面額500元 sells the quantity typed; the keypad left without one sells
     ' nothing ("並未輸入數量").
     <Fact>
     Public Sub TypedQuantitySale()
@@ -124,7 +124,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: another type-119 coupon sells one; with no member on screen the member box asks for
+    ' Another type-119 coupon sells one; with no member on screen the member box asks for
     ' one first (here by mobile), and the coupon is the member's the box found.
     <Fact>
     Public Sub SingleCouponSale()
@@ -142,7 +142,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 銷售票券沖正 on a sold coupon's saved line takes the coupon back (COUPVOID): the coupon
+    ' 銷售票券沖正 on a sold coupon's saved line takes the coupon back (COUPVOID): the coupon
     ' is unsold, the line and its ORDERI row zeroed, the sale's log row reversed; a coupon the
     ' member has used meanwhile is refused and its line stays.
     <Fact>
@@ -178,7 +178,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: the member box's 查詢票券 (COUPONQY, asked by the mobile typed) lists the member's
+    ' The member box's 查詢票券 (COUPONQY, asked by the mobile typed) lists the member's
     ' unused coupons, not a used one nor another member's; the member is then on the bill.
     <Fact>
     Public Sub MemberBoxListsCoupons()
@@ -206,7 +206,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: HIQ厚道消費抵用券多張核銷 redeems the number of the member's coupons typed (COUPMULT): a
+    ' HIQ厚道消費抵用券多張核銷 redeems the number of the member's coupons typed (COUPMULT): a
     ' type-988 line of -500 each noted "coupon~ref", a 票券核銷 log row each; a member with none is
     ' told so, and when one of those asked has been used meanwhile, all are refused.
     <Fact>
@@ -236,7 +236,7 @@ Public Class DradavexCouponTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45 at checkout: when a 墨攻 voucher (a Hi-Q健康禮券 line noted AHQ...) and the vouchers paying
+    ' At checkout: when a 墨攻 voucher (a Hi-Q健康禮券 line noted AHQ...) and the vouchers paying
     ' leave the bill below 0, 結帳 gives the member the change in 墨攻 coupons (COUPSEND: 320 = three
     ' of 100, two of 10), each a line, and the bill is 0; with no member on screen it asks for one.
     <Fact>

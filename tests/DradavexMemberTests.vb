@@ -1,7 +1,7 @@
 Imports Xunit
 
 ' With CustApp and CustCheckType DRADAVEX (HIQ): the member's health coins (健康幣), the void of a
-' member's bill, 墨攻TK tickets and the member menu items: JOBS.md jobs 26, 39 and 45.
+' member's bill, 墨攻TK tickets and the member menu items.
 Public Class DradavexMemberTests
     Implements IDisposable
 
@@ -91,7 +91,7 @@ Public Class DradavexMemberTests
         Return Harness.Scalar("select string_agg(TxnType || ':' || POSID, ',' order by RNo) from VCARDLOG where Remark = '" & psVIP & "' and TxnType <> '中介會員'") & ""
     End Function
 
-    ' Job 26, at a table (which saves each pay line): 健康幣抵扣 refuses 50 coins of a member's 40, takes 30
+    ' At a table (which saves each pay line): 健康幣抵扣 refuses 50 coins of a member's 40, takes 30
     ' (POINTRED) at -30; 健康幣沖正 gives them back (POINTADD), marks the log row and zeroes the line.
     <Fact>
     Public Sub CoinsRedeemedAndReversed()
@@ -125,7 +125,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: voiding a member's bill that sold a coupon and took 30 coins takes the coupon (COUPVOID) and
+    ' Voiding a member's bill that sold a coupon and took 30 coins takes the coupon (COUPVOID) and
     ' the coins (POINTADD) back and cancels the upload (UPLOADCA), each logged, the sale's rows 已沖正.
     <Fact>
     Public Sub MemberBillVoided()
@@ -150,7 +150,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: coupon sales are rung up at table 票券購買 (floor map, area 發票); voiding such a bill gives
+    ' Coupon sales are rung up at table 票券購買 (floor map, area 發票); voiding such a bill gives
     ' back each coupon sold there, of any kind (COUPVOID), not only the 褐藻 one the void knows by name.
     <Fact>
     Public Sub CouponTableBillVoided()
@@ -177,7 +177,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 墨攻TK票券核銷 refuses a used ticket with the service's message, redeems another (ZALTEZA
+    ' 墨攻TK票券核銷 refuses a used ticket with the service's message, redeems another (ZALTEZA
     ' REDEEM) and logs it 墨攻票券核銷 with the service's transaction (CTK_TxnID) as RefCheckNo.
     <Fact>
     Public Sub ZaltezaTicketRedeemed()
@@ -197,7 +197,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 取消墨攻TK票券核銷 takes a redeemed ticket's use back (ZALTEZA VOID) and marks its log row 已沖正.
+    ' 取消墨攻TK票券核銷 takes a redeemed ticket's use back (ZALTEZA VOID) and marks its log row 已沖正.
     <Fact>
     Public Sub ZaltezaRedemptionCancelled()
         Dim lsTK = Harness.NewKey("ZT")
@@ -212,7 +212,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: HIQ清除會員號碼 on a member's order opened again clears the member number and its mark on
+    ' HIQ清除會員號碼 on a member's order opened again clears the member number and its mark on
     ' the order (ORDERH Remark CN:).
     <Fact>
     Public Sub MemberNumberCleared()
@@ -229,7 +229,7 @@ Public Class DradavexMemberTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: HIQ我的會員卡 makes the member card of the app's scanned QR code (its 12th quoted string)
+    ' HIQ我的會員卡 makes the member card of the app's scanned QR code (its 12th quoted string)
     ' the bill's member.
     <Fact>
     Public Sub MemberCardScanned()

@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports Xunit
 
-' Session and floor: JOBS.md section 2 part A, jobs 1-7 (exit, log-in, menu, timers, tables, split).
+' Session and floor (exit, log-in, menu, timers, tables, split).
 Public Class FloorTests
     Implements IDisposable
 
@@ -21,7 +21,7 @@ Public Class FloorTests
                                                 End Sub)
     End Sub
 
-    ' Job 1: log out on the order screen logs in again (fmAPLogin) and shows the new user.
+    ' Log out on the order screen logs in again (fmAPLogin) and shows the new user.
     <Fact>
     Public Sub LogOutLogsInAgain()
         Dim lvForm = Harness.OrderScreen()
@@ -33,7 +33,7 @@ Public Class FloorTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 1: with StartPOS = Y the program label opens the menu (fmAPMenu); 點單作業 returns.
+    ' With StartPOS = Y the program label opens the menu (fmAPMenu); 點單作業 returns.
     <Fact>
     Public Sub ProgramLabelOpensMenu()
         Dim lvForm = Harness.OrderScreen()
@@ -49,7 +49,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 1: ADMIN clicks the user label and reads the day's log.
+    ' ADMIN clicks the user label and reads the day's log.
     <Fact>
     Public Sub UserLabelShowsLog()
         Dim lvForm = Harness.OrderScreen()
@@ -91,7 +91,7 @@ Public Class FloorTests
         Harness.Forms.fmAP03.Dispose()
     End Sub
 
-    ' Job 3 (table service): a table on the floor map opens the order screen for it; 結束 there
+    ' Table service: a table on the floor map opens the order screen for it; 結束 there
     ' only hides the order screen, frees the table, and the map takes the next table.
     <Fact>
     Public Sub TableButtonOpensOrder()
@@ -106,7 +106,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 3 (counter service): 桌號 opens the table picker (fmTblInfo.ShowTbl); the picked table
+    ' Counter service: 桌號 opens the table picker (fmTblInfo.ShowTbl); the picked table
     ' becomes the order's table. 客數 takes the guest count.
     <Fact>
     Public Sub CounterPicksTableAndGuests()
@@ -129,7 +129,7 @@ Public Class FloorTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 4: with 訂位/備註 ticked a free table is reserved with the typed remark; 重新整理 shows it.
+    ' With 訂位/備註 ticked a free table is reserved with the typed remark; 重新整理 shows it.
     <Fact>
     Public Sub ReserveTable()
         Dim lvMap = ShowMap()
@@ -177,7 +177,7 @@ Public Class FloorTests
         pvMap.tabPage.SelectedTab.Controls.OfType(Of Button).First(Function(b) CType(b.Tag, TBLINFO).TblName = "F1").PerformClick()
     End Sub
 
-    ' Job 5: 換桌 moves sitting F1-1 to the free table A4 (fmChangeTBL).
+    ' 換桌 moves sitting F1-1 to the free table A4 (fmChangeTBL).
     <Fact>
     Public Sub ChangeTableMovesSitting()
         SeedSittings()
@@ -202,7 +202,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 6: 併桌結帳 moves the balance of F1-1 to F2-1 (fmSelectTBL) and frees F1, unlocked.
+    ' 併桌結帳 moves the balance of F1-1 to F2-1 (fmSelectTBL) and frees F1, unlocked.
     <Fact>
     Public Sub JoinCheckMovesBalance()
         SeedSittings()
@@ -226,7 +226,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 7: 拆單 moves the ticked line of F1-1 to the new sitting F1-2 (fmSplitOrder).
+    ' 拆單 moves the ticked line of F1-1 to the new sitting F1-2 (fmSplitOrder).
     <Fact>
     Public Sub SplitOrderMovesLine()
         SeedSittings()
@@ -252,7 +252,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 7: 拆帳 splits the balance of F1-1 (260) in two: the new sitting F1-2 takes 130.
+    ' 拆帳 splits the balance of F1-1 (260) in two: the new sitting F1-2 takes 130.
     <Fact>
     Public Sub SplitCheckInTwo()
         SeedSittings()
@@ -276,7 +276,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 7: a FuncA button captioned 拆單 splits one unit of the picked line into a line of its own.
+    ' A FuncA button captioned 拆單 splits one unit of the picked line into a line of its own.
     <Fact>
     Public Sub FuncSplitItemTakesOneUnit()
         Harness.Param("FuncA", "拆單")
@@ -290,7 +290,7 @@ Public Class FloorTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 2: the order screen's timer takes a new business date from xxPARAM, shows 訂單 for an
+    ' The order screen's timer takes a new business date from xxPARAM, shows 訂單 for an
     ' open pre-order, counts the held pre-orders on 預點單 and scrolls the notice of RunMsg.txt.
     <Fact>
     Public Sub OrderTimerSyncsAndAlerts()
@@ -323,7 +323,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 2: while the day's KP_ERR file exists the floor map's timer turns the title red, and the
+    ' While the day's KP_ERR file exists the floor map's timer turns the title red, and the
     ' title opens the file.
     <Fact>
     Public Sub KitchenErrorTurnsTitleRed()
@@ -345,7 +345,7 @@ Public Class FloorTests
         End Try
     End Sub
 
-    ' Job 2 (MILK): the daily close stamps the open sitting with the business date, frees its
+    ' MILK: the daily close stamps the open sitting with the business date, frees its
     ' table, moves xxPARAM OPDate on and writes the day's DD file.
     <Fact>
     Public Sub AutoDailyCloseStampsTheDay()

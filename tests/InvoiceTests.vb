@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Invoices, tenders and bill slips on the order screen fmAP03: JOBS.md part C, jobs 24, 25, 30-32
+' Invoices, tenders and bill slips on the order screen fmAP03
 ' (the parts CheckoutTests leaves: e-invoice, invoice dialogs, other tenders, special invoices).
 Public Class InvoiceTests
     Implements IDisposable
@@ -48,7 +48,7 @@ Public Class InvoiceTests
         Return lsDir
     End Function
 
-    ' Jobs 27 and 25: paying by LINE Pay keeps the member on screen (the wallet's card number) and offers
+    ' Paying by LINE Pay keeps the member on screen (the wallet's card number) and offers
     ' the wallet's carrier for the e-invoice.
     <Fact>
     Public Sub LinePayMemberAndCarrier()
@@ -68,7 +68,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Jobs 30 and 25: 發票設定 takes a mobile carrier in fmInvE; 收款 issues the e-invoice: INVOICE
+    ' 發票設定 takes a mobile carrier in fmInvE; 收款 issues the e-invoice: INVOICE
     ' and INVE rows, the upload file for InvPost, invLast.txt, the next number, the carrier slip.
     <Fact>
     Public Sub EInvoiceWithCarrier()
@@ -99,7 +99,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Jobs 25 and 37: the e-invoice proof of 收款 and its reprint (補印發票, a second later) carry the
+    ' The e-invoice proof of 收款 and its reprint (補印發票, a second later) carry the
     ' same time, tender and table.
     <Fact>
     Public Sub EInvoiceReprintedAsPrinted()
@@ -120,7 +120,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: a pay-type button (銀聯卡, pay type 5) with nothing paid yet takes the whole bill
+    ' A pay-type button (銀聯卡, pay type 5) with nothing paid yet takes the whole bill
     ' without the keypad; 收款 saves it under that pay type.
     <Fact>
     Public Sub PayTypeButtonTakesTheBill()
@@ -133,7 +133,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: cash 100 and 銀聯卡 200 on a bill of 150; the overpayment is declined and the code
+    ' Cash 100 and 銀聯卡 200 on a bill of 150; the overpayment is declined and the code
     ' asks to check the amounts.
     <Fact>
     Public Sub OverpaymentDeclined()
@@ -152,7 +152,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 24: with UsePayExt the 其他付款 button picks a pay type (code 5 and up) for the whole bill.
+    ' With UsePayExt the 其他付款 button picks a pay type (code 5 and up) for the whole bill.
     <Fact>
     Public Sub PayExtTakesTheBill()
         Harness.Param("UsePayExt", "Y")
@@ -176,7 +176,7 @@ Public Class InvoiceTests
         Harness.ClearPrinted("INV_LPT6_*")
     End Sub
 
-    ' Job 30: menu item 統編輸入 takes the buyer's tax ID, 發票設定 (fmInvSet) an invoice amount
+    ' Menu item 統編輸入 takes the buyer's tax ID, 發票設定 (fmInvSet) an invoice amount
     ' other than the bill's; 收款 issues the paper invoice with both.
     <Fact>
     Public Sub PaperInvoiceAmountAndTaxId()
@@ -201,7 +201,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 30: 統編輸入 refuses 00000000 with the code's message.
+    ' 統編輸入 refuses 00000000 with the code's message.
     <Fact>
     Public Sub ZeroTaxIdRefused()
         Dim lvForm = Harness.OrderScreen()
@@ -214,7 +214,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 30: with 列印發票 unticked the bill is paid without an invoice.
+    ' With 列印發票 unticked the bill is paid without an invoice.
     <Fact>
     Public Sub NoInvoiceWhenUnticked()
         PaperSettings()
@@ -230,7 +230,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 25 (IXLATO with InputCustType): 收款 asks for the customer type (fmPickBtn); the code of the
+    ' IXLATO with InputCustType: 收款 asks for the customer type (fmPickBtn); the code of the
     ' picked type is saved as CustCount04.
     <Fact>
     Public Sub CustomerTypePicked()
@@ -245,7 +245,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 25: leaving the customer-type pick stops the payment with the code's message.
+    ' Leaving the customer-type pick stops the payment with the code's message.
     <Fact>
     Public Sub CustomerTypeRequired()
         gvCustApp = "IXLATO"
@@ -284,7 +284,7 @@ Public Class InvoiceTests
         Harness.Undo("UPDATE TBLINFO SET SeqCount = 0 WHERE TblName = '" & psName & "'")
     End Sub
 
-    ' Job 31, table 預開發票: one item is sold and invoiced at once (OCHECK, ORDERH, ORDERI, INVOICE).
+    ' Table 預開發票: one item is sold and invoiced at once (OCHECK, ORDERH, ORDERI, INVOICE).
     <Fact>
     Public Sub PreIssuedInvoice()
         PaperSettings()
@@ -306,7 +306,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 31, table 預開發票: more than one item gets the code's message.
+    ' Table 預開發票: more than one item gets the code's message.
     <Fact>
     Public Sub PreIssuedInvoiceOneItemOnly()
         Dim lvForm = Harness.OrderScreen()
@@ -320,7 +320,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 31, table 補開發票 on the floor map (table service): an invoice for a typed tax ID and amount.
+    ' Table 補開發票 on the floor map (table service): an invoice for a typed tax ID and amount.
     <Fact>
     Public Sub BackDatedInvoiceFromFloorMap()
         PaperSettings()
@@ -344,7 +344,7 @@ Public Class InvoiceTests
         End Try
     End Sub
 
-    ' Job 31, table 補開發票: a tax ID that is not 8 digits gets the code's message.
+    ' Table 補開發票: a tax ID that is not 8 digits gets the code's message.
     <Fact>
     Public Sub BackDatedInvoiceShortTaxId()
         gsTableService = "Y"
@@ -363,7 +363,7 @@ Public Class InvoiceTests
         End Try
     End Sub
 
-    ' Job 31, table 補帳: a bill of an earlier day is saved under that date with its own number (..AB0001)
+    ' Table 補帳: a bill of an earlier day is saved under that date with its own number (..AB0001)
     ' and the shift picked.
     <Fact>
     Public Sub LateBillEntry()
@@ -386,7 +386,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 31, table 補帳: a date that is not before the business day gets the code's message.
+    ' Table 補帳: a date that is not before the business day gets the code's message.
     <Fact>
     Public Sub LateBillEntryNeedsAnEarlierDay()
         UndoTable("補帳")
@@ -402,7 +402,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 31, menu item 發票重開: the invoice of a paid bill is voided and its items come back for a
+    ' Menu item 發票重開: the invoice of a paid bill is voided and its items come back for a
     ' new invoice; 收款 issues the next number for them.
     <Fact>
     Public Sub InvoiceReissued()
@@ -429,7 +429,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 31, 發票重開: a number that is not 10 characters gets the code's message.
+    ' 發票重開: a number that is not 10 characters gets the code's message.
     <Fact>
     Public Sub InvoiceReissueNeedsTenCharacters()
         Dim lvForm = Harness.OrderScreen()
@@ -462,7 +462,7 @@ Public Class InvoiceTests
         lvForm.POSOrder("3", "9", "G12T", 1)
     End Sub
 
-    ' Job 32 (table service): 印帳單 prints the bill of the open table before it is paid.
+    ' Table service: 印帳單 prints the bill of the open table before it is paid.
     <Fact>
     Public Sub BillPrintedBeforePaying()
         Harness.Setting("AP7", "KP", "BillPrinter", "TM88")
@@ -481,7 +481,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 32: menu item 問卷網址 prints the questionnaire QR of the open table.
+    ' Menu item 問卷網址 prints the questionnaire QR of the open table.
     <Fact>
     Public Sub QuestionnaireQrPrinted()
         Harness.Setting("AP7", "KP", "BillPrinter", "TM88")
@@ -494,7 +494,7 @@ Public Class InvoiceTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 32: 問卷網址 with no table open gets the code's message.
+    ' 問卷網址 with no table open gets the code's message.
     <Fact>
     Public Sub QuestionnaireNeedsATable()
         Dim lvForm = Harness.OrderScreen()

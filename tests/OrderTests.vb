@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Ordering on the order screen fmAP03: JOBS.md part B (jobs 8-13). Table-service tests run on the
+' Ordering on the order screen fmAP03. Table-service tests run on the
 ' tables G2A-G2C of the seed.
 Public Class OrderTests
     Implements IDisposable
@@ -42,7 +42,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 8: menu type and item buttons, the next page of a type, and a typed item code add lines.
+    ' Menu type and item buttons, the next page of a type, and a typed item code add lines.
     <Fact>
     Public Sub MenuButtonAddsItem()
         Dim lvForm = Harness.OrderScreen("牛肉麵")
@@ -59,7 +59,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 8: an unknown typed code gets the code's own message and adds nothing.
+    ' An unknown typed code gets the code's own message and adds nothing.
     <Fact>
     Public Sub UnknownCodeIsRefused()
         Dim lvForm = Harness.OrderScreen()
@@ -73,7 +73,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 8: a set meal adds its parts; 換菜 swaps a part; 組合套餐 makes the lines after the set parts
+    ' A set meal adds its parts; 換菜 swaps a part; 組合套餐 makes the lines after the set parts
     ' of it; a double click on the lines opens the order list (fmOrderList3), whose 清除點單 empties them.
     <Fact>
     Public Sub SetMealSwapAndList()
@@ -107,7 +107,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 8: a sent set's later choice (稍後...): a click on it picks the part (fmPickS2) and sends it.
+    ' A sent set's later choice (稍後...): a click on it picks the part (fmPickS2) and sends it.
     <Fact>
     Public Sub SetLaterChoice()
         ClearTable("G2C")
@@ -130,7 +130,7 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 9: 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
+    ' 口味/備註 (fmItemNote) adds the picked notes and their charge; a note button toggles one.
     <Fact>
     Public Sub ItemNotes()
         Dim lvForm = Harness.OrderScreen("主餐", "牛肉麵")
@@ -151,7 +151,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 10: +1, price tier, 數量 (frmNumKey), -1, line order, a line, and quantity 0 deletes.
+    ' +1, price tier, 數量 (frmNumKey), -1, line order, a line, and quantity 0 deletes.
     <Fact>
     Public Sub QuantityPriceAndOrder()
         Dim lvForm = Harness.OrderScreen("飲料", "紅茶")
@@ -180,7 +180,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 11: 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier,
+    ' 外帶 marks a line take-out; on a take-out table TakeOutPriceType sets the price tier,
     ' unless the item doesn't offer it (0.01).
     <Fact>
     Public Sub TakeOut()
@@ -205,7 +205,7 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 13: 保留 holds the order under a name (a file) and prints the slip; on an empty order it
+    ' 保留 holds the order under a name (a file) and prints the slip; on an empty order it
     ' recalls a held one.
     <Fact>
     Public Sub HoldAndRecall()
@@ -233,7 +233,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 13: with TblHold = P, 保留 saves the order as a pre-order (PO_H/PO_I, type HP); on an empty
+    ' With TblHold = P, 保留 saves the order as a pre-order (PO_H/PO_I, type HP); on an empty
     ' order it recalls one of the day.
     <Fact>
     Public Sub HoldToPreOrder()
@@ -259,7 +259,7 @@ Public Class OrderTests
         End Try
     End Sub
 
-    ' Job 12: 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen and
+    ' 確認 saves the order (ORDERH, ORDERI with its kitchen port) and prints the kitchen and
     ' the bar slip, each with its own station's lines; a round with no line for a station prints no slip there.
     <Fact>
     Public Sub ConfirmSendsToKitchen()
@@ -291,7 +291,7 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 14: a drink returned at the table is printed on the bar list (OB_Printer), its station, on each
+    ' A drink returned at the table is printed on the bar list (OB_Printer), its station, on each
     ' printer of a list as the send prints.
     <Fact>
     Public Sub ItemReturnPrintsOnBar()
@@ -315,7 +315,7 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 12: 延單 holds the order back by minutes (the order's StoreID "@n"); the 叫號器 function key
+    ' 延單 holds the order back by minutes (the order's StoreID "@n"); the 叫號器 function key
     ' writes the pager number into the sent order's remark.
     <Fact>
     Public Sub KPDelayAndCallNo()
@@ -342,7 +342,7 @@ Public Class OrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 12: with a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
+    ' With a label printer and 印標籤 ticked, 確認 also prints a label (frmL90) for each drink.
     <Fact>
     Public Sub ConfirmPrintsLabel()
         Harness.Setting("AP7", "KP", "LabelPrinter", "G2Label")

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Pay items, card and e-payments, member balance and IC card at checkout: JOBS.md part C, jobs 26-29.
+' Pay items, card and e-payments, member balance and IC card at checkout.
 Public Class PayItemTests
 
     ' fgTmp column of the line note (fmAP03 FGTMP_ItemNote)
@@ -24,7 +24,7 @@ Public Class PayItemTests
         Return pvForm.fgTmp(pvForm.fgTmp.Rows - 1, piCol) & ""
     End Function
 
-    ' Job 26: a ticket pay item (CtrlFlag TK) redeems the typed ticket through CTK (ProcItem_TK),
+    ' A ticket pay item (CtrlFlag TK) redeems the typed ticket through CTK (ProcItem_TK),
     ' adds the ticket line and logs it in VCARDLOG.
     <Fact>
     Public Sub TicketItemRedeemsThroughCTK()
@@ -53,7 +53,7 @@ Public Class PayItemTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 27: LINE Pay as tender 2: 收款 charges it through CTK (ProcExtPayment, LPAY/PAYMENT) and
+    ' LINE Pay as tender 2: 收款 charges it through CTK (ProcExtPayment, LPAY/PAYMENT) and
     ' the check is saved with the amount in PayAmt2.
     <Fact>
     Public Sub LinePayChargedThroughCTK()
@@ -69,7 +69,7 @@ Public Class PayItemTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 27: a LINE Pay payment whose result is unknown (CTK 1099) is looked up (LPAY QRYTXN) and, when
+    ' A LINE Pay payment whose result is unknown (CTK 1099) is looked up (LPAY QRYTXN) and, when
     ' the payment is found, the check is saved; one that was never taken is refused and saves nothing.
     <Fact>
     Public Sub LinePayPendingQueried()
@@ -92,7 +92,7 @@ Public Class PayItemTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 28: a member deduction item (CtrlFlag VD) opens fmDeductVIP on the member's FITSCRM
+    ' A member deduction item (CtrlFlag VD) opens fmDeductVIP on the member's FITSCRM
     ' balance; the amount typed is written to DWNPAY and added as a negative line.
     <Fact>
     Public Sub MemberDeductionFromCRM()
@@ -112,7 +112,7 @@ Public Class PayItemTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 29: with an IC card system (BatchKey), IC抵扣 takes the order amount from the card on the
+    ' With an IC card system (BatchKey), IC抵扣 takes the order amount from the card on the
     ' reader through BKICCard (registry BK3\ICCard) and adds the deduction line.
     <Fact>
     Public Sub ICCardDeduction()
@@ -132,7 +132,7 @@ Public Class PayItemTests
         End Try
     End Sub
 
-    ' Job 26: with a stored-value card system (SVCTYPE), 儲值抵扣 deducts the typed amount on the card
+    ' With a stored-value card system (SVCTYPE), 儲值抵扣 deducts the typed amount on the card
     ' machine (DoSVCPay -> ProcSVC, files in SVC_DIR), logs it in VCARDLOG (81) and adds the line.
     <Fact>
     Public Sub StoredValueDeduction()

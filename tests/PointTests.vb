@@ -60,7 +60,7 @@ Public Class PointTests
         Assert.Equal("X", Harness.Scalar("SELECT DelMark FROM OCHECK WHERE CheckNo = '" & psCheck & "'"))
     End Sub
 
-    ' Job 26: under CustApp TAIHU, TH點數抵扣 without a member opens the member box (TH QUERYVIP): an
+    ' Under CustApp TAIHU, TH點數抵扣 without a member opens the member box (TH QUERYVIP): an
     ' unknown member is refused; a known one pays with points the KPType rate (10%) of the bill (TH DEDUCT).
     <Fact>
     Public Sub THPointDeduction()
@@ -84,7 +84,7 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: under CustApp BELLAZO, 帳單作廢 gives the bill's member the points of its TH點數抵扣
+    ' Under CustApp BELLAZO, 帳單作廢 gives the bill's member the points of its TH點數抵扣
     ' lines back (TH VOID).
     <Fact>
     Public Sub BellazoVoidGivesTHPointsBack()
@@ -101,7 +101,7 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: with TKAPID OCBS, OCBS儲值折抵 (CASHDIST ...,1) takes the member's stored amount and
+    ' With TKAPID OCBS, OCBS儲值折抵 (CASHDIST ...,1) takes the member's stored amount and
     ' leaves its points, OCBS儲值累點 (GETPOINT: 1 point per 100 of the typed amount) adds the amount
     ' to it, and OCBS點數抵扣 (REDEEM of the scanned point code) takes points; an amount above the
     ' stored one and points above the member's are refused.
@@ -141,7 +141,7 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: with SVCTYPE, 點數抵扣 takes the typed points from the card on the stored-value card
+    ' With SVCTYPE, 點數抵扣 takes the typed points from the card on the stored-value card
     ' machine (SVC 71), logs them (VCARDLOG 71) and makes the card the member; points above the
     ' card's are refused by the machine (51) and, the user not going on, nothing is added.
     <Fact>
@@ -168,7 +168,7 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: under CustApp DRADAVEX, 帳單作廢 of a bill paid by 儲值抵扣 (SVC 81) and LINE Pay
+    ' Under CustApp DRADAVEX, 帳單作廢 of a bill paid by 儲值抵扣 (SVC 81) and LINE Pay
     ' (PayAmt2) reverses the deduction on the machine by the ROC it answered (SVC 82): the card's
     ' balance is back.
     <Fact>
@@ -202,7 +202,7 @@ Public Class PointTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 39: with VoidTK = Y, 帳單作廢 first takes back the use of the bill's redeemed tickets
+    ' With VoidTK = Y, 帳單作廢 first takes back the use of the bill's redeemed tickets
     ' (VCARDLOG 票券核銷, CTK VOIDTK): the ticket can be used again and its log row is reversed.
     <Fact>
     Public Sub VoidTKGivesTicketBack()

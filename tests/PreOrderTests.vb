@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Pre-orders and online orders (PO_H / PO_I): JOBS.md part D, jobs 33-35.
+' Pre-orders and online orders (PO_H / PO_I).
 Public Class PreOrderTests
     Implements IDisposable
 
@@ -90,7 +90,7 @@ Public Class PreOrderTests
         Return Harness.Scalar("select Status from PO_H where OrderNo = " & QuotStr(psOrderNo)) & ""
     End Function
 
-    ' Job 33: 訂單 lists today's online orders; a GO order is accepted on its platform and then
+    ' 訂單 lists today's online orders; a GO order is accepted on its platform and then
     ' brought onto the order screen, and the pre-order is marked picked up.
     <Fact>
     Public Sub OnlineOrderAcceptedAndBroughtIn()
@@ -108,7 +108,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 33 on the floor map: an NIDI order is accepted through CTK and taken onto a free table of
+    ' On the floor map: an NIDI order is accepted through CTK and taken onto a free table of
     ' the area PO_Area as a check (OCHECK), an open order (ORDERH) and its lines (ORDERI).
     <Fact>
     Public Sub OnlineOrderTakenOntoTable()
@@ -142,7 +142,7 @@ Public Class PreOrderTests
         End Try
     End Sub
 
-    ' Job 33: an accepted NIDI order is cancelled on the platform after the user confirms; it
+    ' An accepted NIDI order is cancelled on the platform after the user confirms; it
     ' leaves the list of open orders.
     <Fact>
     Public Sub AcceptedOrderCancelled()
@@ -155,7 +155,7 @@ Public Class PreOrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 33: a new GO order is refused on the platform (GoOrder.exe deny).
+    ' A new GO order is refused on the platform (GoOrder.exe deny).
     <Fact>
     Public Sub NewOrderRejected()
         AddPO("G6PO4", "TGV2", "")
@@ -166,7 +166,7 @@ Public Class PreOrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 34: the 訂單完成 button of a screen (shown with ShowMPOStatus = Y) tells the GO platform
+    ' The 訂單完成 button of a screen (shown with ShowMPOStatus = Y) tells the GO platform
     ' that a picked-up order is finished and marks it (PO_H.InvType F).
     Private Sub FinishThrough(ByVal pvScreen As Form, ByVal pvButton As Button)
         AddPO("G6PO5", "TGV2", "已取貨")
@@ -198,7 +198,7 @@ Public Class PreOrderTests
         FinishThrough(lvForm, lvForm.cmdPOFinish)
     End Sub
 
-    ' Job 34: an order that the platform refuses to finish (never accepted there) stays open.
+    ' An order that the platform refuses to finish (never accepted there) stays open.
     <Fact>
     Public Sub FinishRefusedByPlatform()
         AddPO("G6PO6", "TGV2", "已取貨")
@@ -208,7 +208,7 @@ Public Class PreOrderTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 35, 訂單提貨: a pre-order found by its number comes onto the order screen with its
+    ' 訂單提貨: a pre-order found by its number comes onto the order screen with its
     ' deposit taken off and its items.
     <Fact>
     Public Sub PickUpOrderBringsDepositAndItems()
@@ -225,7 +225,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 客訂單提領: a paid-up customer order is handed over without a sale (PO_H 已取貨).
+    ' 客訂單提領: a paid-up customer order is handed over without a sale (PO_H 已取貨).
     <Fact>
     Public Sub PaidOrderPickedUpWithoutSale()
         AddPO("G6PO8", "P", "")
@@ -238,7 +238,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 客訂單提領: an order not paid up is refused with the code's own message.
+    ' 客訂單提領: an order not paid up is refused with the code's own message.
     <Fact>
     Public Sub UnpaidOrderNotPickedUp()
         AddPO("G6PO9", "P", "")
@@ -252,7 +252,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 轉訂單: the items on the order screen become a customer order (PO_H, PO_I) for the
+    ' 轉訂單: the items on the order screen become a customer order (PO_H, PO_I) for the
     ' date and customer entered.
     <Fact>
     Public Sub OrderTurnedIntoCustomerOrder()
@@ -272,7 +272,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 預付訂金: a deposit taken without items becomes a PP order (PO_H) and a sale line.
+    ' 預付訂金: a deposit taken without items becomes a PP order (PO_H) and a sale line.
     <Fact>
     Public Sub DepositBecomesPrePayOrder()
         Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
@@ -295,7 +295,7 @@ Public Class PreOrderTests
         End Try
     End Sub
 
-    ' Job 35, 訂金單: a PP deposit order whose deposit was sold (UpdUserID "user<check") is taken off
+    ' 訂金單: a PP deposit order whose deposit was sold (UpdUserID "user<check") is taken off
     ' the sale as a negative line; paying the rest marks it picked up with the check.
     <Fact>
     Public Sub PrePayOrderTakenOff()
@@ -317,7 +317,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 訂單訂金: the deposit of one of today's orders is sold as a line of its amount.
+    ' 訂單訂金: the deposit of one of today's orders is sold as a line of its amount.
     <Fact>
     Public Sub OrderDepositSold()
         Dim lsLast = GetSetting("AP601", "LASTPO", "ORDERNO", "")
@@ -337,7 +337,7 @@ Public Class PreOrderTests
         End Try
     End Sub
 
-    ' Job 35, 預點單: a pre-order found by the customer's phone is confirmed, marked picked up and
+    ' 預點單: a pre-order found by the customer's phone is confirmed, marked picked up and
     ' its items come onto the order screen.
     <Fact>
     Public Sub PreOrderFoundByPhone()
@@ -366,7 +366,7 @@ Public Class PreOrderTests
         lvForm.Dispose()
     End Sub
 
-    ' Job 35, 訂單訂金 for IXLATO (AddOrderPayedAmt_IXLATO): part of an order's total, typed in, is
+    ' 訂單訂金 for IXLATO (AddOrderPayedAmt_IXLATO): part of an order's total, typed in, is
     ' sold as a deposit line tied to the order.
     <Fact>
     Public Sub IxlatoDepositSold()

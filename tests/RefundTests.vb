@@ -1,8 +1,8 @@
 Imports Xunit
 
-' The refunds of the after-sale screen fmOPQuery not covered in AfterSaleTests (JOBS.md job 41:
-' JKO Pay, 12CM points, LINE vouchers, iPASS), through the CTK stand-in, and the order screen's
-' 查詢 in table service (job 36). Each test writes its own rows (check number G11...) and removes them.
+' The refunds of the after-sale screen fmOPQuery not covered in AfterSaleTests
+' (JKO Pay, 12CM points, LINE vouchers, iPASS), through the CTK stand-in, and the order screen's
+' 查詢 in table service. Each test writes its own rows (check number G11...) and removes them.
 Public Class RefundTests
     Implements IDisposable
 
@@ -179,7 +179,7 @@ Public Class RefundTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 36 (table service): the order screen's 查詢 shows the seated table's open order lines
+    ' Table service: the order screen's 查詢 shows the seated table's open order lines
     ' (fmQryOrder) and leaves the order screen usable.
     <Fact>
     Public Sub TableQueryShowsTheOrder()

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Job 8, weighed items: an item with CtrlFlag WS reads the DI-166 scale of AP7\Weight. Needs the
+' Weighed items: an item with CtrlFlag WS reads the DI-166 scale of AP7\Weight. Needs the
 ' scale pair that .ci/run opens (socat /tmp/ap03-scale0 - /tmp/ap03-scale1) and the scale stand-in
 ' on its end (mono drives/C/Scale/Scale.exe /tmp/ap03-scale1), whose Scale.state is what lies on it.
 Public Class ScaleTests

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Tickets and pay items run by CtrlFlag or item name (JOBS.md jobs 26 and 45): a ticket's issuer in
+' Tickets and pay items run by CtrlFlag or item name: a ticket's issuer in
 ' ProcItem_TK (MOHT, OCBS), the pay items TR, QQ, P+, DI and 員工點 (CustApp LANRAREL) of the pay
 ' panel's second page, the DALDATO voucher sales and the BHQ ticket sale and use voids of the 票券 menu.
 Public Class TicketItemTests
@@ -31,7 +31,7 @@ Public Class TicketItemTests
         Return Row(pvForm, pvForm.fgTmp.Rows - 1)
     End Function
 
-    ' Job 26: a ticket whose issuer is MOHT, redeemed through 票券 (TK): the reply's item code (P002
+    ' A ticket whose issuer is MOHT, redeemed through 票券 (TK): the reply's item code (P002
     ' 禮券) replaces the pressed item and the card log row keeps CTK's transaction in UserID; the
     ' same ticket again gets the issuer's refusal and no line.
     <Fact>
@@ -53,7 +53,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: an OCBS ticket through 合作票券 (TR) with TKAPID OCBS: the pressed item is kept, the
+    ' An OCBS ticket through 合作票券 (TR) with TKAPID OCBS: the pressed item is kept, the
     ' ticket's member becomes the order's member and its points are shown; an unknown ticket gets
     ' the issuer's refusal.
     <Fact>
@@ -77,7 +77,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 折價券 (QQ) asks the quantity twice (getMenuItem, then its own flag): the second answer
+    ' 折價券 (QQ) asks the quantity twice (getMenuItem, then its own flag): the second answer
     ' is the line's; a second answer of 0 is passed over and the first one stays.
     <Fact>
     Public Sub QuantityAskedAgain()
@@ -93,7 +93,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 會員集點 (P+10) adds 10 points a piece to the member's CUST.TPoint (VIP_PointProc) and
+    ' 會員集點 (P+10) adds 10 points a piece to the member's CUST.TPoint (VIP_PointProc) and
     ' logs them in VIPPOINTI; an unknown member number gets the code's message.
     <Fact>
     Public Sub MemberPointsAdded()
@@ -117,7 +117,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 折扣券 (DI90) opens the bill discount dialog (its 90 is not passed on); 確定 with no
+    ' 折扣券 (DI90) opens the bill discount dialog (its 90 is not passed on); 確定 with no
     ' discount picked does nothing, 9折 then takes 18 off the 180 bill.
     <Fact>
     Public Sub DiscountDialog()
@@ -131,7 +131,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 員工點 under CustApp LANRAREL asks the user's password first: a wrong one is refused
+    ' 員工點 under CustApp LANRAREL asks the user's password first: a wrong one is refused
     ' with the code's message and no line; the right one (ADMIN's, as after its log-in) lets the
     ' item take its quantity.
     <Fact>
@@ -152,7 +152,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: the DALDATO voucher sales ask APICTK whether the scanned voucher is unsold (QSELLTIK):
+    ' The DALDATO voucher sales ask APICTK whether the scanned voucher is unsold (QSELLTIK):
     ' 路易莎禮券銷售(單張) with an L voucher and 青焰禮券銷售(單張) with a C voucher add the sale line
     ' at its price, saved to the order at once; a voucher already sold gets the code's message.
     <Fact>
@@ -178,7 +178,7 @@ Public Class TicketItemTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: a ticket sold and used on an open order (BHQ tk_i, the saved Hi-Q健康禮券 and
+    ' A ticket sold and used on an open order (BHQ tk_i, the saved Hi-Q健康禮券 and
     ' Hi-Q健康禮券使用 lines): 取消銷售票券 is refused while it is used; 取消使用票券 frees it, then
     ' 取消銷售票券 deletes it and takes it off its batch; both lines get [退] and 0.
     <Fact>

@@ -1,8 +1,8 @@
 Imports Xunit
 
 ' The 墨攻 vouchers (CTK HIQT/QUERYTK): the checkout's pay items 墨攻禮券銷售 and 墨攻餘額券補登[開]
-' (fmAP03.49.vb:259-378, JOBS.md job 26) and the order screen's voids 墨攻銷售取消, 取消墨攻抵扣,
-' 取消墨攻餘額券補登 (void_HIQT, void_HIQTD, void_HIQTU; job 45). The voids act on saved lines: they
+' (cmdPayItem_Click) and the order screen's voids 墨攻銷售取消, 取消墨攻抵扣,
+' 取消墨攻餘額券補登 (void_HIQT, void_HIQTD, void_HIQTU). The voids act on saved lines: they
 ' run on the table V211 in table service, where each pay item's line is saved at once.
 Public Class VoucherTests
     Implements IDisposable
@@ -39,7 +39,7 @@ Public Class VoucherTests
         Return Harness.Scalar("SELECT concat_ws('|', Remark, Qty::int, Amt::int) FROM ORDERI WHERE TblName = '" & TABLE & "' AND ItemName = '" & psItem & "'") & ""
     End Function
 
-    ' Job 26: 墨攻禮券銷售 sells each scanned voucher on CTK (QUERYTK "S"), which marks it sold, and
+    ' 墨攻禮券銷售 sells each scanned voucher on CTK (QUERYTK "S"), which marks it sold, and
     ' adds its sale line; a voucher already sold is refused with CTK's message and ends the scanning.
     <Fact>
     Public Sub VoucherSale()
@@ -57,7 +57,7 @@ Public Class VoucherTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 墨攻餘額券補登 takes a balance voucher (its kind on CTK is not its number): 健康 asked,
+    ' 墨攻餘額券補登 takes a balance voucher (its kind on CTK is not its number): 健康 asked,
     ' line Hi-Q餘額券健康 at its price, note "TKNo/kind"; a plain voucher is refused with 非餘額券.
     <Fact>
     Public Sub BalanceVoucherEntry()
@@ -80,7 +80,7 @@ Public Class VoucherTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 26: 墨攻餘額券補登[開] with an open balance voucher (CTK's open flag set): 厚道 chosen,
+    ' 墨攻餘額券補登[開] with an open balance voucher (CTK's open flag set): 厚道 chosen,
     ' the line Hi-Q餘額券厚道 is typed T00Y.
     <Fact>
     Public Sub OpenBalanceVoucherEntry()
@@ -95,7 +95,7 @@ Public Class VoucherTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 墨攻銷售取消 on a saved sale line zeroes it in the grid and in ORDERI (Remark
+    ' 墨攻銷售取消 on a saved sale line zeroes it in the grid and in ORDERI (Remark
     ' 墨攻銷售取消); on another line (牛肉麵) it does nothing.
     <Fact>
     Public Sub SaleVoided()
@@ -118,7 +118,7 @@ Public Class VoucherTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 取消墨攻抵扣 on a saved 墨攻禮券抵扣 line zeroes it (Remark 墨攻抵扣取消); cancelling it
+    ' 取消墨攻抵扣 on a saved 墨攻禮券抵扣 line zeroes it (Remark 墨攻抵扣取消); cancelling it
     ' again is refused with the code's message.
     <Fact>
     Public Sub RedemptionVoided()
@@ -141,7 +141,7 @@ Public Class VoucherTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Job 45: 取消墨攻餘額券補登 on a saved 補登 line zeroes it (Remark 操作取消); on 牛肉麵 it is
+    ' 取消墨攻餘額券補登 on a saved 補登 line zeroes it (Remark 操作取消); on 牛肉麵 it is
     ' refused with the code's message.
     <Fact>
     Public Sub BalanceEntryVoided()
