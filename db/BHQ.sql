@@ -1,4 +1,4 @@
--- BHQ: the head-office ticket database that fmAP03.3.vb / fmAP03.4.vb reach through parameter
+-- BHQ: the head-office ticket database that fmAP03.VoucherVoids.vb / fmAP03.TicketVoidsAndPayType.vb reach through parameter
 -- TKHost (DRIVER={PostgreSQL Unicode};DATABASE=BHQ). Same conventions as FITSPOS.sql.
 
 SET client_encoding = 'UTF8';

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' JSON text helpers (imported by fmAP03.16.vb as AP03.bmJsonUtil). The code builds its JSON
-''' files for the DRADAVEX/HIQ uploads by hand (bmDRADAVEX.vb, fmAP03.53.vb) with QuotDStr.
+''' JSON text helpers (imported by fmAP03.FormEvents.vb as AP03.bmJsonUtil). The code builds its JSON
+''' files for the DRADAVEX/HIQ uploads by hand (bmDRADAVEX.vb, fmAP03.DradavexUpload.vb) with QuotDStr.
 ''' </summary>
 Public Module bmJsonUtil
 

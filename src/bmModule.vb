@@ -6,13 +6,13 @@ Imports System.Text
 
 ''' <summary>
 ''' General globals and helpers that the forms call without a module name (imported by
-''' fmAP03.9.vb as AP03.bmModule): settings read from xxPARAM and the registry, string helpers
+''' fmAP03.OrderDisplay.vb as AP03.bmModule): settings read from xxPARAM and the registry, string helpers
 ''' (fixed width, quoting), colours, files, programs, the table sitting number, daily back-ups.
 ''' </summary>
 Public Module bmModule
 
 #Region "Globals"
-    ''' <summary>Menu buttons drawn as RectangleButton (fmAP03.10 sets it).</summary>
+    ''' <summary>Menu buttons drawn as RectangleButton (fmAP03.InitForm sets it).</summary>
     Public gbButtonRectangle As Boolean = False
     ''' <summary>Captions from a caption file (there is none: _T returns the text).</summary>
     Public gbUseCaptionFile As Boolean = False

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' Stand-in for APSendHQ.exe, the head-office upload program that the day close (fmAP03.22) looks
+' Stand-in for APSendHQ.exe, the head-office upload program that the day close (fmAP03.DailyClose) looks
 ' for in the program folder (it only checks that the file exists; the upload itself goes through
 ' FitsFTP). When started, it "sends" each file named in its arguments: copies it into the HQ folder
 ' beside it and records name and size in APSendHQ.log; a missing file is logged as an error.

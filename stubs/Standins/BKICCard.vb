@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' Stand-in for BKICCard.exe, the IC stored-value card program that fmAP03.8 DoICCard starts from
+' Stand-in for BKICCard.exe, the IC stored-value card program that fmAP03.RightsAndTableOrder DoICCard starts from
 ' the program folder and waits for. Handshake through the registry (VB GetSetting/SaveSetting,
 ' app "BK3", section "ICCard", the same store the POS uses; under Mono ~/.mono/registry):
 '   in : TxnType ("" or Query, IsuCard, DAmt, AddAmt, AddPoint, DPoint), TxnAmt, TxnPoint, OrderPID;

@@ -1,10 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-' Stand-in for BKPunch.exe, the staff time clock that the floor map (fmTblInfo.8, button 出勤打卡)
+' Stand-in for BKPunch.exe, the staff time clock that the floor map (fmTblInfo.CheckNoAndPunch, button 出勤打卡)
 ' starts from gBK35EXEPATH. It punches the user the POS last saved in the registry
 ' (SYS\ID\UserID, as for BKICCard; a first argument overrides it) and appends the punch to
-' ..\DAT\BKPunch<yyyyMM>.Log from its folder, the file the day close (fmAP03.22) backs up from
+' ..\DAT\BKPunch<yyyyMM>.Log from its folder, the file the day close (fmAP03.DailyClose) backs up from
 ' App.Path\..\DAT: "yyyy/MM/dd HH:mm:ss,UserID,IN|OUT", IN for the user's first punch of the day,
 ' then OUT and IN in turn.
 Public Module bmBKPunch

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 ' Stand-in for InvPost.exe, the e-invoice upload and number-range program that the checkout
-' (fmAP03.6, .7, .27) starts from the program folder when the invoice numbers run low or out, and
-' the start of day (fmAP03.13) starts with "DU" to send the voided invoices.
+' (fmAP03.Invoice, fmAP03.InvoiceVoid, fmAP03.SaveCheck) starts from the program folder when the invoice numbers run low or out, and
+' the start of day (fmAP03.InvoiceSettings) starts with "DU" to send the voided invoices.
 ' The folders come from the registry as the POS keeps them: BK3\IP\InvE_Dir (InvE_BakDir, if set,
 ' else InvE_Dir\BAK, for the sent files); drive paths are mapped as the POS's FSPath does.
 '  - no argument: each InvE_Dir\ADD\<InvNo>.txt (first line "InvDate,Time,CheckNo,BNo,Carrier,

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 ' Stand-in for ddpost.exe (C:\GoBK\ddpost.exe), the cloud upload of a day's sales that the day
-' close (fmAP03.22) starts with the business date "yyyy-MM-dd" as its argument. It records the
+' close (fmAP03.DailyClose) starts with the business date "yyyy-MM-dd" as its argument. It records the
 ' upload in ddpost.log beside it: the date and the number of uploads of that date so far, or the
 ' refusal of a missing or bad date.
 Public Module bmDDPost
