@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' Stand-in for BKPrintInv.exe, the invoice reprint program that fmOPQuery.8 (cmdRePrintInv)
+' Stand-in for BKPrintInv.exe, the invoice reprint program that fmOPQuery.InvoiceAndPayType (cmdRePrintInv)
 ' starts from the program folder with the invoice number (or a check number) as its argument, for print types other
 ' than T70E2. It reads the check's invoices from the INVOICE table (ODBC, the ConnectionString of
 ' AP03.exe.config beside it) and "prints" them: one text file per run in the print folder
