@@ -15,7 +15,7 @@ Partial Public Class fmAP03
         Dim liPoint As Integer
         Dim lrVCardLog As VCardLog
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         If bmBK3.gvCustCheckType = "TFM" Or bmBK3.gvCustApp = "180" Then '營業結帳寫入 2011/04/21
             If puRec.VIPNO <> "" Then
@@ -163,7 +163,7 @@ Err_Exit:
         On Error Resume Next
         Exit Sub
 
-Err_Renamed:
+ErrorHandler:
         Call ErrorProc(gPOSID & "_CheckExtProcess")
         GoTo Err_Exit
         Resume Next
@@ -175,7 +175,7 @@ Err_Renamed:
         Dim lsTKType As String
         Dim i As Integer
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         ' msPromoTK is a "/" list. Entries are trimmed, and unknown types are ignored. An empty
         ' setting prints nothing.
         lsTK = Split(msPromoTK, "/")
@@ -195,7 +195,7 @@ Err_Exit:
         On Error Resume Next
         Exit Sub
 
-Err_Renamed:
+ErrorHandler:
         Call ErrorProc(gPOSID & "_PrintPromoTK")
         GoTo Err_Exit
         Resume Next
@@ -205,7 +205,7 @@ Err_Renamed:
         Dim lsPort As String
         Dim lsMsg As String
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         ' With no stored InvPrintPort, GetSetting returns an empty port string.
         lsPort = GetSetting("BK3", "IP", "InvPrintPort")
@@ -215,7 +215,7 @@ Err_Exit:
         On Error Resume Next
         Exit Sub
 
-Err_Renamed:
+ErrorHandler:
         Call ErrorProc(gPOSID & "_PrintPromoUCC")
         GoTo Err_Exit
         Resume Next
@@ -245,7 +245,7 @@ Err_Renamed:
         Dim liTxnPoint As Integer
         Dim lrRs2 As FitsRS
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         AddPoint_12CM = False
 
@@ -348,7 +348,7 @@ Err_Exit:
         On Error Resume Next
         Exit Function
 
-Err_Renamed:
+ErrorHandler:
         Call ErrorProc("fmAP03_AddPoint_12CM")
         GoTo Err_Exit
         Resume Next
@@ -359,7 +359,7 @@ Err_Renamed:
         Dim lsLastOrderNo As String
         Dim lsOrderPID As String
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         lsOrderNO = ""
         lsLastOrderNo = ""
@@ -398,7 +398,7 @@ Err_Exit:
         On Error Resume Next
         Exit Function
 
-Err_Renamed:
+ErrorHandler:
         Call ErrorProc(gPOSID & "_UpdateOrderCheckNo")
         GoTo Err_Exit
         Resume Next

@@ -9,7 +9,7 @@ Partial Public Class fmAP03
 
 #Region "DRADAVEX"
     Public Function DRADAVEX_MultiRedeem(ByVal psItemName As String) As Boolean
-        On Error GoTo err_Renamed
+        On Error GoTo ErrorHandler
         Dim lsMsg As String
         Dim sSQL As String
         Dim lrs As FitsRS
@@ -332,7 +332,7 @@ Partial Public Class fmAP03
 L_Exit:
         On Error Resume Next
         Exit Function
-err_Renamed:
+ErrorHandler:
         ErrorProc("DRADAVEX_MultiRedeem")
         Resume L_Exit
         Resume Next
@@ -342,7 +342,7 @@ err_Renamed:
     ''' limits the update to an order not yet closed.
     ''' </summary>
     Public Function DRADAVEX_VIPTagCheck(ByVal psTagName As String, ByVal psCmdTblText As String) As Boolean
-        On Error GoTo err_Renamed
+        On Error GoTo ErrorHandler
         DRADAVEX_VIPTagCheck = False
         Dim lsYN As String = "N"
         Dim lsTagYN As String = "N"
@@ -433,7 +433,7 @@ err_Renamed:
 L_Exit:
         On Error Resume Next
         Exit Function
-err_Renamed:
+ErrorHandler:
         ErrorProc("DRADAVEX_VIPTagCheck")
         Resume L_Exit
         Resume Next
@@ -441,7 +441,7 @@ err_Renamed:
 
     Public Function DRADAVEX_ClearTagItem(ByVal psCmdTblText As String)
 
-        On Error GoTo err_Renamed
+        On Error GoTo ErrorHandler
         Dim llClear As String = "N"
         Dim lsMsg As String
         Dim i As Object
@@ -490,7 +490,7 @@ err_Renamed:
 L_Exit:
         On Error Resume Next
         Exit Function
-err_Renamed:
+ErrorHandler:
         ErrorProc("DRADAVEX_ClearTagItem")
         Resume L_Exit
         Resume Next

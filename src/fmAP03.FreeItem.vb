@@ -13,7 +13,7 @@ Partial Public Class fmAP03
 
 
     Private Sub cmdFree_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdFree.Click
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim liRow, liRNo As Integer, lcFreeTNo, lcDscp, lcMsg As String
         Dim lrsDB As FitsRS
@@ -138,7 +138,7 @@ Exit_sendItem_Free:
         Me.Enabled = True
         cmdFree.Visible = True
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_cmdFree_Click")
         GoTo Exit_sendItem_Free
         Resume Next
@@ -155,7 +155,7 @@ Err_Renamed:
         Dim lcTblNo As String
         Dim lsPrice As Object, lsOrderNo As String
         Dim laPrintLabel As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         laPrintLabel = False
         ' Takeout-only mode: for a dine-in table with the takeout label setting on, only rows
         ' whose note contains the takeout word get labels. Order number 0 turns this mode off.
@@ -391,7 +391,7 @@ Exit_PrintLabel:
             Case Else
         End Select
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_PrintLabel")
         GoTo Exit_PrintLabel
         Resume Next

@@ -8,7 +8,7 @@ Partial Public Class fmAP03
     ''' when cancelled.
     ''' </summary>
     Public Sub MILK_CancelT()
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Dim llRNo As Integer
         Dim liRow As Integer = fgTmp.Row
         Dim lsMsg As String
@@ -80,31 +80,31 @@ Partial Public Class fmAP03
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("MILK_CancelT")
         Resume Err_Exit
         Resume Next
     End Sub
 
     Private Sub cmdFuncB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFuncB.Click
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Call Do_FuncAB(cmdFuncB.Text)
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("cmdFuncB_Click")
         Resume Err_Exit
         Resume Next
     End Sub
 
     Private Sub cmdFuncA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFuncA.Click
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Call Do_FuncAB(cmdFuncA.Text)
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("cmdFuncA_Click")
         Resume Err_Exit
         Resume Next
@@ -115,7 +115,7 @@ Err_Renamed:
     ''' matching neither entry does nothing.
     ''' </summary>
     Private Sub Do_FuncAB(ByVal psFuncDscp As String)
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Select Case psFuncDscp
             Case _T("拆單", "")
                 Call DoSplitItem()
@@ -125,7 +125,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("Do_FuncAB")
         Resume Err_Exit
         Resume Next
@@ -134,7 +134,7 @@ Err_Renamed:
     Private Sub Do_InputInvInfo(ByVal psItemName As String)
         Dim lsMsg As String
         Dim lsNum As String
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Select Case psItemName
             Case _T("載具輸入", "")
                 If gvInvE = "Y" Then
@@ -182,7 +182,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("Do_InputInvInfo")
         Resume Err_Exit
         Resume Next
@@ -202,7 +202,7 @@ Err_Renamed:
         Dim lsMatchGroup As String = ""
         Dim lsTmp As String
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         lsSQL = "select * from Menuitem where itemname = " & QuotStr(psItemName, False)
         loRs = goFC.ExecuteSet(lsSQL)
@@ -236,7 +236,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_ShowPromoName")
         Resume Err_Exit
         Resume Next
@@ -252,7 +252,7 @@ Err_Renamed:
         Dim llQty As Decimal
         Dim llPrice As Decimal
         Dim liCol As Integer
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim liRow As Integer = fgTmp.Row
         If liRow < 1 Then
@@ -291,7 +291,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("DoSplitItem")
         Resume Err_Exit
         Resume Next
@@ -303,7 +303,7 @@ Err_Renamed:
         Dim lsNum As String
         Dim lsOrderPID As String
         Dim lsCallNo As String = ""
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         If Not frmNumKey.ShowInput(lsNum, _T("請輸入叫號器號碼", ""), "") Then Exit Sub
         If lsNum = "" Then GoTo Err_Exit
         lsCallNo = TrimFS(lsNum)
@@ -338,7 +338,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("DoCallNo")
         Resume Err_Exit
         Resume Next
@@ -363,7 +363,7 @@ Err_Renamed:
         Dim liMiscAmt As Decimal
         Dim lsFind As String = ""
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         lsMsg = _T("請輸入訂單查詢條件", "")
         If frmANumKey.ShowInput2(lsFind, lsMsg, "") = False Then
             Exit Sub
@@ -499,7 +499,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_PO_PICK_NoTxn")
         Resume Err_Exit
         Resume Next
@@ -514,7 +514,7 @@ Err_Renamed:
         Dim laData() As String
         Dim liCnt As Integer
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         QryLinePay = False
         liCnt = 0
@@ -538,7 +538,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_fmAP03_QryLinePay")
         Resume Err_Exit
         Resume Next
@@ -552,7 +552,7 @@ Err_Renamed:
         Dim liSetRow As Integer
         Dim lsMsg As String
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         If fgTmp.Rows <= 1 Then GoTo Err_Exit
 
         '==================================
@@ -588,7 +588,7 @@ Err_Exit:
         On Error Resume Next
         fgTmp.Focus()
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("MakeSetS2")
         Resume Err_Exit
         Resume Next
@@ -597,7 +597,7 @@ Err_Renamed:
     Private Sub cmdPOFinish_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPOFinish.Click
         Dim loRs As FitsRS
         Dim lsMsg As String
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         ' Runs only when the grid has no rows past row 0.
         If fgTmp.Rows > 1 Then Exit Sub
@@ -619,7 +619,7 @@ Err_Renamed:
 Err_Exit:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("cmdPOFinish_Click")
         Resume Err_Exit
         Resume Next

@@ -5,7 +5,7 @@ Partial Public Class fmAP03
 
 #Region "Table Service Mode"
     Private Sub cmdHold_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHold.Click
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim sMsg As String
         Dim sDate As String
         Dim sHoldTbl As String          '保留桌
@@ -142,14 +142,14 @@ ExitSub:
         On Error Resume Next
         sender.visible = True
         Exit Sub
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_cmdHold_Click")
         GoTo ExitSub
         Resume Next
     End Sub
 
     Private Sub HoldTableService()
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim i As Integer
         Dim iSEQ As Integer
         Dim sMsg As String
@@ -247,7 +247,7 @@ ERROR_Renamed:
 ExitSub:
         On Error Resume Next
         Exit Sub
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_HoldTableService")
 ErrorExit:
         GoTo ExitSub
@@ -261,7 +261,7 @@ ErrorExit:
     ''' and nothing prints.
     ''' </summary>
     Private Sub PrintPreOrder(ByVal psOrderPID As String, ByVal psMemo As String)
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim sMsg As String
         Dim iCnt As Integer
         Dim sPrinter As String
@@ -371,14 +371,14 @@ ErrorExit:
 ExitSub:
         On Error Resume Next
         Exit Sub
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_PrintPreOrder")
         GoTo ExitSub
         Resume Next
     End Sub
 
     Public Sub SetTableServie()
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim sMsg As String
         Dim sFile As String
 
@@ -398,7 +398,7 @@ ERROR_Renamed:
 ExitSub:
         On Error Resume Next
         Exit Sub
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_SetTableService")
         GoTo ExitSub
         Resume Next
@@ -410,7 +410,7 @@ ERROR_Renamed:
     ''' unchanged.
     ''' </summary>
     Private Function CheckNewOrder(ByRef pbHasNewItem As Boolean) As Boolean
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim dAmt As Decimal
         Dim iCustCount As Integer
         Dim iCustTotal As Integer
@@ -537,14 +537,14 @@ ExitSub:
         On Error Resume Next
         Exit Function
 
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_CheckNewOrder")
         GoTo ExitSub
         Resume Next
     End Function
 
     Private Sub SaveCustNo()
-        On Error GoTo ERROR_Renamed
+        On Error GoTo ErrorHandler
         Dim s As String
         Dim sMsg As String
 
@@ -573,7 +573,7 @@ ExitSub:
         On Error Resume Next
         Exit Sub
 
-ERROR_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_SaveCustNo")
         GoTo ExitSub
         Resume Next

@@ -8,7 +8,7 @@ Partial Public Class fmAP03
 	Inherits System.Windows.Forms.Form
 
 	Private Sub CallToPO()
-		On Error GoTo Err_Renamed
+		On Error GoTo ErrorHandler
 		
 		Dim sMsg As String
 		' Row 0 is the grid header, so a single row means nothing has been ordered.
@@ -162,7 +162,7 @@ ErrHandler:
 		If bTrans Then goFC.RollbackTrans()
 		Exit Sub
 		
-Err_Renamed: 
+ErrorHandler: 
 		ErrorProc(gPOSID & "_CallToPO")
 		GoTo ErrHandler
 		Resume Next
@@ -170,7 +170,7 @@ Err_Renamed:
 	
 	
 	Private Sub cmdNextPage_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNextPage.Click
-		On Error GoTo Err_Renamed
+		On Error GoTo ErrorHandler
 		Dim sCdItem As String
 		Dim iPage As Integer
 		
@@ -187,14 +187,14 @@ ErrHandler:
 		On Error Resume Next
 		Exit Sub
 		
-Err_Renamed: 
+ErrorHandler: 
 		ErrorProc(gPOSID & "_cmdNextPage_Click")
 		GoTo ErrHandler
 		Resume Next
 	End Sub
 	
 	Private Sub cmdPrevPage_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdPrevPage.Click
-		On Error GoTo Err_Renamed
+		On Error GoTo ErrorHandler
 		Dim sCdItem As String
 		Dim iPage As Integer
 		
@@ -215,14 +215,14 @@ ErrHandler:
 		On Error Resume Next
 		Exit Sub
 		
-Err_Renamed: 
+ErrorHandler: 
 		ErrorProc(gPOSID & "_cmdPrevPage_Click")
 		GoTo ErrHandler
 		Resume Next
 	End Sub
 	
 	Private Sub cmdMenuNote_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdMenuNote.Click
-		On Error GoTo Err_Renamed
+		On Error GoTo ErrorHandler
 		Dim oCmd As System.Windows.Forms.Button = TryCast(eventSender, System.Windows.Forms.Button)
 		Dim Nitem As Integer
 		Dim Msg As String
@@ -329,7 +329,7 @@ ErrHandler:
 		fgTmp.Focus()
 		Exit Sub
 		
-Err_Renamed: 
+ErrorHandler: 
 		ErrorProc(gPOSID & "_cmdMenuNote_Click")
 		GoTo ErrHandler
 		Resume Next

@@ -9,7 +9,7 @@ Partial Public Class fmAP03
     Private Function SetCheckPayAmt(ByVal puRec As OCHECK, ByVal pbCashCheck As Boolean, _
             Optional ByVal psPayType As String = "") As Boolean
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Dim ldPayAmt As Decimal
         Dim liCnt As Integer
         Dim psMsg As String
@@ -185,12 +185,12 @@ Partial Public Class fmAP03
         End If
 
         SetCheckPayAmt = True
-Exit_Renamed:
+ExitProc:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_SetCheckPayAmt")
-        GoTo Exit_Renamed
+        GoTo ExitProc
         Resume Next
     End Function
 
@@ -198,7 +198,7 @@ Err_Renamed:
     ''' Returns the on-screen amount for pay type "1" to "8", and 0 for any other code or on error.
     ''' </summary>
     Private Function getPayTypeAmt(ByVal pvPayType As String, ByVal pvCheckAmt As Decimal) As Decimal
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Dim ldPayAmt As Decimal
 
         getPayTypeAmt = 0
@@ -226,12 +226,12 @@ Err_Renamed:
 
         getPayTypeAmt = ldPayAmt
 
-Exit_Renamed:
+ExitProc:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_fmAP03_getPayTypeAmt")
-        GoTo Exit_Renamed
+        GoTo ExitProc
         Resume Next
     End Function
 
@@ -241,7 +241,7 @@ Err_Renamed:
     ''' </summary>
     Public Function CheckAddCust(ByVal pvVIPNo As String, _
             Optional ByVal psVipName As String = "") As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Dim rsM As FitsRS
         Dim ls2, lsVipTel, lsVipMob As String
         Dim lbPrompt As Boolean
@@ -325,12 +325,12 @@ Err_Renamed:
 
         CheckAddCust = True
 
-Exit_Renamed:
+ExitProc:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc(gPOSID & "_CheckAddCust")
-        GoTo Exit_Renamed
+        GoTo ExitProc
         Resume Next
     End Function
 

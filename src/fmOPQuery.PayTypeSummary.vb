@@ -336,7 +336,7 @@ ErrHand:
 
     Private Sub fgInv_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgInv.Click
 
-        On Error GoTo ERR_Renamed
+        On Error GoTo ErrorHandler
         With fgInv
             If .Rows > 1 Then
                 ' Row 0 is the header, so clicks on it leave the selected check number unchanged.
@@ -350,7 +350,7 @@ ErrHand:
 ExitSub:
         On Error Resume Next
         Exit Sub
-ERR_Renamed:
+ErrorHandler:
         ErrorProc("fmOPQuery_fgINV_Click")
         GoTo ExitSub
         Resume Next

@@ -57,7 +57,7 @@ Public Class fmPOFinish
     End Property
 
     Private Sub InitForm()
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         mPayType = ""
         mCarrierNo = ""
@@ -108,7 +108,7 @@ Public Class fmPOFinish
 Exit_Sub:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("InitForm")
         Resume Exit_Sub
     End Sub
@@ -124,7 +124,7 @@ Err_Renamed:
     End Sub
 
     Private Sub cmdFinish_Click(sender As System.Object, e As System.EventArgs) Handles cmdFinish.Click
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         Dim rsTmp As FitsRS
         Dim lngNo As Integer
         Dim vMsg As String = ""
@@ -175,13 +175,13 @@ Err_Renamed:
 Exit_Sub:
         On Error Resume Next
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("cmdAccept_Click")
         Resume Exit_Sub
     End Sub
 
     Public Function ShowForm() As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim res As DialogResult
         Dim rsTmp As FitsRS
@@ -232,14 +232,14 @@ Err_Renamed:
 
 Exit_Sub:
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc("fmPOControl_PickRST")
         Resume Exit_Sub
 
     End Function
 
     Private Sub ShowItem(ByVal psOrderNo As String)
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim rsTmp As FitsRS
         Dim stItemName As String
@@ -278,13 +278,13 @@ Err_Renamed:
 
 Exit_Sub:
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("fmPOControl_ShowItem")
         Resume Exit_Sub
     End Sub
 
     Private Sub fgList_AfterRowColChange(sender As System.Object, e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgList.AfterRowColChange
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim intRow As Integer
         Dim stOrderNo As String
@@ -308,7 +308,7 @@ Err_Renamed:
 
 Exit_Sub:
         Exit Sub
-Err_Renamed:
+ErrorHandler:
         ErrorProc("fgList_AfterRowColChange")
         Resume Exit_Sub
     End Sub
@@ -333,7 +333,7 @@ Err_Renamed:
     Private Function Proc_NidiStatus(ByVal psTxnType As String, _
                                      ByVal psOrderID As String, _
                                      Optional ByVal psOrderNo As String = "") As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim tCTK As UDT_CTK
 
@@ -362,13 +362,13 @@ Err_Renamed:
 Exit_Sub:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorSave("Proc_NidiStatus", "")
         Resume Exit_Sub
     End Function
 
     Private Function Proc_GoStatus(ByVal psStatus As String, ByVal psOrderNo As String) As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim stPara As String
         Dim i As Integer
@@ -417,13 +417,13 @@ Err_Renamed:
 Exit_Sub:
         On Error Resume Next
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorSave("Proc_GoStatus", "")
         Resume Exit_Sub
     End Function
 
     Private Function CheckGoOrderOUT() As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim stFileName As String = "C:\GoBK\OUT.txt"
         Dim stFileName2 As String = ""
@@ -457,13 +457,13 @@ Exit_Sub:
         RdSt.Close()
         Exit Function
 
-Err_Renamed:
+ErrorHandler:
         ErrorSave("CheckGoOrderOUT", "")
         Resume Exit_Sub
     End Function
 
     Private Function ReadGoOrder_Out(ByRef psRes As String) As Boolean
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim stFileName As String = "C:\GoBK\OUT.txt"
         Dim stMsg As String = ""
@@ -505,7 +505,7 @@ Exit_Sub:
         On Error Resume Next
         RdSt.Close()
         Exit Function
-Err_Renamed:
+ErrorHandler:
         ErrorProc("ReadGoOrder_Out")
         Resume Exit_Sub
     End Function
@@ -517,7 +517,7 @@ Err_Renamed:
     End Sub
 
     Private Function GetTable(ByVal psAreaNo As String) As TBLINFO
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim tbl As TBLINFO
         Dim rsTmp As FitsRS
@@ -548,7 +548,7 @@ Exit_Sub:
         On Error Resume Next
         Exit Function
 
-Err_Renamed:
+ErrorHandler:
         ErrorProc("GetTable")
         Resume Exit_Sub
     End Function

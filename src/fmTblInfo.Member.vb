@@ -9,7 +9,7 @@ Partial Public Class fmTblInfo
     ''' </summary>
     Private Sub cmdVIPNo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdVIPNo.Click
 
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim ar As FitsRS
         Dim lvErrMsg As String = ""
@@ -133,7 +133,7 @@ Partial Public Class fmTblInfo
                                         Dim arVIP() As String
                                         ' The reply is split on commas. A reply without a comma
                                         ' makes arVIP(1) raise an error, which is handled at
-                                        ' Err_Renamed.
+                                        ' ErrorHandler.
                                         arVIP = Split(lvCTKRs.RMSG, ",")
                                         lvErrMsg = "會員查詢OK" & vbCrLf
                                         lvErrMsg = lvErrMsg & "會員姓名 : " & arVIP(0) & vbCrLf
@@ -283,12 +283,12 @@ Partial Public Class fmTblInfo
 ' before calling the points service.
 MustLoop:
         ' Errors are ignored from here on so that a failure during cleanup cannot jump back into
-        ' Err_Renamed and loop.
+        ' ErrorHandler and loop.
         On Error Resume Next
         Me.Enabled = True
         Exit Sub
 
-Err_Renamed:
+ErrorHandler:
 
         Call ErrorProc("fmTblInfo_cmdVIPNo_Click")
         ' After ErrorProc reports the error, control goes back to MustLoop so the form is
