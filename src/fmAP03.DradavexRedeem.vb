@@ -320,7 +320,7 @@ ErrorHand:
         On Error GoTo ErrorHand
         Dim ctco As bmCTK.UDT_CTK
         Dim pbrs As FitsRS
-        Dim aa As String
+        Dim vMsg As String
         Dim vvQRCODEINFO As String = ""
         Dim strTmp() As String
         Dim strTmp2() As String
@@ -329,8 +329,8 @@ ErrorHand:
         Dim udtCTK As bmCTK.UDT_CTK
         ' A False input result only shows a message. An empty code exits silently.
         If frmANumKey.ShowInput2(vvQRCODEINFO, _T("請掃描手機QRCODE", ""), "") = False Then
-            aa = _T("手機QRCODE錯誤, 請重新掃描抵用券的二維條碼", "")
-            MsgBox(aa)
+            vMsg = _T("手機QRCODE錯誤, 請重新掃描抵用券的二維條碼", "")
+            MsgBox(vMsg)
         ElseIf vvQRCODEINFO = "" Then
             Exit Function
         Else
@@ -356,9 +356,9 @@ ErrorHand:
                     Case "藍光全效精華乳補充瓶260元折抵券", "基礎系列七折回購券(門市限定)"
                         For vRow As Integer = 1 To fgTmp.Rows - 1
                             If fgTmp(vRow, 1) = vvItemName And fgTmp(vRow, 3) <> 0 Then
-                                aa = vbCrLf & _T("本帳單已經核銷了 : ", "") & vbCrLf & vbCrLf & vvItemName & vbCrLf & vbCrLf
-                                aa = aa & _T("無法核銷重複核銷本券", "")
-                                frmMsg.ShowMsg(aa, "", False)
+                                vMsg = vbCrLf & _T("本帳單已經核銷了 : ", "") & vbCrLf & vbCrLf & vvItemName & vbCrLf & vbCrLf
+                                vMsg = vMsg & _T("無法核銷重複核銷本券", "")
+                                frmMsg.ShowMsg(vMsg, "", False)
                                 Exit Function
                             End If
                         Next
@@ -387,31 +387,31 @@ ErrorHand:
 
             pbrs = goFC.Execute(vSQL, 0)
             If pbrs.EOF Then
-                aa = vbCrLf
-                aa = aa & _T("票券名稱:", "") & vvItemremark & vbCrLf & vbCrLf
-                aa = aa & _T("POS尚未設定, 請與資訊連繫", "") & vbCrLf & vbCrLf
-                frmMsg.ShowMsg(aa, "", False)
+                vMsg = vbCrLf
+                vMsg = vMsg & _T("票券名稱:", "") & vvItemremark & vbCrLf & vbCrLf
+                vMsg = vMsg & _T("POS尚未設定, 請與資訊連繫", "") & vbCrLf & vbCrLf
+                frmMsg.ShowMsg(vMsg, "", False)
                 WriteAPLog(App.EXEName, _T("檢查票券名稱失敗", ""), vvItemremark & "\" & RMM_TID, Nothing)
             Else
                 Dim vRedemQty As String
-                aa = vbCrLf
-                aa = aa & _T("票券名稱:", "") & vvItemremark & vbCrLf & vbCrLf
-                aa = aa & _T("可抵扣數量:", "") & vvMaxQty & vbCrLf & vbCrLf
-                aa = aa & _T("請輸入抵扣數量", "")
-                frmMsg.ShowMsg(aa, "", False)
+                vMsg = vbCrLf
+                vMsg = vMsg & _T("票券名稱:", "") & vvItemremark & vbCrLf & vbCrLf
+                vMsg = vMsg & _T("可抵扣數量:", "") & vvMaxQty & vbCrLf & vbCrLf
+                vMsg = vMsg & _T("請輸入抵扣數量", "")
+                frmMsg.ShowMsg(vMsg, "", False)
                 If Not frmNumKey.ShowInput(vRedemQty, _T("請輸入抵扣數量", ""), "") Then
-                    aa = vbCrLf
-                    aa = aa & _T("並未輸入數量, 請重新操作", "")
-                    frmMsg.ShowMsg(aa, "", False)
+                    vMsg = vbCrLf
+                    vMsg = vMsg & _T("並未輸入數量, 請重新操作", "")
+                    frmMsg.ShowMsg(vMsg, "", False)
                 Else
                     If ValFS(vRedemQty) <= 0 Then
-                        aa = vbCrLf
-                        aa = aa & _T("並未輸入數量, 請重新操作", "")
-                        frmMsg.ShowMsg(aa, "", False)
+                        vMsg = vbCrLf
+                        vMsg = vMsg & _T("並未輸入數量, 請重新操作", "")
+                        frmMsg.ShowMsg(vMsg, "", False)
                     ElseIf ValFS(vRedemQty) > ValFS(vvMaxQty) Then
-                        aa = vbCrLf
-                        aa = aa & _T("數量輸入超過可抵扣數量, 請重新操作", "")
-                        frmMsg.ShowMsg(aa, "", False)
+                        vMsg = vbCrLf
+                        vMsg = vMsg & _T("數量輸入超過可抵扣數量, 請重新操作", "")
+                        frmMsg.ShowMsg(vMsg, "", False)
                     Else
                         Dim vSiclCodeAt As String = Format(Now(), "yyMMddHHmmss")
                         If Not DRADAVEX_CouponProcess(RMM_STR, RMM_TID, vRedemQty, vSiclCodeAt, "normal", udtCTK, "") Then
@@ -447,15 +447,15 @@ ErrorHand:
                                 ' fgTmp.Row.
                                 fgTmp.Row = fgTmp.Rows - 1
                             Else
-                                aa = _T("票券查詢錯誤, 請與資訊部門聯繫", "") & vvItemremark
-                                frmMsg.ShowMsg(aa, "", False)
+                                vMsg = _T("票券查詢錯誤, 請與資訊部門聯繫", "") & vvItemremark
+                                frmMsg.ShowMsg(vMsg, "", False)
                                 WriteAPLog(App.EXEName, _T("票券核銷完成,帶入品項失敗", ""), vvItemremark & "\" & RMM_TID, Nothing)
                             End If
                             ' Totals and the save run even when no item was added.
                             CalcTotal()
                             If Not SaveNewOrder(gOPDate, miTblSeq, "", "") Then
-                                aa = _T("點單資料錯誤", "")
-                                frmMsg.ShowMsg(aa, "", False)
+                                vMsg = _T("點單資料錯誤", "")
+                                frmMsg.ShowMsg(vMsg, "", False)
                                 WriteAPLog(App.EXEName, "DRADAVEX_RedemT", "SaveNewOrder Error", Nothing)
                                 Exit Function
                             End If
