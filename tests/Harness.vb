@@ -322,6 +322,7 @@ Friend Module Harness
     ''' <summary>The after-sale screen opened as the order screen's 查詢 does (New fmOPQuery, ShowForm): the
     ''' modal ShowForm is left through 離開 and the same form shown again to click on.</summary>
     Public Function QueryScreen() As fmOPQuery
+        TaskkillDone()      ' a checkout's CTK call ends with one; the user opens 查詢 after it has run
         Dim lsFlag As String = ""
         Dim lvForm = New fmOPQuery
         Click(Of fmOPQuery)("離開")
