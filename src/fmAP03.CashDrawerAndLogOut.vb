@@ -224,7 +224,6 @@ ExitSub:
             ' Cancelling restores the full amount as qty × price and removes the reason that was
             ' appended after the last "." (the whole remark when there is no ".").
             larAmt = larQty * larPrice
-            lsItemNote = lsItemNote & ""
             If InStrRev(lsItemNote, ".") > 0 Then lsItemNote = lsItemNote.Substring(0, InStrRev(lsItemNote, ".") - 1) Else lsItemNote = ""
 
             vSQL = "Update OrderI set Amt = " & larAmt
