@@ -196,37 +196,34 @@ L2:
         bmBase.DoEvents()
         '----算出需要折扣的項目總價
         lvTotalAmt = 0
-        ' Only rows with RNo <= 0 are scanned. They add up the amounts that the discount must not
+        ' Every row is scanned, sent or not. They add up the amounts that the discount must not
         ' touch.
         For liRow = 1 To (fgTmp.Rows - 1)
-            lsTypeNo = CInt(ValFS(fgTmp(liRow, FGTMP_RNo)))
-            If lsTypeNo <= 0 Then
-                lsPriceCap = fgTmp(liRow, 8)
-                lsNote = fgTmp(liRow, 1)
-                lvAmt = Val(fgTmp(liRow, 4))
-                lsPriceType = fgTmp(liRow, 6)
-                lsPrice = fgTmp(liRow, 2)
-                lsItemNote = fgTmp(liRow, 7)
-                ' A row marked TD means the bill already has a discount, so a second one is
-                ' refused.
-                If lsItemNote = "TD" Then
-                    lcScript = bmBase._T("已作過總額折價.")
-                    frmMsg.ShowMsg(lcScript)
-                    GoTo L0
-                End If
-                '只對個體作折扣,有可能破例讓特價也折扣
-                If Val(lsPriceCap) >= 100 Or lsItemNote = "ND" Then
+            lsPriceCap = fgTmp(liRow, 8)
+            lsNote = fgTmp(liRow, 1)
+            lvAmt = Val(fgTmp(liRow, 4))
+            lsPriceType = fgTmp(liRow, 6)
+            lsPrice = fgTmp(liRow, 2)
+            lsItemNote = fgTmp(liRow, 7)
+            ' A row marked TD means the bill already has a discount, so a second one is
+            ' refused.
+            If lsItemNote = "TD" Then
+                lcScript = bmBase._T("已作過總額折價.")
+                frmMsg.ShowMsg(lcScript)
+                GoTo L0
+            End If
+            '只對個體作折扣,有可能破例讓特價也折扣
+            If Val(lsPriceCap) >= 100 Or lsItemNote = "ND" Then
+                lvTotalAmt = lvTotalAmt + lvAmt
+            Else
+                If InStr(1, lsPrice, "ND") Then
                     lvTotalAmt = lvTotalAmt + lvAmt
                 Else
-                    If InStr(1, lsPrice, "ND") Then
+                    If Mid(lsPriceType, 1, 1) = "D" Then
                         lvTotalAmt = lvTotalAmt + lvAmt
                     Else
-                        If Mid(lsPriceType, 1, 1) = "D" Then
+                        If RightFS(lsNote, 3) = "*ND" Then
                             lvTotalAmt = lvTotalAmt + lvAmt
-                        Else
-                            If RightFS(lsNote, 3) = "*ND" Then
-                                lvTotalAmt = lvTotalAmt + lvAmt
-                            End If
                         End If
                     End If
                 End If

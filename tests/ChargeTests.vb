@@ -12,7 +12,8 @@ Public Class ChargeTests
         Harness.Restore()
     End Sub
 
-    ' 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused.
+    ' 總額折價 adds a TD line taking 10% (code 90%) off the bill; a second one is refused, also at
+    ' a table once the first has been sent (結帳 sends the lines).
     <Fact>
     Public Sub TotalDiscountLine()
         Dim lvForm = Harness.OrderScreen("牛肉麵", "排骨飯")
@@ -26,6 +27,18 @@ Public Class ChargeTests
         Harness.Click(Of frmMsg)("確定")
         lvForm.cmdTotalDO.PerformClick()
         Assert.Contains("已作過總額折價", Harness.Forms.frmMsg.lblMsg.Text)
+        lvForm = Harness.TableOrder("TD1", "131")
+        Harness.ClickButton(lvForm.pnlMenu, "牛肉麵")
+        lvForm.cmdTotalDO.Visible = True
+        Harness.Pick(2)
+        lvForm.cmdTotalDO.PerformClick()
+        lvForm.cmdShowCheck.PerformClick()
+        lvForm.cmdOrder.PerformClick()
+        Harness.Pick(2)
+        Harness.Click(Of frmMsg)("確定")
+        lvForm.cmdTotalDO.PerformClick()
+        Assert.Equal(3, lvForm.fgTmp.Rows)
+        Assert.Equal("-18", Harness.Scalar("SELECT string_agg(Amt::int::text, ',') FROM ORDERI WHERE TblName = 'TD1' AND ItemName LIKE 'TD%'") & "")
         Assert.Empty(Harness.Unexpected)
         lvForm.Dispose()
     End Sub
