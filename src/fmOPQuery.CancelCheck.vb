@@ -271,6 +271,7 @@ Partial Public Class fmOPQuery
                         For I0 = 0 To UBound(X0)
                             vInvNo = Trim(X0(I0))
                             If Len(vInvNo) = 10 Then
+                                vInvAmt = ValFS(ParamQuery(Nothing, "SELECT InvAmt FROM INVOICE WHERE InvNo = ?", vInvNo)(0))
                                 vDataLog = gOPDate & ","
                                 vDataLog = vDataLog & FormatFS(Date.Today, "YYYY/MM/DD") & ","
                                 vDataLog = vDataLog & FormatFS(Date.Now, "HH:mm:ss") & ","

@@ -217,13 +217,17 @@ Public Class AfterSaleTests
         Assert.Empty(Harness.Unexpected)
     End Sub
 
-    ' Table service: 取消帳單 reopens the check's orders for payment and zeroes the check.
+    ' Table service: 取消帳單 reopens the check's orders for payment and zeroes the check; the
+    ' e-invoice void file carries the invoice's amount.
     <Fact>
     Public Sub CancelCheckReopensTheOrder()
-        Dim lsOld = gsTableService
+        Dim lsOld = gsTableService, lsOldInvE = gvInvE, lsVoid = FSPath("C:\InvE_G7\Void\GG00000701.txt")
         goFC.Execute("insert into TBLINFO (AreaNo, TblNo, TblName, SeqCount) values (1, 99, 'G7', 0)")
+        Harness.Setting("BK3", "IP", "InvE_Dir", "C:\InvE_G7")
+        If IO.File.Exists(lsVoid) Then IO.File.Delete(lsVoid)
         Try
             gsTableService = "Y"
+            gvInvE = "Y"
             Dim lvForm = Open()
             Harness.SelectRow(lvForm.fg1, CHK, 3)
             Harness.Reply(Of frmSure)("是", "確定要將帳單取消嗎")
@@ -232,8 +236,10 @@ Public Class AfterSaleTests
             lvForm.cmdCancelCheck.PerformClick()
         Finally
             gsTableService = lsOld
+            gvInvE = lsOldInvE
             goFC.Execute("delete from TBLINFO where TblName = 'G7'")
         End Try
+        Assert.EndsWith(",300", IO.File.ReadAllText(lsVoid).Trim())
         Assert.Equal("X", Harness.Scalar("select DelMark from OCHECK where CheckNo = '" & CHK & "'"))
         Assert.Equal(0D, CDec(Harness.Scalar("select CheckAmt from OCHECK where CheckNo = '" & CHK & "'")))
         Assert.Equal("", Harness.Scalar("select CheckNo from ORDERH where OrderPID = '" & PID & "'"))
